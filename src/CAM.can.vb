@@ -1,0 +1,130 @@
+Imports WELNONO.CASHIERS.BL
+Imports WELNONO.CASHIERS.DAL
+Imports WELNONOFRW
+
+Partial Public Class OM_CSHInstLdgr_can
+
+    ''' <summary>
+    ''' Every field below is created when an instance is built, whether or not a method uses it.
+    ''' </summary>
+    Private objDalTxn As New DAL.DAL_CSHInstLdgr
+    Private objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
+    Private objTdll As New FRW.TTDeveloper.StrManip
+    Private objBnkSysGen As New WELNONOGEN.clsWELNONOGEN
+    Private objBnkSys As New DAL_WELNONO.clsWELNONO
+    Private objDraft As New FRW.TTDraft.DAL_Draft
+    Private objVchEntry As New FAS.clsDAL_VoucherEntry
+    Private objBsnscmp As New clsBusnsOprtnComp
+    Private objseq As New FRW.TTSeqCreator.DAComCon_SeqCreator
+    Private objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
+    Private objBConfg As New FRW.CBS_Config.CBS_Config
+    Private objApprval As New FRW.TTUnAuthorized.TTUnAuthorized
+    Private InstLdgr As New clsInstLdgrPosting
+    Private ObjApprptn As New DALAppropriation.clsDALAppropriation
+    Private objDenom As New FRW.TTDenomination.clsDenomination
+    Private objBLCom As New clsBLBusnValidation
+    Private objDALCom As New clsDALBusnValidation
+    Private objBrVald As New BRValidation.ClsBRValidation
+    Private ObjChrgCal As New clsDmdChrgCalc
+    ''' <summary>
+    ''' With useUserOverride set to True, the current user's regional settings take precedence
+    ''' over the hi-IN defaults whenever hi-IN is also the system culture.
+    ''' </summary>
+    Dim cul As New System.Globalization.CultureInfo("hi-IN", True)
+    Dim StrRtn(2) As String
+    Private StrLclRet(2) As String
+    Private DsOprDet As New DataSet
+    Private strPenAmt(2) As String
+
+End Class
+
+''' <summary>
+''' This holds the per-request state for the methods in CAM/OM/VaultClose.vb, and VB allows one
+''' part of a partial class to omit Partial. Values such as struniqueid, strBrId and ds are kept
+''' in fields, so two calls running on one instance overwrite each other's values.
+''' </summary>
+Public Class OM_VaultClose
+
+    Private objDenom As New FRW.TTDenomination.clsDenomination
+    Private objBbkConfig As New FRW.CBS_Config.CBS_Config
+    Private objBConfg As New FRW.CBS_Config.CBS_Config
+    Private ObjBL As New BL.BL_VaultClose
+    Private objuna As New FRW.TTUnAuthorized.TTUnAuthorized
+    Private objdrft As New FRW.TTDraft.DAL_Draft
+    Private objDAL As New DAL.DAL_VaultClose
+    Private ObjWELNONO As New DAL_WELNONO.clsWELNONO
+    Private objTDll As New FRW.TTDeveloper.StrManip
+    Private objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
+    Private objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
+    Private objSys As New FRW.TTDeveloper.StrManip
+    Private Dsparam As New DataSet
+    Private strscreenxml As String
+    Private dssupd As New DataSet
+    Private ds1 As New DataSet
+    Private objtll As New FRW.TTDeveloper.StrManip
+    Private objttdev As New FRW.TTDeveloper.StrManip
+    Private objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
+    Private stroprBrID As String
+    Private strOperation As String
+    Private strScrID As String
+    Private strLogDt As String
+    Private strCyID As String
+    Private strUserID As String
+    Private strMsgID As String
+    Private passval As String
+    Private mode As String
+    Private Returnval As String
+    Private dsby As New DataSet
+    Private strFetch As String
+    Private str As String
+    Private strerrmsg As String
+
+    Private _ScrXmlSchema As String
+    Private XMLSchema As String
+    Private _ScrXmlCaption As String
+
+    Private strconn As String
+    Private objxml As New FRW.TTXMLMessage.clsXMLMessage
+    Private strDateTime As String
+    ''' <summary>
+    ''' StrRet(2) declares three slots, 0 to 2. Slot 0 carries the status and slot 1 the screen
+    ''' XML.
+    ''' </summary>
+    Private StrRet(2) As String
+    Private strScreen As String
+    Private StrLclRet(2) As String
+    Private StrLRet(2) As String
+    Private strCrtdBy As String
+    Private strMnuid As String
+    Private objdraft As New FRW.TTDraft.DAL_Draft
+    ''' <summary>
+    ''' FnSetToDB sets this to "Y" once the transaction has begun, and its Catch rolls back only
+    ''' when the value is "Y".
+    ''' </summary>
+    Private strtxnflg As String
+    Private strCrtdDt As String
+    Private strBusnsDt As String
+    Private struniqueid As String
+    Private strScrMnVal As String
+    Private strmode As String
+    Private tranmode1 As Boolean
+    Private tranmode2 As Boolean
+    Private strtxnflag As String
+    Private strScrChangXML As String
+    Private strPKID As String
+    Private strlang As String
+    Private strBrId As String
+    Private strBrName As String
+    Private DsSel As New DataSet
+    Private dssnew As New DataSet
+    Private dss1 As New DataSet
+    Private ColnEntVar() As Collection
+    Private dsreturn As DataSet
+    Private dsret As DataSet
+    Private dsdraft As DataSet
+    Private dss As DataSet
+    Private dsnew As DataSet
+    Private ds As DataSet = New DataSet
+    Private strIsDenmReq As String
+    Private stroprID As String
+End Class
