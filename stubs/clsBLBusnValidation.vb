@@ -1,10 +1,6 @@
-' Stand-in for the bank's business validation class (clsBLBusnValidation).
+' Stand-in for the bank's business validation class (clsBLBusnValidation): branch names.
 Namespace WELNONO
-    Public Class clsBLBusnValidation
-        Public Function Fn_SAM_sSelChkACNo(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String
-            Throw New NotImplementedException()
-        End Function
-
+    Partial Public Class clsBLBusnValidation
         Public Function Fn_sSelBrName(ByVal strUniqueID As String, ByVal strBrID As String) As String
             Throw New NotImplementedException()
         End Function
