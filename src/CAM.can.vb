@@ -79,7 +79,6 @@ Public Class OM_VaultClose
     Private str As String
     Private strerrmsg As String
 
-    Private _ScrXmlSchema As String
     Private XMLSchema As String
     Private _ScrXmlCaption As String
 

@@ -80,7 +80,7 @@ Partial Public Class OM_VaultClose
                 tranmode1 = objtxn.FuncCreateConnection(struniqueid, strconn)
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflg = "Y"
-                objDAL.ScrXmlSchema = _ScrXmlSchema
+                objDAL.ScrXmlSchema = XMLSchema
                 StrLclRet(0) = ObjBL.FuncSelectDetails(struniqueid, strBrId, strBrName, strBusnsDt)
                 dsreturn = objTDll.FnXMLToDS(StrLclRet(0), "")
                 ' A "0" returns the V053 validation message before the commit and rollback
@@ -158,7 +158,7 @@ Partial Public Class OM_VaultClose
             Dim strvalue As String
             Dim dstbl As New DataTable
             FnAsgnXMLToStrVar(strXml, ColnEntVar, ds)
-            objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
+            objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strerrmsg, XMLSchema)
             strvalue = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
             strPKID = ds.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID")
             strMnuid = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
@@ -170,6 +170,7 @@ Partial Public Class OM_VaultClose
             strDateTime = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
             struniqueid = strCrtdBy & strScreen & strDateTime
             ds.Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_GetDenMode") = "V"
+            Return New String() {"-1", objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), ""}
 
         Catch
             Throw
@@ -204,7 +205,7 @@ Partial Public Class OM_VaultClose
 #Region "FnCallFrmUIEvent()"
 
     Public Function FnCallFrmUIEvent(ByVal xmlstr As String, ByVal ctrlname As String, ByVal Eventname As String) As Object
-        objXMLMsg.FuncGetXMLString(xmlstr, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
+        objXMLMsg.FuncGetXMLString(xmlstr, ColnEntVar, ds, strerrmsg, XMLSchema)
         ' The first row of the first table decides evTASKNAME, so that table must have an
         ' IsParent column. There is no Try here, so errors go straight to the caller.
         If ds.Tables(0).Rows(0)("IsParent") = True Then
@@ -263,6 +264,7 @@ Partial Public Class OM_VaultClose
                 strCyID = .FnRtnEntColValue(Coln, "EVBRCYID")
                 strBusnsDt = .FnRtnEntColValue(Coln, "EVBUSNSDT")
                 strlang = .FnRtnEntColValue(Coln, "evUsrBrwLang")
+                struniqueid = strUserID & strScrID & .FnRtnEntColValue(Coln, "evDateTime")
             End With
 
         Catch ex As Exception
@@ -368,9 +370,7 @@ Partial Public Class OM_VaultClose
 #Region "FN: Set & Get the Property"
 
     ''' <summary>
-    ''' Backs onto XMLSchema, which FnSetToDB and FnAsgnXMLToStrVar parse with. _ScrXmlSchema is
-    ''' a separate field: FnFetchFrmDB and FnCallFrmUIEvent parse with it, and FnSetToDB hands
-    ''' it to objDAL.
+    ''' Backs onto XMLSchema, which every parse in the class uses and FnSetToDB hands to objDAL.
     ''' </summary>
     Public Property ScrXmlSchema() As String
         Get

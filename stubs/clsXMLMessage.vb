@@ -26,10 +26,12 @@ Namespace WELNONOFRW.FRW.TTXMLMessage
             Return "-1"
         End Function
 
-        ''' <summary>The same message with the entity variables as the columns of one row.</summary>
+        ''' <summary>The same message with the entity variables as the columns of one row; a screen DataSet already given is kept.</summary>
         Public Function FuncGetXMLString(ByVal strXml As String, ByRef dsEnt As DataSet, ByRef ds As DataSet, ByRef strErrMsg As String) As String
             Dim Coln() As Collection = Nothing
-            FuncGetXMLString(strXml, Coln, ds, strErrMsg)
+            Dim dsScreen As DataSet = Nothing
+            FuncGetXMLString(strXml, Coln, dsScreen, strErrMsg)
+            If ds Is Nothing Then ds = dsScreen
             dsEnt = New DataSet
             Dim dt As DataTable = dsEnt.Tables.Add("ENTITYVARS")
             Dim dr As DataRow = dt.NewRow()
