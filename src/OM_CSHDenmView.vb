@@ -132,6 +132,7 @@ Public Class OM_CSHDenmView
 
             End Select
 
+            arrMsg(0) = "-1"
             arrMsg(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsCsh, strErrMsg)
             Return arrMsg
         Catch

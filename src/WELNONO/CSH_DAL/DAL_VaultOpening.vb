@@ -36,6 +36,9 @@ Namespace Global.WELNONO.CSH_DAL
                 objDA.FuncExecuteNonQuery(strUniqueID, "INSERT INTO CSH_tVaultDetls (BrID, BusnsDt, Status, Approve, Reject, SendToEdit, CrtdBy, CrtdDt, LstApprvdBy, LstApprvdDt) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9)",
                     strBrID, strBusnDt, FnTag(strXml, "Status"), FnTag(strXml, "APPROVE"), FnTag(strXml, "REJECT"), FnTag(strXml, "SENDTOEDIT"), FnTag(strXml, "CRTDBY"), FnTag(strXml, "CRTDDT"), FnTag(strXml, "LSTAPPRVDBY"), FnTag(strXml, "LSTAPPRVDDT"))
                 FnInsVaultHis(strUniqueID, strBrID, strBusnDt)
+                ' An opening that waits for a checker goes into the framework's unauthorised queue under the screen's key.
+                If strMsgID = "VLT002" Then objDA.FuncExecuteNonQuery(strUniqueID, "INSERT INTO FRW_tUnAuth (MnuID, KeyVal, BrID, ScrXml, CrtdBy, CrtdDt) VALUES (@p0, @p1, @p2, @p3, @p4, @p5)",
+                    FnTag(strXml, "evMnuId"), strBrID & "|" & strBusnDt, strBrID, strXml, FnTag(strXml, "CRTDBY"), FnTag(strXml, "CRTDDT"))
                 Return New String() {"-1", objXMLMsg.FuncAppendMessage("", strMsgID, "PROCESS", objTDll.FNReadResource(strMsgID, FnTag(strXml, "evUsrBrwLang"), "MSG")), ""}
             Catch ex As Exception
                 Throw
