@@ -21,6 +21,8 @@ Public Module Host
         For Each objParam As ParameterInfo In objMethod.GetParameters()
             If objParam.ParameterType Is GetType(Boolean) Then
                 lstArgs.Add(blnOverride)
+            ElseIf objParam.Name.ToLower().Contains("override") Then
+                lstArgs.Add(CStr(blnOverride))
             ElseIf objParam.Name.ToLower().Contains("xml") Then
                 lstArgs.Add(strXml)
             ElseIf lstExtra.Count > 0 Then

@@ -36,19 +36,19 @@ Public Class VaultCloseTests
     <Fact>
     Public Sub CloseClosesTheOpenVaultOnce()
         FnOpenVault()
-        Dim arrRet() As String = FnVC("FnSetToDB", "E", "N")
+        Dim arrRet() As String = FnVC("FnSetToDB", "E")
         Assert.Equal("-1", arrRet(0))
         Assert.Contains("P017", arrRet(1))
         Assert.Equal("C|U01", FnSql("SELECT Status || '|' || LstModBy FROM CSH_tVaultDetls"))
         Assert.Equal("2", FnSql("SELECT COUNT(*) FROM CSH_tVaultStatHis"))
-        Assert.Contains("P018", FnVC("FnSetToDB", "E", "N")(1))
+        Assert.Contains("P018", FnVC("FnSetToDB", "E")(1))
     End Sub
 
     <Fact>
     Public Sub CloseIsRefusedWhileACashierIsOpen()
         FnOpenVault()
         FnSql("INSERT INTO CSH_tCashierDetls (BrID, BusnsDt, CshrID, Status) VALUES ('001', '2026-12-15', 'U02', 'O')")
-        Assert.Contains("V053", FnVC("FnSetToDB", "E", "N")(1))
+        Assert.Contains("V053", FnVC("FnSetToDB", "E")(1))
         Assert.Equal("O", FnSql("SELECT Status FROM CSH_tVaultDetls"))
     End Sub
 
