@@ -688,6 +688,8 @@ Public Class OM_CashierEntity
                     ' to another.
                     dt = ds.Tables("TBLCONTROLDEF").Copy()
                     dssel.Tables.Add(dt)
+                    dt = ds.Tables("TBLCONTROL").Copy()
+                    dssel.Tables.Add(dt)
 
                     dssel.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, dssel, strerrmsg)
