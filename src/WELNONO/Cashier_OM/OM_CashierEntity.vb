@@ -203,6 +203,7 @@ Public Class OM_CashierEntity
                 If objdal.Fn_CSH_tChkCshAcctID(struniqueid, ds.Tables("CSH_tCashierEntity").Rows(0).Item("BrID"), ds.Tables("CSH_tCashierEntity").Rows(0).Item("AcctID")) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V098", "Validation", objtll.FNReadResource("V098", strLang, "MSG"))
                     StrLclRet(0) = "0"
+                    StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 End If
 
