@@ -203,6 +203,7 @@ Public Class OM_CashierEntity
                 If objdal.Fn_CSH_tChkCshAcctID(struniqueid, ds.Tables("CSH_tCashierEntity").Rows(0).Item("BrID"), ds.Tables("CSH_tCashierEntity").Rows(0).Item("AcctID")) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V098", "Validation", objtll.FNReadResource("V098", strLang, "MSG"))
                     StrLclRet(0) = "0"
+                    StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 End If
 
@@ -687,6 +688,8 @@ Public Class OM_CashierEntity
                     ' A copy is needed because a DataTable already in one DataSet cannot be added
                     ' to another.
                     dt = ds.Tables("TBLCONTROLDEF").Copy()
+                    dssel.Tables.Add(dt)
+                    dt = ds.Tables("TBLCONTROL").Copy()
                     dssel.Tables.Add(dt)
 
                     dssel.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
