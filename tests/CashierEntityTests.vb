@@ -13,7 +13,7 @@ Public Class CashierEntityTests
     End Function
 
     Private Function FnSet(ByVal strTag As String, ByVal strCashierID As String, ByVal strAcctID As String, Optional ByVal strUsrID As String = "U01", Optional ByVal strPKID As String = "") As String()
-        Return FnRun("OM_CashierEntity", "FnSetToDB", FnEnt("HM1", strTag, strUsrID), FnScr(strCashierID, strAcctID, strPKID), "N")
+        Return FnRun("OM_CashierEntity", "FnSetToDB", FnEnt("HM1", strTag, strUsrID), FnScr(strCashierID, strAcctID, strPKID))
     End Function
 
     Private Function FnFetch(ByVal strTag As String, ByVal strCashierID As String, Optional ByVal strPKID As String = "", Optional ByVal strUsrID As String = "U01") As String()
