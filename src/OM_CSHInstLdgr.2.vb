@@ -99,9 +99,7 @@ Partial Public Class OM_CSHInstLdgr
                                     .Item("IDHID") = DsDsAdjChrg.Tables(0).Rows(0).Item("IDHID")
 
                                     .Item("OprID") = stroprID
-                                    ' CyID is read from LON_tInstLdgrHdr while the account keys
-                                    ' come from CSH_tInstLdgrHdr, so DsOM must carry both tables.
-                                    .Item("CyID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0).Item("CyID")
+                                    .Item("CyID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CyID")
                                     '********* this is to avoid unwanted errors
                                     .Item("TxnChqNo") = " "
                                     .Item("TxnChqDt") = " "
@@ -140,7 +138,7 @@ Partial Public Class OM_CSHInstLdgr
                             ' Later matches update the last row added rather than creating a new
                             ' one.
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
-                                .Item("TxnAmount") = .Item("TxnAmount") + Math.Round(CDbl(dv.Table.DefaultView(i).Item("OverDueAmt")), 2)
+                                .Item("TxnAmount") = .Item("TxnAmount") + Math.Round(CDbl(dv.Table.DefaultView(i).Item("OverDueAmt")), 2) * -1
                                 .Item(DsApp.Tables("ApprRec").Rows(j).Item("GLHeadName")) = Math.Round(CDbl(dv.Table.DefaultView(i).Item("OverDueAmt")), 2)
                             End With
                         End If

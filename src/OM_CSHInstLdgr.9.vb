@@ -314,6 +314,7 @@ Partial Public Class OM_CSHInstLdgr
 
                         If (strMnuId = "HM4" Or strMnuId = "HM5" Or strMnuId = "HM4_ABB") Then
                             dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CshrID") = strUserID
+                            strConn = objBConfg.GetCnStr
                             objTxn.FuncCreateConnection(strUniqueID, strConn)
                             strRtn(0) = FnOnCashBusnActNew()
                             objTxn.FuncCloseConnection(strUniqueID)

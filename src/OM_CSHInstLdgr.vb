@@ -217,6 +217,7 @@ Partial Public Class OM_CSHInstLdgr
                     End If
                 End If
             End If
+            Return "-1"
 
         Catch
             Throw

@@ -89,9 +89,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                     .Item("AutoCr") = DsXMLStrt.Tables(0).Rows(0)("AutoCr")
                                     .Item("IDHID") = DsXMLStrt.Tables(0).Rows(0)("IDHID") 'Change IDH
                                     .Item("OprID") = stroprID
-                                    ' CyID comes from LON_tInstLdgrHdr while the keys come
-                                    ' from CSH_tInstLdgrHdr, so DsOM must hold both tables.
-                                    .Item("CyID") = DsOM.Tables("LON_tInstLdgrHdr").Rows(0)("CyID")
+                                    .Item("CyID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("CyID")
                                     .Item("TxnChqNo") = " "
                                     .Item("TxnChqDt") = " "
                                     .Item("TxnDraweeBnk") = " "
@@ -125,7 +123,7 @@ Partial Public Class OM_CSHInstLdgr_can
                             End With
                         ElseIf Not (intChargeExist = 0) And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
-                                .Item("TxnAmount") = .Item("TxnAmount") + System.Math.Round(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt"), 2)
+                                .Item("TxnAmount") = .Item("TxnAmount") + System.Math.Round(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt"), 2) * -1
                                 .Item(DsApp.Tables("ApprRec").Rows(intIPID)("GLHeadName")) = System.Math.Round(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt"), 2)
                             End With
                         End If

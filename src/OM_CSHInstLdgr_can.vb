@@ -210,8 +210,8 @@ Partial Public Class OM_CSHInstLdgr_can
                 End If
             Else
                 dsOverDue = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("AcctID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("PrdID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("BrID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
-                ' If the fetch yields no table or no rows, no Return is reached, so the
-                ' function returns Nothing and TBLCONTROL is left untouched.
+                ' If the fetch yields no table or no rows, "-1" is returned at the end and
+                ' TBLCONTROL is left untouched.
                 If (dsOverDue.Tables.Count <> 0) Then
                     If (dsOverDue.Tables(0).Rows.Count <> 0) Then
                         ' More than one column means appropriation rows came back. A
@@ -262,6 +262,7 @@ Partial Public Class OM_CSHInstLdgr_can
                     End If
                 End If
             End If
+            Return "-1"
 
 
         Catch
