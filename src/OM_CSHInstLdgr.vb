@@ -114,6 +114,7 @@ Partial Public Class OM_CSHInstLdgr
                         ' slot holds their XML.
                         If StrArrVchDet(0) = "-1" Then
                             Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, StrArrVchDet(1))
+                            strActualApp = dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp")
                         End If
                         'Code for Setlmnt-Charges Framing
                         If UCase(strOprtnType) = "CLOSURE" Then
@@ -178,6 +179,7 @@ Partial Public Class OM_CSHInstLdgr
                             StrArrVchDet = objDalTxn.Fn_SAM_sGetSetlmnt(strUniqueID, strMnuId, stroprID)
                             If StrArrVchDet(0) = "-1" Then
                                 Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, StrArrVchDet(1))
+                                strActualApp = dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp")
                             End If
                             'Code for Setlmnt-Charges Framing
 

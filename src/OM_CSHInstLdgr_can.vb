@@ -166,6 +166,7 @@ Partial Public Class OM_CSHInstLdgr_can
                         ' XML handed to Fn_SAM_sFrameChrgs.
                         If strSetlmntVal(0) = "-1" Then
                             Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, strSetlmntVal(1))
+                            strActualApp = dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp")
                         End If
                         If UCase(strOprtnType) = "CLOSURE" Then
                             IntHdrCnt = dsCsh.Tables("TBLCONTROL").Rows(0)("HdrCnt")
@@ -225,6 +226,7 @@ Partial Public Class OM_CSHInstLdgr_can
                             strSetlmntVal = objDalTxn.Fn_SAM_sGetSetlmnt(strUniqueID, strMnuId, stroprID)
                             If strSetlmntVal(0) = "-1" Then
                                 Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, strSetlmntVal(1))
+                                strActualApp = dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp")
                             End If
                             If UCase(strOprtnType) = "CLOSURE" Then
                                 IntHdrCnt = dsCsh.Tables("TBLCONTROL").Rows(0)("HdrCnt")

@@ -86,10 +86,11 @@ Namespace WELNONOFRW.FRW.TTXMLMessage
             Return objNode.InnerText
         End Function
 
-        ''' <summary>The text of the first element of that name in the message, "" where there is none.</summary>
+        ''' <summary>The text of the first element of that name in the message (its inner XML where it holds elements), "" where there is none.</summary>
         Public Shared Function GetTagValue(ByVal strXml As String, ByVal strTag As String) As String
             Dim objNode As XmlNode = FnLoad(strXml).SelectSingleNode("//" & strTag)
             If objNode Is Nothing Then Return ""
+            If objNode.SelectSingleNode("*") IsNot Nothing Then Return objNode.InnerXml
             Return objNode.InnerText
         End Function
 
