@@ -58,13 +58,13 @@ Partial Public Class OM_CSHInstLdgr_can
                                 .Item("AcctID") = DsApp.Tables("ApprRec").Rows(intIPID)("AcctID")
                                 ' This rounds to 2 places and flips the sign. For example, an
                                 ' OverDueAmt of -125.456 gives a TxnAmount of 125.46.
-                                .Item("TxnAmount") = System.Math.Round(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt"), 2) * -1
+                                .Item("TxnAmount") = System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2) * -1
                                 .Item("TxnBranch") = strOprBrID
                                 For intRow = 0 To DsApp.Tables("ApprRec").Rows.Count - 1
                                     ' Only the first row of the same account marked MainHead =
                                     ' "Y" gets the amount, because Exit For stops the search.
                                     If (DsApp.Tables("ApprRec").Rows(intIPID)("BrID") = DsApp.Tables("ApprRec").Rows(intRow)("BrID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("PrdID") = DsApp.Tables("ApprRec").Rows(intRow)("PrdID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("AcctID") = DsApp.Tables("ApprRec").Rows(intRow)("AcctID")) And (DsApp.Tables("ApprRec").Rows(intRow)("MainHead") = "Y") Then
-                                        .Item(DsApp.Tables("ApprRec").Rows(intRow)("GLHeadName")) = System.Math.Round(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt"), 2) * -1
+                                        .Item(DsApp.Tables("ApprRec").Rows(intRow)("GLHeadName")) = System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2) * -1
                                         Exit For
                                     End If
                                 Next
@@ -123,8 +123,8 @@ Partial Public Class OM_CSHInstLdgr_can
                             End With
                         ElseIf Not (intChargeExist = 0) And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
-                                .Item("TxnAmount") = .Item("TxnAmount") + System.Math.Round(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt"), 2) * -1
-                                .Item(DsApp.Tables("ApprRec").Rows(intIPID)("GLHeadName")) = System.Math.Round(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt"), 2)
+                                .Item("TxnAmount") = .Item("TxnAmount") + System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2) * -1
+                                .Item(DsApp.Tables("ApprRec").Rows(intIPID)("GLHeadName")) = System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2)
                             End With
                         End If
                     End If
