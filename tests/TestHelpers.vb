@@ -15,7 +15,7 @@ Public Module TestHelpers
         Return "<evUsrId>" & strUsrID & "</evUsrId><evScrId>" & strMnuID & "</evScrId><evMnuId>" & strMnuID & "</evMnuId><evOprtnTag>" & strTag &
             "</evOprtnTag><evBrId>" & strBrID & "</evBrId><evBrName>Main Branch</evBrName><EVBRCYID>INR</EVBRCYID><evBusnsDt>" & strBusnsDt &
             "</evBusnsDt><evLogDt>" & strBusnsDt & "</evLogDt><evDateTime>" & strBusnsDt & "T10:00:00</evDateTime><evUsrBrwLang>en-US</evUsrBrwLang>" &
-            "<EVACCESSRIGHTS>Y</EVACCESSRIGHTS><EVRECSTATUS></EVRECSTATUS>"
+            "<EVACCESSRIGHTS>Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,N</EVACCESSRIGHTS><EVRECSTATUS></EVRECSTATUS>"
     End Function
 
     ''' <summary>Runs the host on a request file made of the entity variables and the screen DataSet.</summary>
