@@ -262,7 +262,6 @@ Partial Public Class OM_CSHInstLdgr
 
             dsChrgAdj = ObjChrgCal.FnChrgRoutine(StrUnqID, StrPrdID, DsChrg.Tables(0).Rows(intChrg).Item("PrdChrgID"), DsChrg.Tables(0).Rows(intChrg).Item("Amt"), DsChrg.Tables(0).Rows(intChrg).Item("Yrs"), DsChrg.Tables(0).Rows(intChrg).Item("Mnths"), DsChrg.Tables(0).Rows(intChrg).Item("Days"), DsChrg.Tables(0).Rows(intChrg).Item("CalcDays"))
             DsApp = DsAppr
-            DsApp = objTdll.FnXMLToDS(strChrg, "")
             For i = 0 To DsApp.Tables(0).Rows.Count - 1
                 dview = New DataView(DsApp.Tables(0))
                 strAcctID = "AcctID='" & DsApp.Tables(0).Rows(i).Item("AcctID") & "' and BrID='" & DsApp.Tables(0).Rows(i).Item("BrID") & "' And PrdID='" & DsApp.Tables(0).Rows(i).Item("PrdID") & "' AND OverDueAmt='" & CDbl(dsChrgAdj.Tables(0).Rows(0).Item("ChrgAmt")) & "' AND OptnTypeID='" & dsChrgAdj.Tables(0).Rows(0).Item("OptnTypeID") & "'"

@@ -71,7 +71,7 @@ Partial Public Class OM_CSHInstLdgr
                 Else
                     For intj = 0 To DsDenom.Tables(0).Rows.Count - 1
                         If dsTemp.Tables(0).Rows(inti).Item("CyID") = DsDenom.Tables(0).Rows(intj).Item("CyID") Then
-                            DsDenom.Tables(0).Rows(intj).Item("Amount") = CDbl(DsDenom.Tables(0).Rows(intj).Item("Amount")) + CDbl(dsTemp.Tables(0).Rows(inti).Item("Amount"))
+                            DsDenom.Tables(0).Rows(intj).Item("Amount") = CDbl(DsDenom.Tables(0).Rows(intj).Item("Amount")) + CDbl(dsTemp.Tables(0).Rows(inti).Item("TxnAmount"))
                         End If
                     Next
                 End If

@@ -242,7 +242,6 @@ Partial Public Class OM_CSHInstLdgr_can
             Dim StrFilterApp As String
             DsChrgCalc = ObjChrgCal.FnChrgRoutine(StrUnqID, StrPrdID, DsChrg.Tables(0).Rows(intChrg)("PrdChrgID"), DsChrg.Tables(0).Rows(intChrg)("Amt"), DsChrg.Tables(0).Rows(intChrg)("Yrs"), DsChrg.Tables(0).Rows(intChrg)("Mnths"), DsChrg.Tables(0).Rows(intChrg)("Days"), DsChrg.Tables(0).Rows(intChrg)("CalcDays"))
             DsRtnApp = DsAppr
-            DsRtnApp = objTdll.FnXMLToDS(strApp, "")
             For intRow = 0 To DsRtnApp.Tables(0).Rows.Count - 1
                 KeyView = New System.Data.DataView(DsRtnApp.Tables(0))
                 StrFilterApp = "AcctID='" & DsRtnApp.Tables(0).Rows(intRow)("AcctID") & "' and BrID='" & DsRtnApp.Tables(0).Rows(intRow)("BrID") & "' And PrdID='" & DsRtnApp.Tables(0).Rows(intRow)("PrdID") & "' AND OverDueAmt='" & CDbl(DsChrgCalc.Tables(0).Rows(0)("ChrgAmt")) & "' AND OptnTypeID='" & DsChrgCalc.Tables(0).Rows(0)("OptnTypeID") & "'"

@@ -96,7 +96,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                     ' with TxnAmount 100, then USD with Amount 50, gives one
                                     ' USD row with Amount 150 and DenAmt 100 (0 when strIsIDH
                                     ' is "Y").
-                                    DSTxDenDet.Tables(0).Rows(intj).Item("Amount") = CDbl(DSTxDenDet.Tables(0).Rows(intj).Item("Amount")) + CDbl(dsDenom.Tables(0).Rows(inti).Item("Amount"))
+                                    DSTxDenDet.Tables(0).Rows(intj).Item("Amount") = CDbl(DSTxDenDet.Tables(0).Rows(intj).Item("Amount")) + CDbl(dsDenom.Tables(0).Rows(inti).Item("TxnAmount"))
 
                                 End If
                             Next
