@@ -18,6 +18,7 @@ Namespace Global.WELNONO.CASHIERS.DAL
         Private objTdll As New StrManip
         Private objGen As New WELNONO.WELNONOGEN.clsWELNONOGEN
         Private objApprval As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
+        Private lstModGrp As New List(Of String)
         Private Const strGrpWhere As String = " WHERE BrID = @p0 AND BusnDt = @p1 AND InsGrpID = @p2"
 
         ''' <summary>(0) "-1", (1) the group number (a new one where the header has none), (2) the ABB number or "0", (4) the messages.</summary>
@@ -29,7 +30,7 @@ Namespace Global.WELNONO.CASHIERS.DAL
             End Try
         End Function
 
-        ''' <summary>As insert, for a waiting group: its first line in this request replaces the group's waiting lines.</summary>
+        ''' <summary>As insert, for a waiting group: the first line of this screen's request replaces the group's waiting lines.</summary>
         Public Function FnUpdateInstLdgrEntry(ByVal strUniqueID As String, ByVal strXml As String, ByVal strModule As String, ByVal strSubModule As String, ByVal AllowOverride As Boolean, ByVal intCount As Integer) As String()
             Try
                 Return FnPost(strUniqueID, strXml, strModule, True)
@@ -77,8 +78,9 @@ Namespace Global.WELNONO.CASHIERS.DAL
             Dim strGrp As String = CStr(drHdr("InsGrpID"))
             If strGrp = "" OrElse strGrp = "0" Then
                 strGrp = objDA.FuncExecuteScalar(strUniqueID, "SELECT COALESCE(MAX(InsGrpID), 0) + 1 FROM CSH_tInstLdgrHdr WHERE BrID = @p0 AND BusnDt = @p1", strBrID, strBusnDt)
-            ElseIf blnUpdate Then
-                objDA.FuncExecuteNonQuery(strUniqueID, "DELETE FROM CSH_tInstLdgrHdr" & strGrpWhere & " AND Approve = 'N' AND Reject = 'N' AND COALESCE(ModKey, '') <> @p3", strBrID, strBusnDt, strGrp, strUniqueID)
+            ElseIf blnUpdate AndAlso Not lstModGrp.Contains(strGrp) Then
+                lstModGrp.Add(strGrp)
+                objDA.FuncExecuteNonQuery(strUniqueID, "DELETE FROM CSH_tInstLdgrHdr" & strGrpWhere & " AND Approve = 'N' AND Reject = 'N'", strBrID, strBusnDt, strGrp)
             End If
             Dim dsBO As DataSet = objTdll.FnXMLToDS(CStr(ds.Tables("TBLCONTROL").Rows(0)("BOXML")))
             For Each dr As DataRow In dsBO.Tables(0).Rows
@@ -105,10 +107,10 @@ Namespace Global.WELNONO.CASHIERS.DAL
                 Next
                 If lstLine.Count = 0 Then lstLine.Add(New String() {If(dsHead.Tables(0).Rows.Count > 0, CStr(dsHead.Tables(0).Rows(0)(0)), ""), FnCol(dr, "TxnAmount")})
                 For Each arrLine As String() In lstLine
-                    objDA.FuncExecuteNonQuery(strUniqueID, "INSERT INTO CSH_tInstLdgrHdr (BrID, BusnDt, InsGrpID, SlNo, MnuID, OprID, AcctBrID, PrdID, AcctID, TxnBrID, TxnPrdID, TxnAcctNo, CyID, TxnAmount, DrCr, GLHeadName, SetGLHeadID, Narration, CshrID, InsType, Approve, ModKey, CrtdBy, CrtdDt) " &
-                        "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13, @p14, @p15, @p16, @p17, @p18, @p19, 'N', @p20, @p21, @p22)",
+                    objDA.FuncExecuteNonQuery(strUniqueID, "INSERT INTO CSH_tInstLdgrHdr (BrID, BusnDt, InsGrpID, SlNo, MnuID, OprID, AcctBrID, PrdID, AcctID, TxnBrID, TxnPrdID, TxnAcctNo, CyID, TxnAmount, DrCr, GLHeadName, SetGLHeadID, Narration, CshrID, InsType, Approve, CrtdBy, CrtdDt) " &
+                        "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13, @p14, @p15, @p16, @p17, @p18, @p19, 'N', @p20, @p21)",
                         strBrID, strBusnDt, strGrp, If(FnCol(dr, "InsGrpSlNo") = "", "1", FnCol(dr, "InsGrpSlNo")), strMnuID, FnCol(dr, "OprID"), arrAcct(0), arrAcct(1), arrAcct(2), arrCntr(0), arrCntr(1), arrCntr(2),
-                        FnCol(dr, "CyID"), Val(arrLine(1)), strDrCr, arrLine(0), FnCol(dr, "Option"), FnCol(dr, "Narration"), CStr(drHdr("CshrID")), strModule, strUniqueID, strUsrID, strLogDt)
+                        FnCol(dr, "CyID"), Val(arrLine(1)), strDrCr, arrLine(0), FnCol(dr, "Option"), FnCol(dr, "Narration"), CStr(drHdr("CshrID")), strModule, strUsrID, strLogDt)
                 Next
             Next
             Dim strABB As String = "0"
