@@ -255,6 +255,7 @@ Partial Public Class OM_CSHInstLdgr
 
                 If dvPnd.Table.DefaultView.Count = 0 Then
                     dsPnd = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, DView.Table.DefaultView.Item(0)("AcctID"), DView.Table.DefaultView.Item(0)("PrdID"), DView.Table.DefaultView.Item(0)("BrID"), DView.Table.DefaultView.Item(0)("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
+                    If dsPnd.Tables.Count = 0 Then dsPnd.Tables.Add("ApprRec") ' an account with no dues gives no ApprRec table
                     For iCntr1 = 0 To dsPnd.Tables("ApprRec").Rows.Count - 1
                         ' This reads Tables(0) but writes ApprRec, so ApprRec must be the first
                         ' table. A negative overdue zeroes every due and pending amount on that
@@ -298,17 +299,17 @@ Partial Public Class OM_CSHInstLdgr
                                 ' PrevPendingAmt 100, CurrPendingAmt 50 and TxnAmt 80, the values
                                 ' become 20 and 50, so PendAmt is 70. An amount larger than a
                                 ' pending value sets that value to zero.
-                                AmtTemp = Round(DView.Table.DefaultView.Item(ViewCntr).Item("TxnAmt"), 2)
-                                dsPnd.Tables("ApprRec").Rows(iCntr1).Item("OptnAmt") = Round(DView.Table.DefaultView.Item(ViewCntr).Item("TxnAmt"), 2)
+                                AmtTemp = Round(CDbl(DView.Table.DefaultView.Item(ViewCntr).Item("TxnAmt")), 2)
+                                dsPnd.Tables("ApprRec").Rows(iCntr1).Item("OptnAmt") = Round(CDbl(DView.Table.DefaultView.Item(ViewCntr).Item("TxnAmt")), 2)
                                 If AmtTemp <= dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") Then
-                                    dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") = Round(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt"), 2) - AmtTemp
+                                    dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") = Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt")), 2) - AmtTemp
                                     AmtTemp = 0
                                 Else
                                     dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") = 0
                                 End If
 
                                 If AmtTemp <= dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt") Then
-                                    dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt") = Round(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt"), 2) - AmtTemp
+                                    dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt") = Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt")), 2) - AmtTemp
                                     AmtTemp = 0
                                 Else
                                     dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt") = 0
@@ -316,7 +317,7 @@ Partial Public Class OM_CSHInstLdgr
                             End If
                         Next
                         ' PendAmt is recomputed for every row, matched or not.
-                        dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PendAmt") = Round(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt"), 2) + Round(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt"), 2)
+                        dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PendAmt") = Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt")), 2) + Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt")), 2)
                     Next
 
                     If strActualApp = "" Then
@@ -335,6 +336,7 @@ Partial Public Class OM_CSHInstLdgr
                 ' charges are framed here, and the result replaces ActualApp instead of being
                 ' appended.
                 dsPnd = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, DView.Table.DefaultView.Item(0)("AcctID"), DView.Table.DefaultView.Item(0)("PrdID"), DView.Table.DefaultView.Item(0)("BrID"), DView.Table.DefaultView.Item(0)("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
+                If dsPnd.Tables.Count = 0 Then dsPnd.Tables.Add("ApprRec") ' an account with no dues gives no ApprRec table
                 For iCntr1 = 0 To dsPnd.Tables("ApprRec").Rows.Count - 1
                     If dsPnd.Tables(0).Rows(iCntr1).Item("OverDueAmt") < 0 Then
                         dsPnd.Tables("ApprRec").Rows(iCntr1).Item("OverDueAmt") = 0
@@ -365,24 +367,24 @@ Partial Public Class OM_CSHInstLdgr
                            dsPnd.Tables("ApprRec").Rows(iCntr1).Item("AcctID") = DView.Table.DefaultView.Item(ViewCntr).Item("AcctID") And _
                            dsPnd.Tables("ApprRec").Rows(iCntr1).Item("GLHeadName") = DView.Table.DefaultView.Item(ViewCntr).Item("GLHeadName") Then
 
-                            AmtTemp = Round(DView.Table.DefaultView.Item(ViewCntr).Item("TxnAmt"), 2)
-                            dsPnd.Tables("ApprRec").Rows(iCntr1).Item("OptnAmt") = Round(DView.Table.DefaultView.Item(ViewCntr).Item("TxnAmt"), 2)
+                            AmtTemp = Round(CDbl(DView.Table.DefaultView.Item(ViewCntr).Item("TxnAmt")), 2)
+                            dsPnd.Tables("ApprRec").Rows(iCntr1).Item("OptnAmt") = Round(CDbl(DView.Table.DefaultView.Item(ViewCntr).Item("TxnAmt")), 2)
                             If AmtTemp <= dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") Then
-                                dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") = Round(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt"), 2) - AmtTemp
+                                dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") = Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt")), 2) - AmtTemp
                                 AmtTemp = 0
                             Else
                                 dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") = 0
                             End If
 
                             If AmtTemp <= dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt") Then
-                                dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt") = Round(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt"), 2) - AmtTemp
+                                dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt") = Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt")), 2) - AmtTemp
                                 AmtTemp = 0
                             Else
                                 dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt") = 0
                             End If
                         End If
                     Next
-                    dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PendAmt") = Round(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt"), 2) + Round(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt"), 2)
+                    dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PendAmt") = Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("CurrPendingAmt")), 2) + Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt")), 2)
                 Next
                 ' ActualApp stays empty when the fetch returns no rows.
                 If dsPnd.Tables.Count <> 0 Then

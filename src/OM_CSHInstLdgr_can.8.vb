@@ -46,6 +46,7 @@ Partial Public Class OM_CSHInstLdgr_can
                 ' therefore add nothing.
                 If (DViewApprRec.Table.DefaultView.Count() = 0) Then
                     dsAmtRec = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, DView.Table.DefaultView.Item(0)("AcctID"), DView.Table.DefaultView.Item(0)("PrdID"), DView.Table.DefaultView.Item(0)("BrID"), DView.Table.DefaultView.Item(0)("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
+                    If dsAmtRec.Tables.Count = 0 Then dsAmtRec.Tables.Add("ApprRec") ' an account with no dues gives no ApprRec table
                     For i = 0 To dsAmtRec.Tables("ApprRec").Rows.Count - 1
                         ' A negative overdue amount zeroes all six amount columns, so the row
                         ' shows nothing due or pending.
@@ -75,20 +76,20 @@ Partial Public Class OM_CSHInstLdgr_can
                             ' Paid amounts apply only to the row with the same branch,
                             ' product, account and GL head.
                             If (dsAmtRec.Tables("ApprRec").Rows(i).Item("BrID") = DView.Table.DefaultView(j)("BrID") And dsAmtRec.Tables("ApprRec").Rows(i).Item("PrdID") = DView.Table.DefaultView(j)("PrdID") And dsAmtRec.Tables("ApprRec").Rows(i).Item("AcctID") = DView.Table.DefaultView(j)("AcctID") And dsAmtRec.Tables("ApprRec").Rows(i).Item("GLHeadName") = DView.Table.DefaultView(j)("GLHeadName")) Then
-                                val = Math.Round(DView.Table.DefaultView.Item(j)("TxnAmt"), 2)
-                                dsAmtRec.Tables("ApprRec").Rows(i).Item("OptnAmt") = Math.Round(DView.Table.DefaultView.Item(j)("TxnAmt"), 2)
+                                val = Math.Round(CDbl(DView.Table.DefaultView.Item(j)("TxnAmt")), 2)
+                                dsAmtRec.Tables("ApprRec").Rows(i).Item("OptnAmt") = Math.Round(CDbl(DView.Table.DefaultView.Item(j)("TxnAmt")), 2)
                                 ' A paid amount within the previous pending amount is taken
                                 ' from it first, and nothing is left for the current pending
                                 ' amount. For example, previous pending 500 and paid 300
                                 ' leaves 200, with current pending unchanged.
                                 If (val <= dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt")) Then
-                                    dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = Math.Round(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2) - val
+                                    dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt")), 2) - val
                                     val = 0
                                 Else
                                     dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = 0
                                 End If
                                 If (val <= dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt")) Then
-                                    dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt") = Math.Round(dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt"), 2) - val
+                                    dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt") = Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt")), 2) - val
                                     val = 0
                                 Else
                                     dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt") = 0
@@ -97,7 +98,7 @@ Partial Public Class OM_CSHInstLdgr_can
                         Next
                         ' Pending is the rounded sum of both parts. For example, current 150
                         ' plus previous 200 gives 350.
-                        dsAmtRec.Tables("ApprRec").Rows(i).Item("PendAmt") = Math.Round(dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt"), 2) + Math.Round(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2)
+                        dsAmtRec.Tables("ApprRec").Rows(i).Item("PendAmt") = Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt")), 2) + Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt")), 2)
                     Next
                     If strActualApp = "" Then
                         strActualApp = strActualApp + objTdll.FnXMLInAttrFrmt(dsAmtRec)
@@ -113,6 +114,7 @@ Partial Public Class OM_CSHInstLdgr_can
                 End If
             Else
                 dsAmtRec = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, DView.Table.DefaultView.Item(0)("AcctID"), DView.Table.DefaultView.Item(0)("PrdID"), DView.Table.DefaultView.Item(0)("BrID"), DView.Table.DefaultView.Item(0)("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
+                If dsAmtRec.Tables.Count = 0 Then dsAmtRec.Tables.Add("ApprRec") ' an account with no dues gives no ApprRec table
                 For i = 0 To dsAmtRec.Tables("ApprRec").Rows.Count - 1
                     If dsAmtRec.Tables(0).Rows(i)("OverDueAmt") < 0 Then
                         dsAmtRec.Tables("ApprRec").Rows(i).Item("OverDueAmt") = 0
@@ -134,23 +136,23 @@ Partial Public Class OM_CSHInstLdgr_can
                 For i = 0 To dsAmtRec.Tables("ApprRec").Rows.Count - 1
                     For j = 0 To DView.Table.DefaultView.Count - 1
                         If (dsAmtRec.Tables("ApprRec").Rows(i).Item("BrID") = DView.Table.DefaultView(j)("BrID") And dsAmtRec.Tables("ApprRec").Rows(i).Item("PrdID") = DView.Table.DefaultView(j)("PrdID") And dsAmtRec.Tables("ApprRec").Rows(i).Item("AcctID") = DView.Table.DefaultView(j)("AcctID") And dsAmtRec.Tables("ApprRec").Rows(i).Item("GLHeadName") = DView.Table.DefaultView(j)("GLHeadName")) Then
-                            val = Math.Round(DView.Table.DefaultView.Item(j)("TxnAmt"), 2)
-                            dsAmtRec.Tables("ApprRec").Rows(i).Item("OptnAmt") = Math.Round(DView.Table.DefaultView.Item(j)("TxnAmt"), 2)
+                            val = Math.Round(CDbl(DView.Table.DefaultView.Item(j)("TxnAmt")), 2)
+                            dsAmtRec.Tables("ApprRec").Rows(i).Item("OptnAmt") = Math.Round(CDbl(DView.Table.DefaultView.Item(j)("TxnAmt")), 2)
                             If (val <= dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt")) Then
-                                dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = Math.Round(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2) - val
+                                dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt")), 2) - val
                                 val = 0
                             Else
                                 dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = 0
                             End If
                             If (val <= dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt")) Then
-                                dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt") = Math.Round(dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt"), 2) - val
+                                dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt") = Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt")), 2) - val
                                 val = 0
                             Else
                                 dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt") = 0
                             End If
                         End If
                     Next
-                    dsAmtRec.Tables("ApprRec").Rows(i).Item("PendAmt") = Math.Round(dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt"), 2) + Math.Round(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt"), 2)
+                    dsAmtRec.Tables("ApprRec").Rows(i).Item("PendAmt") = Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt")), 2) + Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt")), 2)
                 Next
                 ' The stored XML is replaced only when records came back, otherwise it stays
                 ' empty.
