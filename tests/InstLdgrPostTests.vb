@@ -1,0 +1,141 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports TTDataAccess.FRW.TTDataAccess
+
+''' <summary>Requests of the instrument-ledger screens: every column of the screen schema, one row per table.</summary>
+Friend Module InstLdgrPostData
+    Friend Const strDen As String = "<NewDataSet><Table><CyID>INR</CyID><DenAmt>500</DenAmt><RecdCnt>6</RecdCnt><RecdAmt>3000</RecdAmt><IssdCnt>6</IssdCnt><IssdAmt>3000</IssdAmt></Table></NewDataSet>"
+
+    ''' <summary>Runs a method; strBO "acct:opr:amount[:prd[:br]],…" gives BOXML, arrSet "Table.Col=value" the other fields.</summary>
+    Friend Function FnIlRun(ByVal strCls As String, ByVal strMethod As String, ByVal strMnu As String, ByVal strTag As String, ByVal strUsr As String, ByVal strBO As String, ByVal ParamArray arrSet() As String) As String()
+        Dim colVal As New Dictionary(Of String, String) From {{"CSH_tInstLdgrHdr.BusnDt", "2026-12-15"}, {"CSH_tInstLdgrHdr.BrID", "001"}, {"CSH_tInstLdgrHdr.CyID", "INR"},
+            {"CSH_tInstLdgrHdr.CVType", If(strMnu = "HM4", "HM4,HS4", "")}, {"CSH_tInstLdgrHdr.CshrID", strUsr}, {"CSH_tInstLdgrHdr.InsGrpID", "1"}, {"TBLCONTROL.OprBrID", "001"},
+            {"TBLCONTROL.ChkForIDH", "N"}, {"TBLCONTROL.IsDenmReq", If(strMnu = "HM6" Or strMnu = "HM7", "Y", "N")}}
+        Dim intSl As Integer = 0
+        If strBO <> "" Then colVal("TBLCONTROL.BOXML") = "<NewDataSet>" & String.Concat(strBO.Split(","c).Select(Function(s)
+                Dim p() As String = (s & ":SB01:001").Split(":"c)
+                intSl += 1
+                Return vbLf & vbTab & String.Format("<ITEMDET OprID=""{1}"" AcctID=""{0}"" BrID=""{4}"" PrdID=""{3}"" CyID=""INR"" TxnAmount=""{2}"" Principal=""{2}"" Option=""TCSH"" InsGrpSlNo=""{5}"" CshrID=""{6}"" OprtnName=""op""/>",
+                    p(0), p(1), p(2), p(3), p(4), intSl, strUsr)
+            End Function)) & vbLf & "</NewDataSet>"
+        For Each strSet As String In arrSet
+            colVal(strSet.Substring(0, strSet.IndexOf("="c))) = strSet.Substring(strSet.IndexOf("="c) + 1)
+        Next
+        Dim strXsd As String = File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Screens", strCls & ".xsd"))
+        Dim strDet As String = ""
+        For Each m As Match In Regex.Matches(strXsd, "<xs:element name=""(\w+)"">\s*<xs:complexType>\s*<xs:sequence>(.*?)</xs:sequence>", RegexOptions.Singleline)
+            strDet &= "<" & m.Groups(1).Value & ">" & String.Concat(Regex.Matches(m.Groups(2).Value, "name=""(\w+)""").Select(Function(c) "<" & c.Groups(1).Value & ">" &
+                Security.SecurityElement.Escape(If(colVal.GetValueOrDefault(m.Groups(1).Value & "." & c.Groups(1).Value), "")) & "</" & c.Groups(1).Value & ">")) & "</" & m.Groups(1).Value & ">"
+        Next
+        Return FnRun(strCls, strMethod, FnEnt(strMnu, strTag, strUsr).Replace("<EVACCESSRIGHTS>Y<", "<EVACCESSRIGHTS>Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y<"), "<" & strCls & ">" & strDet & "</" & strCls & ">")
+    End Function
+
+    Friend Function FnIlSql(ByVal strSql As String) As String
+        Return New DAComCon().FuncExecuteScalar("", strSql)
+    End Function
+
+    Friend Function FnIlMsgs(ByVal arrRet() As String) As String
+        Return String.Join(",", Regex.Matches(arrRet(1), "<MSG ID=""(\w*)""").Select(Function(m) m.Groups(1).Value))
+    End Function
+
+    ''' <summary>Fresh database with U01 and U03 as cashiers of branch 001 (tills TILL01, TILL03).</summary>
+    Friend Sub FnIlSetup()
+        FnFreshDb()
+        FnIlSql("INSERT INTO CSH_tCashierEntity (BrID, CashierID, CyID, PrdID, AcctID, Approve) VALUES ('001','U01','INR','CSH01','TILL01','Y'), ('001','U03','INR','CSH01','TILL03','Y')")
+    End Sub
+
+    Friend Function FnIlBal(ByVal strAcct As String) As Double
+        Return CDbl(FnIlSql("SELECT Balance FROM SAM_tAcct WHERE AcctID = '" & strAcct & "'"))
+    End Function
+End Module
+
+Public Class InstLdgrPostTests
+    Public Sub New()
+        FnIlSetup()
+    End Sub
+
+    <Fact>
+    Public Sub DepositAndWithdrawalAreFinalWhereTheMenuNeedsNoChecker()
+        Dim arrRet() As String = FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:5000")
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("P020,P023", FnIlMsgs(arrRet))
+        Assert.Contains("Instrument group 1 saved.", arrRet(1))
+        arrRet = FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM5", "NC", "U01", "SB0002:14:1200")
+        Assert.Equal("-1", arrRet(0))
+        Assert.Contains("Instrument group 2 saved.", arrRet(1))
+        Assert.Equal({15000.0, 1800.0, 3800.0}, {FnIlBal("SB0001"), FnIlBal("SB0002"), FnIlBal("TILL01")})
+        Assert.Equal("2", FnIlSql("SELECT COUNT(*) FROM CSH_tInstLdgrHis"))
+        arrRet = FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4_ABB", "NC", "U01", "SB2001:21:700:SB01:002", "CSH_tInstLdgrHdr.BrID=002")
+        Assert.Equal("P020,P023,P042", FnIlMsgs(arrRet))
+        Assert.Equal(8700.0, FnIlBal("SB2001"))
+    End Sub
+
+    <Fact>
+    Public Sub RulesAndValidationRefuseAndNothingMoves()
+        Assert.Equal("ILP004", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM5", "NC", "U01", "SB0002:14:9999")))
+        Dim arrRet() As String = FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM5", "NC", "U01", "SB0003:14:10")
+        Assert.Equal("0", arrRet(0))
+        Assert.Contains("Account SB0003 is closed.", arrRet(1))
+        Assert.Equal("V002", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:-5")))
+        Assert.Equal("V097", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U02", "SB0001:11:5")))
+        Assert.Equal({3000.0, 0.0, 0.0}, {FnIlBal("SB0002"), FnIlBal("TILL01"), CDbl(FnIlSql("SELECT COUNT(*) FROM CSH_tInstLdgrHdr"))})
+    End Sub
+
+    <Fact>
+    Public Sub CashOpeningAndClosingMoveTheTillAndTheVault()
+        Dim arrRet() As String = FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM6", "NC", "U01", "VLT001:31:3000:VLT01", "CSH_tInstLdgrHdr.AcctID=VLT001", "TBLCONTROL.CSHDenmDetl_DenomXml=" & strDen)
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal({3000.0, 497000.0}, {FnIlBal("TILL01"), FnIlBal("VLT001")})
+        Assert.Equal("O|6|0|6", FnIlSql("SELECT (SELECT Status FROM CSH_tCashierDetls WHERE CshrID = 'U01') || '|' || (SELECT IssdCnt FROM FRW_tDenomDetl WHERE DenType = 'VLT') || '|' || " &
+            "(SELECT RecdCnt FROM FRW_tDenomDetl WHERE DenType = 'VLT') || '|' || (SELECT RecdCnt FROM FRW_tDenomDetl WHERE DenType = 'CSH' AND ID = '1')"))
+        arrRet = FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM7", "NC", "U01", "VLT001:32:3000:VLT01", "CSH_tInstLdgrHdr.AcctID=VLT001", "CSH_tInstLdgrHdr.PrdID=CSH01",
+            "TBLCONTROL.TotalXML=<ITEMDET TxnAmount=""3000""/>", "TBLCONTROL.CSHDenmDetl_DenomXml=" & strDen)
+        Assert.Equal("P020,P023", FnIlMsgs(arrRet))
+        Assert.Equal({0.0, 500000.0}, {FnIlBal("TILL01"), FnIlBal("VLT001")})
+        Assert.Equal("C|6", FnIlSql("SELECT (SELECT Status FROM CSH_tCashierDetls WHERE CshrID = 'U01') || '|' || (SELECT SUM(RecdCnt) FROM FRW_tDenomDetl WHERE DenType = 'VLT')"))
+    End Sub
+
+    <Fact>
+    Public Sub CheckerApprovesOneWaitingGroupAndRejectsAnother()
+        FnIlSql("UPDATE FRW_tApprvMnu SET ChkrReq = 'Y' WHERE MnuID = 'HM4'")
+        Assert.Equal("P006,P023", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:100")))
+        Assert.Equal("P006,P023", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:200")))
+        Assert.Equal(10000.0, FnIlBal("SB0001"))
+        Dim arrRet() As String = FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "A", "U02", "SB0001:11:100", "CSH_tInstLdgrHdr.CshrID=U01")
+        Assert.Equal("-1", arrRet(0))
+        Assert.Equal("P003", FnIlMsgs(arrRet))
+        Assert.Equal({10100.0, 100.0}, {FnIlBal("SB0001"), FnIlBal("TILL01")})
+        Assert.Equal("P014", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "A", "U02", "SB0001:11:100", "CSH_tInstLdgrHdr.CshrID=U01")))
+        Assert.Equal("P004", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "R", "U02", "SB0001:11:200", "CSH_tInstLdgrHdr.InsGrpID=2")))
+        Assert.Equal("Err006", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "R", "U02", "SB0001:11:200", "CSH_tInstLdgrHdr.InsGrpID=2")))
+        Assert.Equal("P008", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "A", "U02", "SB0001:11:200", "CSH_tInstLdgrHdr.InsGrpID=2")))
+        Assert.Equal(10100.0, FnIlBal("SB0001"))
+    End Sub
+
+    <Fact>
+    Public Sub WaitingGroupIsModifiedThenDeletedButAFinalOneIsNot()
+        FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:10")
+        FnIlSql("UPDATE FRW_tApprvMnu SET ChkrReq = 'Y' WHERE MnuID = 'HM4'")
+        FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:300", "TBLCONTROL.CSHDenmDetl_DenomXml=" & strDen)
+        Dim arrRet() As String = FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "MC", "U01", "SB0001:11:350,SB0002:11:50", "CSH_tInstLdgrHdr.InsGrpID=2")
+        Assert.Equal("P001", FnIlMsgs(arrRet))
+        Assert.Equal("400.0|2", FnIlSql("SELECT SUM(TxnAmount) || '|' || COUNT(*) FROM CSH_tInstLdgrHdr WHERE InsGrpID = 2"))
+        Assert.Equal("P002", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnDeleteFrmDB", "HM4", "D", "U01", "", "CSH_tInstLdgrHdr.InsGrpID=2")))
+        Assert.Equal("0|0|D", FnIlSql("SELECT (SELECT COUNT(*) FROM CSH_tInstLdgrHdr WHERE InsGrpID = 2) || '|' || (SELECT COUNT(*) FROM FRW_tDenomDetl) || '|' || (SELECT Status FROM FRW_tUnAuthTxn)"))
+        arrRet = FnIlRun("OM_CSHInstLdgr_can", "FnDeleteFrmDB", "HM4", "D", "U01", "", "CSH_tInstLdgrHdr.InsGrpID=1")
+        Assert.Equal({"0", "ILP001"}, {arrRet(0), FnIlMsgs(arrRet)})
+        Assert.Equal("ILP002", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnDeleteFrmDB", "HM4", "D", "U01", "", "CSH_tInstLdgrHdr.InsGrpID=2")))
+    End Sub
+
+    <Fact>
+    Public Sub DraftIsSavedThenConfirmed()
+        Assert.Equal("P005", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NF", "U01", "SB0002:11:400")))
+        Assert.Equal("P005", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "GF", "U01", "SB0002:11:450", "TBLCONTROLDEF.HDU_PK_ID=1")))
+        Assert.Equal("P026", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "GF", "U01", "SB0002:11:450", "TBLCONTROLDEF.HDU_PK_ID=9")))
+        Assert.Equal("P020,P023", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "GC", "U01", "SB0002:11:450", "TBLCONTROLDEF.HDU_PK_ID=1")))
+        Assert.Equal({"0", 3450.0}, {FnIlSql("SELECT COUNT(*) FROM FRW_tDraft"), FnIlBal("SB0002")})
+        Assert.Equal("P027", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "GC", "U01", "SB0002:11:450", "TBLCONTROLDEF.HDU_PK_ID=1")))
+        Assert.Equal("P020", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "ZC", "U01", "", "TBLCONTROL.CSHDenmDetl_DenomXml=" & strDen)))
+        Assert.Equal({3450.0, 1.0}, {FnIlBal("SB0002"), CDbl(FnIlSql("SELECT COUNT(*) FROM FRW_tDenomDetl"))})
+    End Sub
+End Class
