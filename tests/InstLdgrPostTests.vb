@@ -13,10 +13,10 @@ Friend Module InstLdgrPostData
             {"TBLCONTROL.ChkForIDH", "N"}, {"TBLCONTROL.IsDenmReq", If(strMnu = "HM6" Or strMnu = "HM7", "Y", "N")}}
         Dim intSl As Integer = 0
         If strBO <> "" Then colVal("TBLCONTROL.BOXML") = "<NewDataSet>" & String.Concat(strBO.Split(","c).Select(Function(s)
-                Dim p() As String = (s & ":SB01:001").Split(":"c)
+                Dim p() As String = s.Split(":"c)
                 intSl += 1
                 Return vbLf & vbTab & String.Format("<ITEMDET OprID=""{1}"" AcctID=""{0}"" BrID=""{4}"" PrdID=""{3}"" CyID=""INR"" TxnAmount=""{2}"" Principal=""{2}"" Option=""TCSH"" InsGrpSlNo=""{5}"" CshrID=""{6}"" OprtnName=""op""/>",
-                    p(0), p(1), p(2), p(3), p(4), intSl, strUsr)
+                    p(0), p(1), p(2), If(p.Length > 3, p(3), "SB01"), If(p.Length > 4, p(4), "001"), intSl, strUsr)
             End Function)) & vbLf & "</NewDataSet>"
         For Each strSet As String In arrSet
             colVal(strSet.Substring(0, strSet.IndexOf("="c))) = strSet.Substring(strSet.IndexOf("="c) + 1)
