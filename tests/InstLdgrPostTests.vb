@@ -2,17 +2,18 @@ Imports System.IO
 Imports System.Text.RegularExpressions
 Imports TTDataAccess.FRW.TTDataAccess
 
-''' <summary>Requests of the instrument-ledger screens: every column of the screen schema, one row per table.</summary>
+''' <summary>Requests with every column of the screen schema, one row per table.</summary>
 Friend Module InstLdgrPostData
+    Friend Const strT As String = "OM_CSHInstLdgr", strC As String = "OM_CSHInstLdgr_can"
     Friend Const strDen As String = "<NewDataSet><Table><CyID>INR</CyID><DenAmt>500</DenAmt><RecdCnt>6</RecdCnt><RecdAmt>3000</RecdAmt><IssdCnt>6</IssdCnt><IssdAmt>3000</IssdAmt></Table></NewDataSet>"
 
-    ''' <summary>Runs a method; strBO "acct:opr:amount[:prd[:br]],…" gives BOXML, arrSet "Table.Col=value" the other fields.</summary>
+    ''' <summary>H., C., D. name the header, TBLCONTROL, TBLCONTROLDEF; strBO "acct:opr:amount[:prd[:br]],…" gives BOXML, arrSet "Table.Col=value" the other fields.</summary>
     Friend Function FnIlRun(ByVal strCls As String, ByVal strMethod As String, ByVal strMnu As String, ByVal strTag As String, ByVal strUsr As String, ByVal strBO As String, ByVal ParamArray arrSet() As String) As String()
-        Dim colVal As New Dictionary(Of String, String) From {{"CSH_tInstLdgrHdr.BusnDt", "2026-12-15"}, {"CSH_tInstLdgrHdr.BrID", "001"}, {"CSH_tInstLdgrHdr.CyID", "INR"},
-            {"CSH_tInstLdgrHdr.CVType", If(strMnu = "HM4", "HM4,HS4", "")}, {"CSH_tInstLdgrHdr.CshrID", strUsr}, {"CSH_tInstLdgrHdr.InsGrpID", "1"}, {"TBLCONTROL.OprBrID", "001"},
-            {"TBLCONTROL.ChkForIDH", "N"}, {"TBLCONTROL.IsDenmReq", If(strMnu = "HM6" Or strMnu = "HM7", "Y", "N")}}
+        Dim colVal As New Dictionary(Of String, String) From {{"H.BusnDt", "2026-12-15"}, {"H.BrID", "001"}, {"H.CyID", "INR"},
+            {"H.CVType", If(strMnu = "HM4", "HM4,HS4", "")}, {"H.CshrID", strUsr}, {"H.InsGrpID", "1"}, {"C.OprBrID", "001"},
+            {"C.ChkForIDH", "N"}, {"C.IsDenmReq", If(strMnu = "HM6" Or strMnu = "HM7", "Y", "N")}}
         Dim intSl As Integer = 0
-        If strBO <> "" Then colVal("TBLCONTROL.BOXML") = "<NewDataSet>" & String.Concat(strBO.Split(","c).Select(Function(s)
+        If strBO <> "" Then colVal("C.BOXML") = "<NewDataSet>" & String.Concat(strBO.Split(","c).Select(Function(s)
                 Dim p() As String = s.Split(":"c)
                 intSl += 1
                 Return vbLf & vbTab & String.Format("<ITEMDET OprID=""{1}"" AcctID=""{0}"" BrID=""{4}"" PrdID=""{3}"" CyID=""INR"" TxnAmount=""{2}"" Principal=""{2}"" Option=""TCSH"" InsGrpSlNo=""{5}"" CshrID=""{6}"" OprtnName=""op""/>",
@@ -25,9 +26,13 @@ Friend Module InstLdgrPostData
         Dim strDet As String = ""
         For Each m As Match In Regex.Matches(strXsd, "<xs:element name=""(\w+)"">\s*<xs:complexType>\s*<xs:sequence>(.*?)</xs:sequence>", RegexOptions.Singleline)
             strDet &= "<" & m.Groups(1).Value & ">" & String.Concat(Regex.Matches(m.Groups(2).Value, "name=""(\w+)""").Select(Function(c) "<" & c.Groups(1).Value & ">" &
-                Security.SecurityElement.Escape(If(colVal.GetValueOrDefault(m.Groups(1).Value & "." & c.Groups(1).Value), "")) & "</" & c.Groups(1).Value & ">")) & "</" & m.Groups(1).Value & ">"
+                Security.SecurityElement.Escape(If(colVal.GetValueOrDefault(m.Groups(1).Value.Replace("CSH_tInstLdgrHdr", "H").Replace("TBLCONTROLDEF", "D").Replace("TBLCONTROL", "C") & "." & c.Groups(1).Value), "")) & "</" & c.Groups(1).Value & ">")) & "</" & m.Groups(1).Value & ">"
         Next
         Return FnRun(strCls, strMethod, FnEnt(strMnu, strTag, strUsr).Replace("<EVACCESSRIGHTS>Y<", "<EVACCESSRIGHTS>Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y<"), "<" & strCls & ">" & strDet & "</" & strCls & ">")
+    End Function
+
+    Friend Function FnIlSet(ByVal strCls As String, ByVal strMnu As String, ByVal strTag As String, ByVal strUsr As String, ByVal strBO As String, ByVal ParamArray arrSet() As String) As String()
+        Return FnIlRun(strCls, "FnSetToDB", strMnu, strTag, strUsr, strBO, arrSet)
     End Function
 
     Friend Function FnIlSql(ByVal strSql As String) As String
@@ -56,86 +61,88 @@ Public Class InstLdgrPostTests
 
     <Fact>
     Public Sub DepositAndWithdrawalAreFinalWhereTheMenuNeedsNoChecker()
-        Dim arrRet() As String = FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:5000")
+        Dim arrRet() As String = FnIlSet(strT, "HM4", "NC", "U01", "SB0001:11:5000")
         Assert.Equal("-1", arrRet(0))
         Assert.Equal("P020,P023", FnIlMsgs(arrRet))
         Assert.Contains("Instrument group 1 saved.", arrRet(1))
-        arrRet = FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM5", "NC", "U01", "SB0002:14:1200")
+        arrRet = FnIlSet(strC, "HM5", "NC", "U01", "SB0002:14:1200")
         Assert.Equal("-1", arrRet(0))
         Assert.Contains("Instrument group 2 saved.", arrRet(1))
         Assert.Equal({15000.0, 1800.0, 3800.0}, {FnIlBal("SB0001"), FnIlBal("SB0002"), FnIlBal("TILL01")})
         Assert.Equal("2", FnIlSql("SELECT COUNT(*) FROM CSH_tInstLdgrHis"))
-        arrRet = FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4_ABB", "NC", "U01", "SB2001:21:700:SB01:002", "CSH_tInstLdgrHdr.BrID=002")
+        arrRet = FnIlSet(strT, "HM4_ABB", "NC", "U01", "SB2001:21:700:SB01:002", "H.BrID=002")
         Assert.Equal("P020,P023,P042", FnIlMsgs(arrRet))
         Assert.Equal(8700.0, FnIlBal("SB2001"))
     End Sub
 
     <Fact>
     Public Sub RulesAndValidationRefuseAndNothingMoves()
-        Assert.Equal("ILP004", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM5", "NC", "U01", "SB0002:14:9999")))
-        Dim arrRet() As String = FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM5", "NC", "U01", "SB0003:14:10")
+        Assert.Equal("ILP004", FnIlMsgs(FnIlSet(strT, "HM5", "NC", "U01", "SB0002:14:9999")))
+        Dim arrRet() As String = FnIlSet(strC, "HM5", "NC", "U01", "SB0003:14:10")
         Assert.Equal("0", arrRet(0))
         Assert.Contains("Account SB0003 is closed.", arrRet(1))
-        Assert.Equal("V002", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:-5")))
-        Assert.Equal("V097", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U02", "SB0001:11:5")))
+        Assert.Equal("V002", FnIlMsgs(FnIlSet(strT, "HM4", "NC", "U01", "SB0001:11:-5")))
+        Assert.Equal("V097", FnIlMsgs(FnIlSet(strT, "HM4", "NC", "U02", "SB0001:11:5")))
         Assert.Equal({3000.0, 0.0, 0.0}, {FnIlBal("SB0002"), FnIlBal("TILL01"), CDbl(FnIlSql("SELECT COUNT(*) FROM CSH_tInstLdgrHdr"))})
     End Sub
 
     <Fact>
     Public Sub CashOpeningAndClosingMoveTheTillAndTheVault()
-        Dim arrRet() As String = FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM6", "NC", "U01", "VLT001:31:3000:VLT01", "CSH_tInstLdgrHdr.AcctID=VLT001", "TBLCONTROL.CSHDenmDetl_DenomXml=" & strDen)
+        Dim arrRet() As String = FnIlSet(strT, "HM6", "NC", "U01", "VLT001:31:1000:VLT01,VLT001:31:2000:VLT01", "H.AcctID=VLT001", "C.CSHDenmDetl_DenomXml=" & strDen)
         Assert.Equal("-1", arrRet(0))
         Assert.Equal({3000.0, 497000.0}, {FnIlBal("TILL01"), FnIlBal("VLT001")})
-        Assert.Equal("O|6|0|6", FnIlSql("SELECT (SELECT Status FROM CSH_tCashierDetls WHERE CshrID = 'U01') || '|' || (SELECT IssdCnt FROM FRW_tDenomDetl WHERE DenType = 'VLT') || '|' || " &
-            "(SELECT RecdCnt FROM FRW_tDenomDetl WHERE DenType = 'VLT') || '|' || (SELECT RecdCnt FROM FRW_tDenomDetl WHERE DenType = 'CSH' AND ID = '1')"))
-        arrRet = FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM7", "NC", "U01", "VLT001:32:3000:VLT01", "CSH_tInstLdgrHdr.AcctID=VLT001", "CSH_tInstLdgrHdr.PrdID=CSH01",
-            "TBLCONTROL.TotalXML=<ITEMDET TxnAmount=""3000""/>", "TBLCONTROL.CSHDenmDetl_DenomXml=" & strDen)
+        Assert.Equal("O|CSH6/6|VLT0/6", FnIlSql("SELECT (SELECT Status FROM CSH_tCashierDetls) || '|' || GROUP_CONCAT(DenType || RecdCnt || '/' || IssdCnt, '|') FROM FRW_tDenomDetl"))
+        For Each strCls As String In {strT, strC}
+            Assert.Contains("CyID=""INR"" Amount=""3000""", FnDetail(FnIlRun(strCls, "FnFetchFrmDB", "HM6", "V", "U01", "")(1)).Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomDet").ToString())
+        Next
+        arrRet = FnIlSet(strC, "HM7", "NC", "U01", "VLT001:32:3000:VLT01", "H.AcctID=VLT001", "H.PrdID=CSH01",
+            "C.TotalXML=<ITEMDET TxnAmount=""3000""/>", "C.CSHDenmDetl_DenomXml=" & strDen)
         Assert.Equal("P020,P023", FnIlMsgs(arrRet))
         Assert.Equal({0.0, 500000.0}, {FnIlBal("TILL01"), FnIlBal("VLT001")})
-        Assert.Equal("C|6", FnIlSql("SELECT (SELECT Status FROM CSH_tCashierDetls WHERE CshrID = 'U01') || '|' || (SELECT SUM(RecdCnt) FROM FRW_tDenomDetl WHERE DenType = 'VLT')"))
+        Assert.Equal("C|6", FnIlSql("SELECT (SELECT Status FROM CSH_tCashierDetls) || '|' || SUM(RecdCnt) FROM FRW_tDenomDetl WHERE DenType = 'VLT'"))
     End Sub
 
     <Fact>
     Public Sub CheckerApprovesOneWaitingGroupAndRejectsAnother()
         FnIlSql("UPDATE FRW_tApprvMnu SET ChkrReq = 'Y' WHERE MnuID = 'HM4'")
-        Assert.Equal("P006,P023", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:100")))
-        Assert.Equal("P006,P023", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:200")))
+        Assert.Equal("P006,P023", FnIlMsgs(FnIlSet(strT, "HM4", "NC", "U01", "SB0001:11:100")))
+        Assert.Equal("P006,P023", FnIlMsgs(FnIlSet(strC, "HM4", "NC", "U01", "SB0001:11:200")))
         Assert.Equal(10000.0, FnIlBal("SB0001"))
-        Dim arrRet() As String = FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "A", "U02", "SB0001:11:100", "CSH_tInstLdgrHdr.CshrID=U01")
+        Dim arrRet() As String = FnIlSet(strT, "HM4", "A", "U02", "SB0001:11:100", "H.CshrID=U01")
         Assert.Equal("-1", arrRet(0))
         Assert.Equal("P003", FnIlMsgs(arrRet))
         Assert.Equal({10100.0, 100.0}, {FnIlBal("SB0001"), FnIlBal("TILL01")})
-        Assert.Equal("P014", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "A", "U02", "SB0001:11:100", "CSH_tInstLdgrHdr.CshrID=U01")))
-        Assert.Equal("P004", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "R", "U02", "SB0001:11:200", "CSH_tInstLdgrHdr.InsGrpID=2")))
-        Assert.Equal("Err006", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "R", "U02", "SB0001:11:200", "CSH_tInstLdgrHdr.InsGrpID=2")))
-        Assert.Equal("P008", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "A", "U02", "SB0001:11:200", "CSH_tInstLdgrHdr.InsGrpID=2")))
+        Assert.Equal("P014", FnIlMsgs(FnIlSet(strC, "HM4", "A", "U02", "SB0001:11:100", "H.CshrID=U01")))
+        Assert.Equal("P004", FnIlMsgs(FnIlSet(strC, "HM4", "R", "U02", "SB0001:11:200", "H.InsGrpID=2")))
+        Assert.Equal("Err006", FnIlMsgs(FnIlSet(strT, "HM4", "R", "U02", "SB0001:11:200", "H.InsGrpID=2")))
+        Assert.Equal("P008", FnIlMsgs(FnIlSet(strT, "HM4", "A", "U02", "SB0001:11:200", "H.InsGrpID=2")))
         Assert.Equal(10100.0, FnIlBal("SB0001"))
     End Sub
 
     <Fact>
     Public Sub WaitingGroupIsModifiedThenDeletedButAFinalOneIsNot()
-        FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:10")
+        FnIlSet(strT, "HM4", "NC", "U01", "SB0001:11:10")
         FnIlSql("UPDATE FRW_tApprvMnu SET ChkrReq = 'Y' WHERE MnuID = 'HM4'")
-        FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NC", "U01", "SB0001:11:300", "TBLCONTROL.CSHDenmDetl_DenomXml=" & strDen)
-        Dim arrRet() As String = FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "MC", "U01", "SB0001:11:350,SB0002:11:50", "CSH_tInstLdgrHdr.InsGrpID=2")
+        FnIlSet(strT, "HM4", "NC", "U01", "SB0001:11:300", "C.CSHDenmDetl_DenomXml=" & strDen)
+        Dim arrRet() As String = FnIlSet(strC, "HM4", "MC", "U01", "SB0001:11:350,SB0002:11:50", "H.InsGrpID=2")
         Assert.Equal("P001", FnIlMsgs(arrRet))
         Assert.Equal("400.0|2", FnIlSql("SELECT SUM(TxnAmount) || '|' || COUNT(*) FROM CSH_tInstLdgrHdr WHERE InsGrpID = 2"))
-        Assert.Equal("P002", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnDeleteFrmDB", "HM4", "D", "U01", "", "CSH_tInstLdgrHdr.InsGrpID=2")))
+        Assert.Equal("P002", FnIlMsgs(FnIlRun(strT, "FnDeleteFrmDB", "HM4", "D", "U01", "", "H.InsGrpID=2")))
         Assert.Equal("0|0|D", FnIlSql("SELECT (SELECT COUNT(*) FROM CSH_tInstLdgrHdr WHERE InsGrpID = 2) || '|' || (SELECT COUNT(*) FROM FRW_tDenomDetl) || '|' || (SELECT Status FROM FRW_tUnAuthTxn)"))
-        arrRet = FnIlRun("OM_CSHInstLdgr_can", "FnDeleteFrmDB", "HM4", "D", "U01", "", "CSH_tInstLdgrHdr.InsGrpID=1")
+        arrRet = FnIlRun(strC, "FnDeleteFrmDB", "HM4", "D", "U01", "", "H.InsGrpID=1")
         Assert.Equal({"0", "ILP001"}, {arrRet(0), FnIlMsgs(arrRet)})
-        Assert.Equal("ILP002", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnDeleteFrmDB", "HM4", "D", "U01", "", "CSH_tInstLdgrHdr.InsGrpID=2")))
+        Assert.Equal("ILP002", FnIlMsgs(FnIlRun(strT, "FnDeleteFrmDB", "HM4", "D", "U01", "", "H.InsGrpID=2")))
     End Sub
 
     <Fact>
     Public Sub DraftIsSavedThenConfirmed()
-        Assert.Equal("P005", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "NF", "U01", "SB0002:11:400")))
-        Assert.Equal("P005", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "GF", "U01", "SB0002:11:450", "TBLCONTROLDEF.HDU_PK_ID=1")))
-        Assert.Equal("P026", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "GF", "U01", "SB0002:11:450", "TBLCONTROLDEF.HDU_PK_ID=9")))
-        Assert.Equal("P020,P023", FnIlMsgs(FnIlRun("OM_CSHInstLdgr", "FnSetToDB", "HM4", "GC", "U01", "SB0002:11:450", "TBLCONTROLDEF.HDU_PK_ID=1")))
+        Assert.Equal("P005", FnIlMsgs(FnIlSet(strT, "HM4", "NF", "U01", "SB0002:11:400")))
+        Assert.Equal("P005", FnIlMsgs(FnIlSet(strC, "HM4", "GF", "U01", "SB0002:11:450", "D.HDU_PK_ID=1")))
+        Assert.Equal("P026", FnIlMsgs(FnIlSet(strT, "HM4", "GF", "U01", "SB0002:11:450", "D.HDU_PK_ID=9")))
+        Assert.Equal("P020,P023", FnIlMsgs(FnIlSet(strT, "HM4", "GC", "U01", "SB0002:11:450", "D.HDU_PK_ID=1")))
         Assert.Equal({"0", 3450.0}, {FnIlSql("SELECT COUNT(*) FROM FRW_tDraft"), FnIlBal("SB0002")})
-        Assert.Equal("P027", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "GC", "U01", "SB0002:11:450", "TBLCONTROLDEF.HDU_PK_ID=1")))
-        Assert.Equal("P020", FnIlMsgs(FnIlRun("OM_CSHInstLdgr_can", "FnSetToDB", "HM4", "ZC", "U01", "", "TBLCONTROL.CSHDenmDetl_DenomXml=" & strDen)))
+        Assert.Equal("P027", FnIlMsgs(FnIlSet(strC, "HM4", "GC", "U01", "SB0002:11:450", "D.HDU_PK_ID=1")))
+        Assert.Equal("P020", FnIlMsgs(FnIlSet(strC, "HM4", "ZC", "U01", "", "C.CSHDenmDetl_DenomXml=" & strDen)))
         Assert.Equal({3450.0, 1.0}, {FnIlBal("SB0002"), CDbl(FnIlSql("SELECT COUNT(*) FROM FRW_tDenomDetl"))})
     End Sub
 End Class
