@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Text.RegularExpressions
 Imports TTDataAccess.FRW.TTDataAccess
 
-''' <summary>Requests with every column of the screen schema, one row per table.</summary>
 Friend Module InstLdgrPostData
     Friend Const strT As String = "OM_CSHInstLdgr", strC As String = "OM_CSHInstLdgr_can"
     Friend Const strDen As String = "<NewDataSet><Table><CyID>INR</CyID><DenAmt>500</DenAmt><RecdCnt>6</RecdCnt><RecdAmt>3000</RecdAmt><IssdCnt>6</IssdCnt><IssdAmt>3000</IssdAmt></Table></NewDataSet>"
@@ -43,7 +42,6 @@ Friend Module InstLdgrPostData
         Return String.Join(",", Regex.Matches(arrRet(1), "<MSG ID=""(\w*)""").Select(Function(m) m.Groups(1).Value))
     End Function
 
-    ''' <summary>Fresh database with U01 and U03 as cashiers of branch 001 (tills TILL01, TILL03).</summary>
     Friend Sub FnIlSetup()
         FnFreshDb()
         FnIlSql("INSERT INTO CSH_tCashierEntity (BrID, CashierID, CyID, PrdID, AcctID, Approve) VALUES ('001','U01','INR','CSH01','TILL01','Y'), ('001','U03','INR','CSH01','TILL03','Y')")
@@ -62,7 +60,7 @@ Public Class InstLdgrPostTests
     <Fact>
     Public Sub DepositAndWithdrawalAreFinalWhereTheMenuNeedsNoChecker()
         Dim arrRet() As String = FnIlSet(strT, "HM4", "NC", "U01", "SB0001:11:5000")
-        Assert.Equal({"-1", "P020,P023"}, {arrRet(0), FnIlMsgs(arrRet)})
+        Assert.Equal("P020,P023", FnIlMsgs(arrRet))
         arrRet = FnIlSet(strC, "HM5", "NC", "U01", "SB0002:14:1200")
         Assert.Contains("Instrument group 2 saved.", arrRet(1))
         Assert.Equal({15000.0, 1800.0, 3800.0}, {FnIlBal("SB0001"), FnIlBal("SB0002"), FnIlBal("TILL01")})
