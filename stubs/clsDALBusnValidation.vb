@@ -1,5 +1,6 @@
 ' Stand-in for the bank's business validation data class (clsDALBusnValidation): the lines of one
-' operation (ITEMDET rows) must name an account that exists and carry an amount above zero.
+' operation (ITEMDET rows) must name an account that exists and carry an amount above zero (zero
+' only on a cash closing, HM7, of an empty till).
 Imports TTDataAccess.FRW.TTDataAccess
 
 Namespace WELNONO
@@ -18,7 +19,7 @@ Namespace WELNONO
                 If ds.Tables.Count > 0 Then
                     For Each dr As DataRow In ds.Tables(0).Rows
                         Dim strAmt As String = If(ds.Tables(0).Columns.Contains("TxnAmount"), dr("TxnAmount").ToString(), "")
-                        If Not IsNumeric(strAmt) OrElse Val(strAmt) <= 0 Then dtErr.Rows.Add("V002", "TxnAmount", strAmt)
+                        If Not IsNumeric(strAmt) OrElse Val(strAmt) < 0 OrElse (Val(strAmt) = 0 AndAlso strMnuID <> "HM7") Then dtErr.Rows.Add("V002", "TxnAmount", strAmt)
                         If objDA.FuncExecuteScalar(strUniqueID, "SELECT COUNT(*) FROM SAM_tAcct WHERE AcctID = @p0", dr("AcctID").ToString()) = "0" Then dtErr.Rows.Add("V002", "AcctID", dr("AcctID").ToString())
                     Next
                 End If
