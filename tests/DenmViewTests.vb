@@ -25,8 +25,8 @@ Public Class DenmViewTests
     Private Sub FnDenom()
         Call New TTDataAccess.FRW.TTDataAccess.DAComCon().FuncExecuteNonQuery("",
             "INSERT INTO CSH_tCashierEntity (BrID, CashierID, CyID, AcctID, Approve) VALUES ('001', 'C01', 'INR', 'TILL01', 'Y');" &
-            "INSERT INTO CSH_tInstLdgrHdr (BrID, BusnDt, InsGrpID, CshrID) VALUES ('001', '2026-12-15', 2, 'C01'), ('001', '2026-12-15', 3, 'C01');" &
-            "INSERT INTO FRW_tDenomDetl (DenType, ID, BrID, BusnsDt, CyID, DenAmt, RecdCnt, RecdAmt, IssdCnt, IssdAmt) VALUES ('CSH', '3', '001', '2026-12-15', 'INR', 200, 5, 1000, 1, 200)," &
+            "INSERT INTO CSH_tInstLdgrHdr (BrID, BusnDt, InsGrpID, CshrID, MnuID) VALUES ('001', '2026-12-15', 2, 'C01', 'HM6'), ('001', '2026-12-15', 3, 'C01', 'HM4');" &
+            "INSERT INTO FRW_tDenomDetl (DenType, ID, BrID, BusnsDt, CyID, DenAmt, RecdCnt, RecdAmt, IssdCnt, IssdAmt) VALUES ('CSH', '2', '001', '2026-12-15', 'INR', 200, 5, 1000, 1, 200)," &
             "('VLT', 'VLT001', '001', '2026-12-15', 'INR', 2000, 10, 20000, 0, 0)")
     End Sub
 

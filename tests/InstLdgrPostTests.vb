@@ -27,7 +27,7 @@ Friend Module InstLdgrPostData
             strDet &= "<" & m.Groups(1).Value & ">" & String.Concat(Regex.Matches(m.Groups(2).Value, "name=""(\w+)""").Select(Function(c) "<" & c.Groups(1).Value & ">" &
                 Security.SecurityElement.Escape(If(colVal.GetValueOrDefault(m.Groups(1).Value.Replace("CSH_tInstLdgrHdr", "H").Replace("TBLCONTROLDEF", "D").Replace("TBLCONTROL", "C") & "." & c.Groups(1).Value), "")) & "</" & c.Groups(1).Value & ">")) & "</" & m.Groups(1).Value & ">"
         Next
-        Return FnRun(strCls, strMethod, FnEnt(strMnu, strTag, strUsr).Replace("<EVACCESSRIGHTS>Y<", "<EVACCESSRIGHTS>Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y,Y<"), "<" & strCls & ">" & strDet & "</" & strCls & ">")
+        Return FnRun(strCls, strMethod, FnEnt(strMnu, strTag, strUsr), "<" & strCls & ">" & strDet & "</" & strCls & ">")
     End Function
 
     Friend Function FnIlSet(ByVal strCls As String, ByVal strMnu As String, ByVal strTag As String, ByVal strUsr As String, ByVal strBO As String, ByVal ParamArray arrSet() As String) As String()

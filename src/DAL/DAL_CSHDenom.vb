@@ -30,10 +30,10 @@ Namespace Global.WELNONO.CASHIERS.DAL
             End Try
         End Function
 
-        ''' <summary>The cashier's latest instrument group of the day, "0" where there is none.</summary>
+        ''' <summary>The cashier's instrument group of the day: the group of the cash opening (HM6), "0" where there is none.</summary>
         Public Function Fn_CSH_sSelCSHInsGrpID(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strCshrID As String, ByVal strBusnDt As String, ByVal strType As String) As String
             Try
-                Dim strGrpID As String = objDA.FuncExecuteScalar(strUniqueID, "SELECT MAX(InsGrpID) FROM CSH_tInstLdgrHdr WHERE BrID = @p0 AND CshrID = @p1 AND BusnDt = @p2", strBrID, strCshrID, strBusnDt)
+                Dim strGrpID As String = objDA.FuncExecuteScalar(strUniqueID, "SELECT MAX(InsGrpID) FROM CSH_tInstLdgrHdr WHERE BrID = @p0 AND CshrID = @p1 AND BusnDt = @p2 AND MnuID = 'HM6'", strBrID, strCshrID, strBusnDt)
                 If strGrpID Is Nothing Then Return "0"
                 Return strGrpID
             Catch ex As Exception
