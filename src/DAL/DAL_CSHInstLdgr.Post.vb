@@ -8,13 +8,6 @@ Namespace Global.WELNONO.CASHIERS.DAL
     Partial Public Class DAL_CSHInstLdgr
         Private Const strGrpCond As String = " BrID = @p0 AND BusnDt = @p1 AND InsGrpID = @p2 AND Reject = 'N'"
 
-        ''' <summary>(0) "-1" and (1) the rows as XML, or "0" and "" where there are none.</summary>
-        Private Function FnSelXml(ByVal strUniqueID As String, ByVal strSql As String, ByVal ParamArray arrParams() As Object) As String()
-            Dim ds As DataSet = objDA.FuncExecuteDataSet(strUniqueID, strSql, arrParams)
-            If ds.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
-            Return New String() {"-1", ds.GetXml(), ""}
-        End Function
-
         ''' <summary>Each line of the XML (documents joined by "|") as a row.</summary>
         Private Function FnBOLines(ByVal strXml As String) As List(Of DataRow)
             Dim lstRow As New List(Of DataRow)
@@ -40,7 +33,7 @@ Namespace Global.WELNONO.CASHIERS.DAL
         ''' <summary>The cashier(s) of a group (of one operation where strOprID is given), as XML rows CshrID.</summary>
         Public Function Fn_CSH_sCSelCSHRID(ByVal strUniqueID As String, ByVal strBusnDt As String, ByVal strInsGrpID As String, ByVal strBrID As String, ByVal strOprID As String) As String()
             Try
-                Return FnSelXml(strUniqueID, "SELECT DISTINCT CshrID FROM CSH_tInstLdgrHdr WHERE" & strGrpCond & " AND (@p3 = '' OR OprID = @p3)", strBrID, strBusnDt, strInsGrpID, If(strOprID, ""))
+                Return FnRtnRows(strUniqueID, "SELECT DISTINCT CshrID FROM CSH_tInstLdgrHdr WHERE" & strGrpCond & " AND (@p3 = '' OR OprID = @p3)", strBrID, strBusnDt, strInsGrpID, If(strOprID, ""))
             Catch ex As Exception
                 Throw
             End Try
@@ -49,7 +42,7 @@ Namespace Global.WELNONO.CASHIERS.DAL
         ''' <summary>The operations of a group in the order entered (column 0 OprID); (0) "0" where there is no such group.</summary>
         Public Function Fn_CSH_sCSelOprtnIDVInsGID(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strInsGrpID As String, ByVal strOperation As String, ByVal strIsIDH As String, ByVal strBusnDt As String) As String()
             Try
-                Return FnSelXml(strUniqueID, "SELECT OprID FROM CSH_tInstLdgrHdr WHERE" & strGrpCond & " GROUP BY OprID ORDER BY MIN(PKID)", strBrID, strBusnDt, strInsGrpID)
+                Return FnRtnRows(strUniqueID, "SELECT OprID FROM CSH_tInstLdgrHdr WHERE" & strGrpCond & " GROUP BY OprID ORDER BY MIN(PKID)", strBrID, strBusnDt, strInsGrpID)
             Catch ex As Exception
                 Throw
             End Try
@@ -58,7 +51,7 @@ Namespace Global.WELNONO.CASHIERS.DAL
         ''' <summary>The queue entry's group: (1) XML with InsGrpID and OprID.</summary>
         Public Function Fn_CSH_sCSelUNAuthorisedRec(ByVal strUniqueID As String, ByVal strPKID As String) As String()
             Try
-                Return FnSelXml(strUniqueID, "SELECT InsGrpID, OprtnID AS OprID FROM FRW_tUnAuthTxn WHERE PKID = @p0", strPKID)
+                Return FnRtnRows(strUniqueID, "SELECT InsGrpID, OprtnID AS OprID FROM FRW_tUnAuthTxn WHERE PKID = @p0", strPKID)
             Catch ex As Exception
                 Throw
             End Try
@@ -87,7 +80,7 @@ Namespace Global.WELNONO.CASHIERS.DAL
         ''' <summary>(1) SendToEdit ("Y" while the group waits), LstModBy, LstModDt of the group.</summary>
         Public Function Fn_CSH_sFetchRecdStat(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strInsGrpID As String, ByVal strBusnDt As String, ByVal strIsIDH As String) As String()
             Try
-                Return FnSelXml(strUniqueID, "SELECT CASE MIN(Approve) WHEN 'N' THEN 'Y' ELSE 'N' END AS SendToEdit, COALESCE(MAX(LstModBy), MAX(CrtdBy), '') AS LstModBy, COALESCE(MAX(LstModDt), MAX(CrtdDt), '') AS LstModDt " &
+                Return FnRtnRows(strUniqueID, "SELECT CASE MIN(Approve) WHEN 'N' THEN 'Y' ELSE 'N' END AS SendToEdit, COALESCE(MAX(LstModBy), MAX(CrtdBy), '') AS LstModBy, COALESCE(MAX(LstModDt), MAX(CrtdDt), '') AS LstModDt " &
                     "FROM CSH_tInstLdgrHdr WHERE" & strGrpCond & " HAVING COUNT(*) > 0", strBrID, strBusnDt, strInsGrpID)
             Catch ex As Exception
                 Throw
@@ -173,7 +166,7 @@ Namespace Global.WELNONO.CASHIERS.DAL
         ''' <summary>(1) BrId, PrdID, AcctID, TxnAcctID (the counter account) and CshrID of the operation's first line in the group.</summary>
         Public Function Fn_CSH_sSelInstLdgrKeyFlds(ByVal strUniqueID As String, ByVal strOprID As String, ByVal strBrID As String, ByVal strInsGrpID As String, ByVal strBusnDt As String) As String()
             Try
-                Return FnSelXml(strUniqueID, "SELECT AcctBrID AS BrId, PrdID, AcctID, COALESCE(TxnAcctNo, '') AS TxnAcctID, CshrID FROM CSH_tInstLdgrHdr WHERE" & strGrpCond & " AND OprID = @p3 ORDER BY PKID LIMIT 1",
+                Return FnRtnRows(strUniqueID, "SELECT AcctBrID AS BrId, PrdID, AcctID, COALESCE(TxnAcctNo, '') AS TxnAcctID, CshrID FROM CSH_tInstLdgrHdr WHERE" & strGrpCond & " AND OprID = @p3 ORDER BY PKID LIMIT 1",
                     strBrID, strBusnDt, strInsGrpID, strOprID)
             Catch ex As Exception
                 Throw
@@ -203,10 +196,10 @@ Namespace Global.WELNONO.CASHIERS.DAL
             End Try
         End Function
 
-        ''' <summary>(1) the GL heads (GLHeadName) of the operation, one ITEMDET column each.</summary>
+        ''' <summary>(1) the GL heads of the operation (GLHeadName: one ITEMDET column each), as Func_sSelOprsOptions gives them.</summary>
         Public Function Fn_SAM_sSelOprsOptions(ByVal strUniqueID As String, ByVal strOprID As String, ByVal strMnuID As String, ByVal strBrID As String) As String()
             Try
-                Return FnSelXml(strUniqueID, "SELECT GLHeadName FROM SAM_tOprtnOptn WHERE OprID = @p0 ORDER BY SlNo", strOprID)
+                Return Func_sSelOprsOptions(strUniqueID, strOprID)
             Catch ex As Exception
                 Throw
             End Try
