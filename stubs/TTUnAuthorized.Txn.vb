@@ -42,7 +42,7 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
         ''' <summary>Takes the approved group off the waiting list; (0) "-1", or "0" where nothing waited.</summary>
         Public Function FnDeleteUnAuthTXN(ByVal strUniqueID As String, ByVal strXml As String) As String()
             Try
-                Return New String() {FnSetStatus(strUniqueID, strXml, "A"), "", ""}
+                Return New String() {FnSetTxnStatus(strUniqueID, strXml, "A"), "", ""}
             Catch ex As Exception
                 Throw
             End Try
@@ -51,7 +51,7 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
         ''' <summary>Marks the waiting group rejected; (0) "-1", or "0" where nothing waited.</summary>
         Public Function FnRejectTXN(ByVal strUniqueID As String, ByVal strXml As String) As String()
             Try
-                Return New String() {FnSetStatus(strUniqueID, strXml, "R"), "", ""}
+                Return New String() {FnSetTxnStatus(strUniqueID, strXml, "R"), "", ""}
             Catch ex As Exception
                 Throw
             End Try
@@ -67,7 +67,7 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
             End Try
         End Function
 
-        Private Function FnSetStatus(ByVal strUniqueID As String, ByVal strXml As String, ByVal strStatus As String) As String
+        Private Function FnSetTxnStatus(ByVal strUniqueID As String, ByVal strXml As String, ByVal strStatus As String) As String
             Dim dr As DataRow = FnHdr(strXml)
             If objDA.FuncExecuteNonQuery(strUniqueID, "UPDATE FRW_tUnAuthTxn SET Status = @p3" & strTxnWhere & " AND Status = 'U'", dr("BrID"), dr("InsGrpID"), dr("BusnDt"), strStatus) > 0 Then Return "-1"
             Return "0"
