@@ -80,7 +80,7 @@ Partial Public Class OM_CSHInstLdgr
             strConn = objBConfg.GetCnStr
             objTxn.FuncCreateConnection(strUniqueID, strConn)
 
-            strIsDenmReq = objDalTxn.Fn_CSH_sISDenmReq(strUniqueID, stroprID)
+            strIsDenmReq = objDalTxn.Fn_CSH_sISDenmReq(strUniqueID, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("OprID"))
 
             dsCsh.Tables("TBLCONTROL").Rows(0).Item("IsDenmReq") = strIsDenmReq
             dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("BusnDt") = strBusnDt

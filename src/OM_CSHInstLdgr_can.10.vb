@@ -343,7 +343,7 @@ Partial Public Class OM_CSHInstLdgr_can
             objTxn.FuncCreateConnection(strUniqueID, strConn)
 
             ' Needs the connection opened just above, and the Finally closes it.
-            strIsDenmReq = objDalTxn.Fn_CSH_sISDenmReq(strUniqueID, stroprID)
+            strIsDenmReq = objDalTxn.Fn_CSH_sISDenmReq(strUniqueID, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("OprID"))
 
 
             dsCsh.Tables("TBLCONTROL").Rows(0)("IsDenmReq") = strIsDenmReq

@@ -81,7 +81,7 @@ Namespace WELNONOFRW.FRW.TTXMLMessage
 
         ''' <summary>The caption of a column in the captions file's text; the column's name where there is none.</summary>
         Public Shared Function FnReadCaption(ByVal strCaption As String, ByVal strTable As String, ByVal strColumn As String) As String
-            If String.IsNullOrEmpty(strCaption) Then Return strColumn
+            If String.IsNullOrEmpty(strCaption) OrElse String.IsNullOrEmpty(strTable) OrElse String.IsNullOrEmpty(strColumn) Then Return strColumn
             Dim objDoc As XmlDocument = FnLoad(strCaption)
             Dim objNode As XmlNode = objDoc.SelectSingleNode("/CAPTIONS/" & strTable & "/" & strColumn)
             If objNode Is Nothing Then Return strColumn
