@@ -348,16 +348,16 @@ Public Class OM_CSHDenmView
                     End With
 
                     DSCyDet = objTDll.FnXMLToDS(arrMsg(1), "")
-                    ' Only one row is ever added, and the loop writes every currency into it at
-                    ' intRowIdx 0. With totals for two currencies, only the second currency's
-                    ' values remain.
+                    ' The first currency's totals fill the row added here; each further currency
+                    ' gets a row of its own.
                     DrItemDet = dsDenom.Tables(0).NewRow()
                     dsDenom.Tables(0).Rows.Add(DrItemDet)
 
                     If DSCyDet.Tables.Count <> 0 Then
                         If dsDenom.Tables(0).Rows.Count <> 0 Then
                             For i = 0 To DSCyDet.Tables(0).Rows.Count - 1
-                                With dsDenom.Tables(0).Rows(intRowIdx)
+                                If i > 0 Then dsDenom.Tables(0).Rows.Add(dsDenom.Tables(0).NewRow())
+                                With dsDenom.Tables(0).Rows(i)
                                     .Item("CyID") = DSCyDet.Tables(0).Rows(i).Item("CyID")
                                     ' Amount and DenAmt both start from the same Total.
                                     .Item("Amount") = DSCyDet.Tables(0).Rows(i).Item("Total")

@@ -333,7 +333,8 @@ Partial Public Class OM_VaultClose
                         If dsinst.Tables.Count <> 0 AndAlso dsinst.Tables(0).Rows.Count <> 0 Then
                             With dsnewtbl.Tables(0)
                                 For i = 0 To dsinst.Tables(0).Rows.Count - 1
-                                    With .Rows(count)
+                                    If i > 0 Then .Rows.Add(.NewRow())
+                                    With .Rows(i)
                                         .Item("CyID") = dsinst.Tables(0).Rows(i).Item("CyID")
                                         ' Amount and DenAmt both take Total, so a source row
                                         ' with Total "2500" gives "2500" in each column.

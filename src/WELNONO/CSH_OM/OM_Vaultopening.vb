@@ -118,7 +118,8 @@ Public Class OM_Vaultopening
                         Row = dsDenom.Tables(0).NewRow()
                         dsDenom.Tables(0).Rows.Add(Row)
                         For i = 0 To dsvltxml.Tables(0).Rows.Count - 1
-                            With dsDenom.Tables(0).Rows(k)
+                            If i > 0 Then dsDenom.Tables(0).Rows.Add(dsDenom.Tables(0).NewRow())
+                            With dsDenom.Tables(0).Rows(i)
                                 .Item("CyID") = dsvltxml.Tables(0).Rows(i).Item("CyID")
                                 .Item("Amount") = dsvltxml.Tables(0).Rows(i).Item("Total")
                                 .Item("DenAmt") = dsvltxml.Tables(0).Rows(i).Item("Total")
