@@ -15,8 +15,10 @@ Public Class VaultCloseTests
         Return New DAComCon().FuncExecuteScalar("", strSql)
     End Function
 
+    Private Const strVO As String = "<OM_Vaultopening><CSH_tVaultDetls><BrId>001</BrId><BusnsDt>2026-12-15</BusnsDt><Status></Status></CSH_tVaultDetls><TBLCONTROL><CSHDenmDetl_GetDenMode></CSHDenmDetl_GetDenMode></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID></HDU_PK_ID></TBLCONTROLDEF></OM_Vaultopening>"
+
     Private Sub FnOpenVault()
-        FnRun("OM_Vaultopening", "FnSetToDB", FnEnt("VO1", "E"), "<OM_Vaultopening><CSH_tVaultDetls><BrId>001</BrId><BusnsDt>2026-12-15</BusnsDt><Status></Status></CSH_tVaultDetls><TBLCONTROL><CSHDenmDetl_GetDenMode></CSHDenmDetl_GetDenMode></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID></HDU_PK_ID></TBLCONTROLDEF></OM_Vaultopening>")
+        FnRun("OM_Vaultopening", "FnSetToDB", FnEnt("VO1", "E"), strVO)
     End Sub
 
     <Fact>
@@ -64,7 +66,7 @@ Public Class VaultCloseTests
         FnOpenVault()
         FnSql("INSERT INTO FRW_tDenomDetl (DenType, ID, BrID, BusnsDt, CyID, DenAmt, RecdCnt, RecdAmt, IssdCnt, IssdAmt) VALUES ('VLT', 'VLT001', '001', '2026-12-15', 'INR', 500, 0, 0, 6, 3000), ('VLT', 'VLT001', '001', '2026-12-15', 'USD', 100, 0, 0, 2, 200)")
         For Each arrRet() As String In {FnVC("FnInitPage", "N"),
-                FnRun("OM_Vaultopening", "FnInitPage", FnEnt("VO1", "N"), "<OM_Vaultopening><CSH_tVaultDetls><BrId>001</BrId><BusnsDt>2026-12-15</BusnsDt><Status></Status></CSH_tVaultDetls><TBLCONTROL><CSHDenmDetl_GetDenMode></CSHDenmDetl_GetDenMode></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID></HDU_PK_ID></TBLCONTROLDEF></OM_Vaultopening>"),
+                FnRun("OM_Vaultopening", "FnInitPage", FnEnt("VO1", "N"), strVO),
                 FnRun("OM_CSHDenmView", "FnSetToDB", FnEnt("HM8", "E"), "<OM_CSHDenmView><TBLCONTROL><AcctID>VLT001</AcctID></TBLCONTROL><CSH_tCashierEntity><CashierID>U01</CashierID></CSH_tCashierEntity></OM_CSHDenmView>")}
             Assert.Matches("^<DenomDet>\s*<ITEMDET CyID=""INR"" Amount=""-3000"" DenAmt=""-3000""/>\s*<ITEMDET CyID=""USD"" Amount=""-200"" DenAmt=""-200""/>\s*</DenomDet>$",
                 CStr(FnDetail(arrRet(1)).Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomDet")))
