@@ -38,9 +38,9 @@ Partial Public Class OM_CSHInstLdgr
             dv.Table.DefaultView.RowFilter = "AcctID='" & DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("AcctID") & "' and PrdID='" & DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID") & "' and BrID='" & DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("BrID") & "'"
             For i = 0 To dv.Table.DefaultView.Count - 1
                 For j = 0 To DsApp.Tables("ApprRec").Rows.Count - 1
-                    ' For each filtered row i, j visits every ApprRec row of the header account
-                    ' with the same OptnTypeID.
-                    If DsApp.Tables("ApprRec").Rows(j).Item("BrID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("BrID") And DsApp.Tables("ApprRec").Rows(j).Item("PrdID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID") And DsApp.Tables("ApprRec").Rows(j).Item("AcctID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("AcctID") And DsApp.Tables("ApprRec").Rows(j).Item("OptnTypeID") = dv.Table.DefaultView(i).Item("OptnTypeID") Then
+                    ' For each filtered row i, j finds that same row in ApprRec, so each row's
+                    ' amount is taken once.
+                    If DsApp.Tables("ApprRec").Rows(j).Item("BrID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("BrID") And DsApp.Tables("ApprRec").Rows(j).Item("PrdID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID") And DsApp.Tables("ApprRec").Rows(j).Item("AcctID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("AcctID") And DsApp.Tables("ApprRec").Rows(j) Is dv.Table.DefaultView(i).Row Then
                         ' DsXsIntOvrDue is 0 until the first transaction row is created; once it
                         ' is set, later matches take the ElseIf branch instead of adding another
                         ' row.
@@ -139,7 +139,7 @@ Partial Public Class OM_CSHInstLdgr
                             ' one.
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
                                 .Item("TxnAmount") = .Item("TxnAmount") + Math.Round(CDbl(dv.Table.DefaultView(i).Item("OverDueAmt")), 2) * -1
-                                .Item(DsApp.Tables("ApprRec").Rows(j).Item("GLHeadName")) = Math.Round(CDbl(dv.Table.DefaultView(i).Item("OverDueAmt")), 2)
+                                .Item(DsApp.Tables("ApprRec").Rows(j).Item("GLHeadName")) = Math.Round(CDbl(dv.Table.DefaultView(i).Item("OverDueAmt")), 2) * -1
                             End With
                         End If
                     End If
@@ -177,6 +177,7 @@ Partial Public Class OM_CSHInstLdgr
                 End If
             End If
         Catch Exi As Exception
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -220,6 +221,7 @@ Partial Public Class OM_CSHInstLdgr
             Next
             Return DsApp
         Catch SQLExi As Exception
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -246,6 +248,7 @@ Partial Public Class OM_CSHInstLdgr
                 End If
             End If
         Catch Exi As Exception
+            Throw
         End Try
     End Function
     Private Function FnAppendAdjChrgs_Fetch(ByVal StrUnqID As String, ByVal DsChrg As DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String, ByRef DsAppr As DataSet) As DataSet
@@ -277,6 +280,7 @@ Partial Public Class OM_CSHInstLdgr
             Next
             Return DsApp
         Catch SQLExi As Exception
+            Throw
         End Try
     End Function
     ''' <summary>

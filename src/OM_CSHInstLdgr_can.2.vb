@@ -33,7 +33,7 @@ Partial Public Class OM_CSHInstLdgr_can
             dvChkAmt.Table.DefaultView.RowFilter = "AcctID='" & DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("AcctID") & "' and PrdID='" & DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("PrdID") & "' and BrID='" & DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("BrID") & "'"
             For intChkAmt = 0 To dvChkAmt.Table.DefaultView.Count - 1
                 For intIPID = 0 To DsApp.Tables("ApprRec").Rows.Count - 1
-                    If (DsApp.Tables("ApprRec").Rows(intIPID)("BrID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("BrID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("PrdID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("PrdID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("AcctID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("AcctID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("OptnTypeID") = dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID")) Then
+                    If (DsApp.Tables("ApprRec").Rows(intIPID)("BrID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("BrID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("PrdID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("PrdID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("AcctID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("AcctID")) And (DsApp.Tables("ApprRec").Rows(intIPID) Is dvChkAmt.Table.DefaultView(intChkAmt).Row) Then
                         ' intChargeExist = 0 means no voucher row has been made yet in this
                         ' call. Only negative overdue amounts qualify.
                         If intChargeExist = 0 And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
@@ -124,7 +124,7 @@ Partial Public Class OM_CSHInstLdgr_can
                         ElseIf Not (intChargeExist = 0) And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
                                 .Item("TxnAmount") = .Item("TxnAmount") + System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2) * -1
-                                .Item(DsApp.Tables("ApprRec").Rows(intIPID)("GLHeadName")) = System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2)
+                                .Item(DsApp.Tables("ApprRec").Rows(intIPID)("GLHeadName")) = System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2) * -1
                             End With
                         End If
                     End If
@@ -160,6 +160,7 @@ Partial Public Class OM_CSHInstLdgr_can
                 Next
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -203,6 +204,7 @@ Partial Public Class OM_CSHInstLdgr_can
             Return DsRtnApp
 
         Catch ex As Exception
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -227,6 +229,7 @@ Partial Public Class OM_CSHInstLdgr_can
                 Next
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Function
     Private Function FnAppendAdjChrgs_Fetch(ByVal StrUnqID As String, ByVal DsChrg As System.Data.DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String, ByRef DsAppr As System.Data.DataSet) As System.Data.DataSet
@@ -258,6 +261,7 @@ Partial Public Class OM_CSHInstLdgr_can
             Return DsRtnApp
 
         Catch ex As Exception
+            Throw
         End Try
     End Function
     ''' <summary>
