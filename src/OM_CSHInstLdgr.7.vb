@@ -242,7 +242,7 @@ Partial Public Class OM_CSHInstLdgr
             strActualApp = dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp")
 
             If strPendingApp = "" Then
-                strPendingApp = "<Apprptn><ApprRec GLHeadName="" OverDueAmt="" PendAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec GLHeadName="""" OverDueAmt="""" PendAmt="""" /></Apprptn>"
             End If
 
             If strActualApp <> "" Then
@@ -298,13 +298,14 @@ Partial Public Class OM_CSHInstLdgr
                                 ' The amount pays off PrevPendingAmt before CurrPendingAmt. With
                                 ' PrevPendingAmt 100, CurrPendingAmt 50 and TxnAmt 80, the values
                                 ' become 20 and 50, so PendAmt is 70. An amount larger than a
-                                ' pending value sets that value to zero.
+                                ' pending value sets that value to zero and pays the rest onward.
                                 AmtTemp = Round(CDbl(DView.Table.DefaultView.Item(ViewCntr).Item("TxnAmt")), 2)
                                 dsPnd.Tables("ApprRec").Rows(iCntr1).Item("OptnAmt") = Round(CDbl(DView.Table.DefaultView.Item(ViewCntr).Item("TxnAmt")), 2)
                                 If AmtTemp <= dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") Then
                                     dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") = Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt")), 2) - AmtTemp
                                     AmtTemp = 0
                                 Else
+                                    AmtTemp = AmtTemp - Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt")), 2)
                                     dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") = 0
                                 End If
 
@@ -373,6 +374,7 @@ Partial Public Class OM_CSHInstLdgr
                                 dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") = Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt")), 2) - AmtTemp
                                 AmtTemp = 0
                             Else
+                                AmtTemp = AmtTemp - Round(CDbl(dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt")), 2)
                                 dsPnd.Tables("ApprRec").Rows(iCntr1).Item("PrevPendingAmt") = 0
                             End If
 

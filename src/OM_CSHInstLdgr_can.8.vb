@@ -31,8 +31,8 @@ Partial Public Class OM_CSHInstLdgr_can
             ' With no pending appropriation, a record with empty amounts is stored so the
             ' control row always holds valid XML.
             If strPendingApp = "" Then
-                strPendingApp = "<Apprptn><ApprRec GLHeadName="" OverDueAmt="" " & _
-                                "PendAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec GLHeadName="""" OverDueAmt="""" " & _
+                                "PendAmt="""" /></Apprptn>"
             End If
 
             If strActualApp <> "" Then
@@ -86,6 +86,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                     dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt")), 2) - val
                                     val = 0
                                 Else
+                                    val = val - Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt")), 2)
                                     dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = 0
                                 End If
                                 If (val <= dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt")) Then
@@ -142,6 +143,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                 dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt")), 2) - val
                                 val = 0
                             Else
+                                val = val - Math.Round(CDbl(dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt")), 2)
                                 dsAmtRec.Tables("ApprRec").Rows(i).Item("PrevPendingAmt") = 0
                             End If
                             If (val <= dsAmtRec.Tables("ApprRec").Rows(i).Item("CurrPendingAmt")) Then
