@@ -58,8 +58,8 @@ Partial Public Class OM_CSHInstLdgr
 
     ''' <summary>
     ''' Returns "-1" once appropriation data is in place for the header account. If the overdue
-    ''' fetch yields a single-column result, it returns that first cell instead and clears both
-    ''' control values.
+    ''' fetch yields a single-column result, it returns that first cell instead, and on a first
+    ''' fetch it clears both control values.
     ''' </summary>
     Private Function FnFetchAppropDet() As String
         Try
@@ -78,7 +78,7 @@ Partial Public Class OM_CSHInstLdgr
             ' When nothing is pending, one ApprRec with empty attributes is stored, so the control
             ' value always carries the expected attribute names.
             If strPendingApp = "" Then
-                strPendingApp = "<Apprptn><ApprRec OptnType="" OverDueAmt="" PendAmt="" OSAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec OptnType="""" OverDueAmt="""" PendAmt="""" OSAmt="""" /></Apprptn>"
             End If
             If strActualApp <> "" Then
                 dsApprOD1 = objTdll.FnXMLToDS(strActualApp, "")
@@ -92,6 +92,9 @@ Partial Public Class OM_CSHInstLdgr
                 ' calls add no duplicate records.
                 If dvApprOD.Table.DefaultView.Count = 0 Then
                     dsApprOD = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("AcctID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("PrdID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("BrID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
+                    ' A single-column result is a message, returned as in the first fetch below;
+                    ' the records already held for the other accounts stay.
+                    If dsApprOD.Tables.Count <> 0 AndAlso dsApprOD.Tables(0).Rows.Count <> 0 AndAlso dsApprOD.Tables(0).Columns.Count = 1 Then Return dsApprOD.Tables(0).Rows(0).Item(0)
 
                     If strActualApp = "" Then
                         strActualApp = strActualApp + objTdll.FnXMLInAttrFrmt(dsApprOD)
@@ -145,9 +148,9 @@ Partial Public Class OM_CSHInstLdgr
                                 ' header row values.
                                 strPenAmt = objDalTxn.FnDEP_sGetPenalAmt(strUniqueID, strBrID, strPrdID, strAcctID, strBusnDt)
                                 If strPenAmt(0) = "-1" Then
-                                    ' dsApprOD holds only the records fetched for this account.
-                                    ' ActualApp is rebuilt from it after the penalty amounts are
-                                    ' applied.
+                                    ' The penalty amounts are applied to the merged records, with
+                                    ' their charges, and ActualApp is rebuilt from them.
+                                    dsApprOD = objTdll.FnXMLToDS(strActualApp, "")
                                     Fn_DEP_sCalcPenalty(strUniqueID, dsCsh, strPenAmt(1), dsApprOD)
                                     strActualApp = objTdll.FnDSToXML(dsApprOD)
                                 End If
@@ -200,6 +203,7 @@ Partial Public Class OM_CSHInstLdgr
                                 If objDalTxn.Fn_DEP_sChkRDOprtn(strUniqueID, stroprID) = "Y" Then
                                     strPenAmt = objDalTxn.FnDEP_sGetPenalAmt(strUniqueID, strBrID, strPrdID, strAcctID, strBusnDt)
                                     If strPenAmt(0) = "-1" Then
+                                        dsApprOD = objTdll.FnXMLToDS(strActualApp, "")
                                         Fn_DEP_sCalcPenalty(strUniqueID, dsCsh, strPenAmt(1), dsApprOD)
                                         strActualApp = objTdll.FnDSToXML(dsApprOD)
                                     End If

@@ -131,7 +131,7 @@ Partial Public Class OM_CSHInstLdgr_can
             If strPendingApp = "" Then
                 ' An empty PendingApp is replaced by a single blank ApprRec record, so the
                 ' paths that store strPendingApp back never write an empty string.
-                strPendingApp = "<Apprptn><ApprRec OptnType="" OverDueAmt="" PendAmt="" OSAmt="" /></Apprptn>"
+                strPendingApp = "<Apprptn><ApprRec OptnType="""" OverDueAmt="""" PendAmt="""" OSAmt="""" /></Apprptn>"
             End If
             If (strActualApp <> "") Then
 
@@ -146,6 +146,9 @@ Partial Public Class OM_CSHInstLdgr_can
                 ' an account is not appended twice.
                 If DvFilter.Table.DefaultView.Count = 0 Then
                     dsOverDue = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("AcctID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("PrdID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("BrID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
+                    ' A single-column result is a status value, returned as in the first fetch
+                    ' below; the records already held for the other accounts stay.
+                    If dsOverDue.Tables.Count <> 0 AndAlso dsOverDue.Tables(0).Rows.Count <> 0 AndAlso dsOverDue.Tables(0).Columns.Count = 1 Then Return dsOverDue.Tables(0).Rows(0)(0)
 
                     If strActualApp = "" Then
                         strActualApp += objTdll.FnXMLInAttrFrmt(dsOverDue)
@@ -196,6 +199,7 @@ Partial Public Class OM_CSHInstLdgr_can
                             If objDalTxn.Fn_DEP_sChkRDOprtn(strUniqueID, stroprID) = "Y" Then
                                 strPenAmt = objDalTxn.FnDEP_sGetPenalAmt(strUniqueID, strBrID, strPrdID, strAcctID, strBusnDt)
                                 If strPenAmt(0) = "-1" Then
+                                    dsOverDue = objTdll.FnXMLToDS(strActualApp, "")
                                     Fn_DEP_sCalcPenalty(strUniqueID, dsCsh, strPenAmt(1), dsOverDue)
                                     strActualApp = objTdll.FnDSToXML(dsOverDue)
                                 End If
@@ -244,10 +248,11 @@ Partial Public Class OM_CSHInstLdgr_can
                                 If objDalTxn.Fn_DEP_sChkRDOprtn(strUniqueID, stroprID) = "Y" Then
                                     strPenAmt = objDalTxn.FnDEP_sGetPenalAmt(strUniqueID, strBrID, strPrdID, strAcctID, strBusnDt)
                                     If strPenAmt(0) = "-1" Then
+                                        dsOverDue = objTdll.FnXMLToDS(strActualApp, "")
                                         Fn_DEP_sCalcPenalty(strUniqueID, dsCsh, strPenAmt(1), dsOverDue)
-                                        ' Reserialised from the penalised dataset, so the
-                                        ' stored ActualApp carries the penalty amounts rather
-                                        ' than the XML built above.
+                                        ' Reserialised from the penalised records, with their
+                                        ' charges, so the stored ActualApp carries the penalty
+                                        ' amounts.
                                         strActualApp = objTdll.FnDSToXML(dsOverDue)
                                     End If
                                 End If
