@@ -224,7 +224,7 @@ Partial Public Class OM_CSHInstLdgr
                                         ' that row's group, even when the TxnIDs differ. The
                                         ' counter may already have advanced, so the next new group
                                         ' skips a number.
-                                        If dsResult.Tables(0).Rows(intDRCnt - 1).Item("Purpose") = "Auto" And dv.Table.DefaultView(0).Item("TmpVch") = "Y" Then
+                                        If dsResult.Tables(0).Rows(intDRCnt - 1).Item("Purpose").ToString = "Auto" And dv.Table.DefaultView(0).Item("TmpVch") = "Y" Then
                                             .Item("HdrUnqID") = dsResult.Tables(0).Rows(intDRCnt - 1).Item("HdrUnqID")
                                         End If
                                     End If

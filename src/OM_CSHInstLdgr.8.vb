@@ -228,10 +228,9 @@ Partial Public Class OM_CSHInstLdgr
                     End If
                 End If
 
-                If strOperation = "M" Then
-                    ' When the mode is "M" and strIsIDH is "N", the block above has already run
-                    ' this check. The appropriations are then fetched twice, and a failure appends
-                    ' its message twice.
+                ' When the mode is "M" and strIsIDH is "N", the block above has already run
+                ' this check.
+                If strOperation = "M" And strIsIDH <> "N" Then
                     strResult(0) = FnFetchAppropDet()
                     If strResult(0) <> "-1" Then
                         FnTaskGroup(dsCsh, "TXTAcctID", Nothing, Nothing, Nothing, Nothing, "Y"c, "TXTAcctID", False)
@@ -269,8 +268,7 @@ Partial Public Class OM_CSHInstLdgr
                 End If
 
             ElseIf CtlID = "CBOCVType" Then
-                ' Unlike the other menu checks, HM5_ABB is not in this list.
-                If (strMnuId = "HM4" Or strMnuId = "HM5" Or strMnuId = "HM4_ABB") And dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("CVType") <> "" Then
+                If (strMnuId = "HM4" Or strMnuId = "HM5" Or strMnuId = "HM4_ABB" Or strMnuId = "HM5_ABB") And dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("CVType") <> "" Then
                     FnTaskGroup(dsCsh, "TTNInsGrpID", Nothing, Nothing, Nothing, Nothing, Nothing, "TTNInsGrpID", False)
                     strResult(0) = "-1"
                 End If

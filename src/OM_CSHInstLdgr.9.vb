@@ -366,8 +366,8 @@ Partial Public Class OM_CSHInstLdgr
             Return strRtn
         Catch Ex As Exception
             Throw
-
-
+        Finally
+            objTxn.FuncCloseConnection(strUniqueID)
         End Try
     End Function
 

@@ -175,6 +175,8 @@ Partial Public Class OM_CSHInstLdgr_can
             Return StrResult
         Catch
             Throw
+        Finally
+            objTxn.FuncCloseConnection(strUniqueID)
         End Try
     End Function
     ''<Summary>  

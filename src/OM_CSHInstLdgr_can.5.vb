@@ -224,7 +224,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                             End If
                                             'to avoid same id for two different rows in Auto Direct Tran screen
                                             'eg. On clicking add for Non Auto row then for temporary transaction in Auto pay row
-                                            If dsResult.Tables(0).Rows(strHdrDetRowCount - 1).Item("Purpose") = "Auto" And dv.Table.DefaultView(0).Item("TmpVch") = "Y" Then
+                                            If dsResult.Tables(0).Rows(strHdrDetRowCount - 1).Item("Purpose").ToString = "Auto" And dv.Table.DefaultView(0).Item("TmpVch") = "Y" Then
                                                 .Item("HdrUnqID") = dsResult.Tables(0).Rows(strHdrDetRowCount - 1).Item("HdrUnqID")
                                             End If
                                         End If

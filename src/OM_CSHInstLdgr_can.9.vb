@@ -137,9 +137,8 @@ Partial Public Class OM_CSHInstLdgr_can
                         Next
                     End If
                 End If
-                ' In modify mode with strIsIDH "N", this runs after the same block above.
-                ' FnFetchAppropDet can then run twice for one event and append its message twice.
-                If strOperation = "M" Then
+                ' In modify mode with strIsIDH "N" the block above has already run.
+                If strOperation = "M" And strIsIDH <> "N" Then
                     StrLclRetVal(0) = FnFetchAppropDet()
                     If StrLclRetVal(0) <> "-1" Then
                         FnTaskGroup(dsCsh, "TXTAcctID", Nothing, Nothing, Nothing, Nothing, "Y"c, "TXTAcctID", False)
@@ -167,7 +166,7 @@ Partial Public Class OM_CSHInstLdgr_can
                 If strMnuId = "HM6" Or strMnuId = "HM7" Then
                     FnOnCshOpngNew()
                 End If
-            ElseIf CtlID = "CBOCVType" AndAlso ((strMnuId = "HM4" Or strMnuId = "HM5" Or strMnuId = "HM4_ABB") _
+            ElseIf CtlID = "CBOCVType" AndAlso ((strMnuId = "HM4" Or strMnuId = "HM5" Or strMnuId = "HM4_ABB" Or strMnuId = "HM5_ABB") _
                     And dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CVType") <> "") Then
                 FnTaskGroup(dsCsh, "TTNInsGrpID", Nothing, Nothing, Nothing, Nothing, Nothing, "TTNInsGrpID", False)
                 StrLclRetVal(0) = "-1"
