@@ -1,3 +1,4 @@
+Imports System.IO
 Imports TTDataAccess.FRW.TTDataAccess
 
 Public Class CashierEntityTests
@@ -18,6 +19,13 @@ Public Class CashierEntityTests
 
     Private Function FnFetch(ByVal strTag As String, ByVal strCashierID As String, Optional ByVal strPKID As String = "", Optional ByVal strUsrID As String = "U01") As String()
         Return FnRun("OM_CashierEntity", "FnFetchFrmDB", FnEnt("HM1", strTag, strUsrID), FnScr(strCashierID, "", strPKID))
+    End Function
+
+    ''' <summary>A save from the screen opened under the parent menu HM0, as a host that sets ParentMnuId sends it.</summary>
+    Private Function FnSetUnderParent(ByVal strTag As String, ByVal strCashierID As String, ByVal strAcctID As String) As String()
+        Dim objOM As New WELNONO.Cashier_OM.OM_CashierEntity With {.ParentMnuId = "HM0", .ParentXML = "<HM0/>",
+            .ScrXmlSchema = File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Screens", "OM_CashierEntity.xsd"))}
+        Return objOM.FnSetToDB("<SCREEN><ENTITYVARS>" & FnEnt("HM1", strTag) & "</ENTITYVARS><DETAIL>" & FnScr(strCashierID, strAcctID) & "</DETAIL><ERRMSG></ERRMSG></SCREEN>", "False")
     End Function
 
     Private Function FnAcct(ByVal arrRet() As String) As String
@@ -104,6 +112,16 @@ Public Class CashierEntityTests
         Assert.Contains("P004", FnSet("R", "C03", "TILL03", "U02")(1))
         Assert.Equal("0", FnSql("SELECT COUNT(*) FROM CSH_tCashierEntity"))
         Assert.Contains("P008", FnSet("A", "C03", "TILL03", "U02")(1))
+    End Sub
+
+    <Fact>
+    Public Sub UnderAParentMenuTheParentEntryIsFiledOnceUnderTheRecordKey()
+        FnSet("NC", "C01", "TILL01")
+        FnSql("UPDATE FRW_tApprvMnu SET ChkrReq = 'Y' WHERE MnuID = 'HM1'")
+        Assert.Contains("P001", FnSetUnderParent("MC", "C01", "TILL02")(1))
+        Call New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized().FnInsertUnAuth("", "HM0", "001|C02|INR", "001", "", "U01", "2026-12-15", "<HM0/>")
+        Assert.Contains("P006", FnSetUnderParent("NC", "C02", "TILL03")(1))
+        Assert.Equal("001|C01|INR 001,001|C02|INR 001", FnSql("SELECT GROUP_CONCAT(KeyVal || ' ' || BrID) FROM FRW_tUnAuth WHERE MnuID = 'HM0'"))
     End Sub
 
     <Fact>

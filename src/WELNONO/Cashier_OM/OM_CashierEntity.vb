@@ -261,7 +261,7 @@ Public Class OM_CashierEntity
                     ' then inserted with the full screen XML. Any result other than "-1" is
                     ' normalised to "0", so the commit test below rolls back.
                     If _ParentMnuId <> "" And StrLclRet(0) = "-1" Then
-                        StrLclRet = objuna.FnFetchFrmUnAuth(struniqueid, _ParentMnuId, strScrChangXML, strBrID)
+                        StrLclRet = objuna.FnFetchFrmUnAuth(struniqueid, _ParentMnuId, strScrMnVal, strBrID)
                         If StrLclRet(0) = "0" Then
                             StrLclRet = objuna.FnInsertUnAuth(struniqueid, _ParentMnuId, strScrMnVal, strBrID, "", strCrtdBy, strCrtdDt, _ParentXML)
                             If StrLclRet(0) = "-1" Then
@@ -372,7 +372,7 @@ Public Class OM_CashierEntity
                             If _ParentMnuId <> "" Then
                                 StrLclRet = objuna.FnFetchFrmUnAuth(struniqueid, _ParentMnuId, strScrMnVal, strBrID)
                                 If StrLclRet(0) = "0" Then
-                                    StrLclRet = objuna.FnInsertUnAuth(struniqueid, _ParentMnuId, strBrID, "", strScrMnVal, strCrtdBy, strCrtdDt, _ParentXML)
+                                    StrLclRet = objuna.FnInsertUnAuth(struniqueid, _ParentMnuId, strScrMnVal, strBrID, "", strCrtdBy, strCrtdDt, _ParentXML)
                                     If StrLclRet(0) = "-1" Then
                                         StrLclRet = objuna.FnInsertUnAuth(struniqueid, strscreen, strScrMnVal, strBrID, "", strCrtdBy, strCrtdDt, strscreenxml)
                                         If StrLclRet(0) <> "-1" Then
