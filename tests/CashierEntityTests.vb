@@ -125,6 +125,24 @@ Public Class CashierEntityTests
     End Sub
 
     <Fact>
+    Public Sub ASaveTellsByItsStatusAndMessagesWhetherItWasKept()
+        Dim arrRet() As String = FnSet("NC", "C01", "TILL01")
+        Assert.Equal("-1", arrRet(0))
+        Assert.Contains("P020", arrRet(1))
+        arrRet = FnSet("GC", "C04", "TILL02", , "99")
+        Assert.Equal("0", arrRet(0))
+        Assert.Contains("E001", arrRet(1))
+        Assert.Equal("0", FnSet("MC", "C09", "TILL01")(0))
+        FnSql("UPDATE FRW_tApprvMnu SET ChkrReq = 'Y' WHERE MnuID = 'HM1'")
+        FnSet("NC", "C03", "TILL03")
+        FnSet("A", "C03", "TILL03", "U02")
+        arrRet = FnSet("R", "C03", "TILL03", "U02")
+        Assert.Equal("0", arrRet(0))
+        Assert.Contains("E001", arrRet(1))
+        Assert.Equal("C01 Y,C03 Y", FnSql("SELECT GROUP_CONCAT(CashierID || ' ' || Approve) FROM CSH_tCashierEntity"))
+    End Sub
+
+    <Fact>
     Public Sub AHistoryRowIsShownByItsId()
         FnSet("NC", "C01", "TILL01")
         FnSet("MC", "C01", "TILL02")

@@ -278,7 +278,7 @@ Public Class OM_CashierEntity
                                 StrLclRet(0) = "0"
                             End If
                         End If
-                    Else
+                    ElseIf StrLclRet(0) = "-1" Then
                         StrLclRet = objuna.FnInsertUnAuth(struniqueid, strscreen, strScrMnVal, strBrID, "", strCrtdBy, strCrtdDt, strScrChangXML)
                         If StrLclRet(0) <> "-1" Then
                             StrLclRet(0) = "0"
@@ -298,16 +298,21 @@ Public Class OM_CashierEntity
                     End If
                 End If
                 If StrLclRet(0) = "-1" Then
+                    If strval = "Y" Then
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P020", "PROCESS", objtll.FNReadResource("P020", strLang, "MSG"))
+                    End If
                     objtxn.FuncCommitTransaction(struniqueid)
                 Else
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
                     objtxn.FuncRollbackTransaction(struniqueid)
                 End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
-                ' Commit or rollback has already been decided by this point. The status is then
-                ' forced to "-1", so the caller learns the outcome only from the messages carried
-                ' in the returned XML.
-                StrLclRet(0) = "-1"
+                ' Commit or rollback has already been decided by this point. The status tells the
+                ' caller which: "-1" when committed, "0" when rolled back.
+                If StrLclRet(0) <> "-1" Then
+                    StrLclRet(0) = "0"
+                End If
                 Return StrLclRet
 
                 '</AUTHORISATION>
@@ -319,9 +324,9 @@ Public Class OM_CashierEntity
                     strerrmsg = StrLclRet(1)
                     ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
-                    ' Unlike the NC/GC branch, a failed key check here returns status "-1". The
-                    ' failure reaches the caller only as messages in the XML.
-                    StrLclRet(0) = "-1"
+                    ' As in the NC/GC branch, a failed key check returns status "0" with its
+                    ' messages in the XML.
+                    StrLclRet(0) = "0"
                     Return StrLclRet
                 End If
                 If objdal.Fn_CSH_tChkCshAcctID(struniqueid, ds.Tables("CSH_tCashierEntity").Rows(0).Item("BrID"), ds.Tables("CSH_tCashierEntity").Rows(0).Item("AcctID")) = "-1" Then
@@ -555,8 +560,11 @@ Public Class OM_CashierEntity
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflag = "Y"
                 StrLclRet = objuna.FnReject(struniqueid, strscreen, strScrMnVal, strBrID)
-                ' Commit or rollback is decided by this update's result.
-                StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(ds), AllowOverride, strval, strstatus)
+                ' The record is updated only when a waiting entry was rejected; commit or rollback
+                ' is decided by the last result.
+                If StrLclRet(0) = "-1" Then
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(ds), AllowOverride, strval, strstatus)
+                End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P004", "Process", objtll.FNReadResource("P004", strLang, "MSG"))
