@@ -860,12 +860,12 @@ Public Class OM_CashierEntity
                 '<GET_DRAFT_VIEW>
             ElseIf strmode = "G" Then
 
-                ' If the draft has no rows, the method leaves the If without a Return and the
-                ' caller receives Nothing. The same happens for a mode that none of the branches
-                ' match.
+                ' If the draft has no rows, P019 is returned with status "0". A mode that none
+                ' of the branches match leaves the If without a Return, and the caller receives
+                ' Nothing.
                 StrLclRet = objdraft.FnGetDraft(struniqueid, strPKID)
                 dsdraft = objtll.FnXMLToDS(StrLclRet(1))
-                If dsdraft.Tables(0).Rows.Count > 0 Then
+                If dsdraft.Tables.Count > 0 AndAlso dsdraft.Tables(0).Rows.Count > 0 Then
                     dsdraft = objtll.FnXMLToDS(dsdraft.Tables(0).Rows(0).Item(0))
                     ' Copied by ordinal, so the draft's first table must match the screen table's
                     ' column order.
@@ -877,6 +877,12 @@ Public Class OM_CashierEntity
                     ds.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID") = strPKID
                     ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
+                    Return StrLclRet
+                Else
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P019", "Validation", objtll.FNReadResource("P019", strLang, "MSG"))
+                    ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
+                    StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
+                    StrLclRet(0) = "0"
                     Return StrLclRet
                 End If
                 '</GET_DRAFT_VIEW>
