@@ -261,7 +261,7 @@ Public Class OM_CashierEntity
                     ' then inserted with the full screen XML. Any result other than "-1" is
                     ' normalised to "0", so the commit test below rolls back.
                     If _ParentMnuId <> "" And StrLclRet(0) = "-1" Then
-                        StrLclRet = objuna.FnFetchFrmUnAuth(struniqueid, _ParentMnuId, strScrChangXML, strBrID)
+                        StrLclRet = objuna.FnFetchFrmUnAuth(struniqueid, _ParentMnuId, strScrMnVal, strBrID)
                         If StrLclRet(0) = "0" Then
                             StrLclRet = objuna.FnInsertUnAuth(struniqueid, _ParentMnuId, strScrMnVal, strBrID, "", strCrtdBy, strCrtdDt, _ParentXML)
                             If StrLclRet(0) = "-1" Then
@@ -278,7 +278,7 @@ Public Class OM_CashierEntity
                                 StrLclRet(0) = "0"
                             End If
                         End If
-                    Else
+                    ElseIf StrLclRet(0) = "-1" Then
                         StrLclRet = objuna.FnInsertUnAuth(struniqueid, strscreen, strScrMnVal, strBrID, "", strCrtdBy, strCrtdDt, strScrChangXML)
                         If StrLclRet(0) <> "-1" Then
                             StrLclRet(0) = "0"
@@ -298,16 +298,21 @@ Public Class OM_CashierEntity
                     End If
                 End If
                 If StrLclRet(0) = "-1" Then
+                    If strval = "Y" Then
+                        strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P020", "PROCESS", objtll.FNReadResource("P020", strLang, "MSG"))
+                    End If
                     objtxn.FuncCommitTransaction(struniqueid)
                 Else
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
                     objtxn.FuncRollbackTransaction(struniqueid)
                 End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
-                ' Commit or rollback has already been decided by this point. The status is then
-                ' forced to "-1", so the caller learns the outcome only from the messages carried
-                ' in the returned XML.
-                StrLclRet(0) = "-1"
+                ' Commit or rollback has already been decided by this point. The status tells the
+                ' caller which: "-1" when committed, "0" when rolled back.
+                If StrLclRet(0) <> "-1" Then
+                    StrLclRet(0) = "0"
+                End If
                 Return StrLclRet
 
                 '</AUTHORISATION>
@@ -319,9 +324,9 @@ Public Class OM_CashierEntity
                     strerrmsg = StrLclRet(1)
                     ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
-                    ' Unlike the NC/GC branch, a failed key check here returns status "-1". The
-                    ' failure reaches the caller only as messages in the XML.
-                    StrLclRet(0) = "-1"
+                    ' As in the NC/GC branch, a failed key check returns status "0" with its
+                    ' messages in the XML.
+                    StrLclRet(0) = "0"
                     Return StrLclRet
                 End If
                 If objdal.Fn_CSH_tChkCshAcctID(struniqueid, ds.Tables("CSH_tCashierEntity").Rows(0).Item("BrID"), ds.Tables("CSH_tCashierEntity").Rows(0).Item("AcctID")) = "-1" Then
@@ -372,7 +377,7 @@ Public Class OM_CashierEntity
                             If _ParentMnuId <> "" Then
                                 StrLclRet = objuna.FnFetchFrmUnAuth(struniqueid, _ParentMnuId, strScrMnVal, strBrID)
                                 If StrLclRet(0) = "0" Then
-                                    StrLclRet = objuna.FnInsertUnAuth(struniqueid, _ParentMnuId, strBrID, "", strScrMnVal, strCrtdBy, strCrtdDt, _ParentXML)
+                                    StrLclRet = objuna.FnInsertUnAuth(struniqueid, _ParentMnuId, strScrMnVal, strBrID, "", strCrtdBy, strCrtdDt, _ParentXML)
                                     If StrLclRet(0) = "-1" Then
                                         StrLclRet = objuna.FnInsertUnAuth(struniqueid, strscreen, strScrMnVal, strBrID, "", strCrtdBy, strCrtdDt, strscreenxml)
                                         If StrLclRet(0) <> "-1" Then
@@ -555,8 +560,11 @@ Public Class OM_CashierEntity
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflag = "Y"
                 StrLclRet = objuna.FnReject(struniqueid, strscreen, strScrMnVal, strBrID)
-                ' Commit or rollback is decided by this update's result.
-                StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(ds), AllowOverride, strval, strstatus)
+                ' The record is updated only when a waiting entry was rejected; commit or rollback
+                ' is decided by the last result.
+                If StrLclRet(0) = "-1" Then
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(ds), AllowOverride, strval, strstatus)
+                End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P004", "Process", objtll.FNReadResource("P004", strLang, "MSG"))
@@ -852,12 +860,12 @@ Public Class OM_CashierEntity
                 '<GET_DRAFT_VIEW>
             ElseIf strmode = "G" Then
 
-                ' If the draft has no rows, the method leaves the If without a Return and the
-                ' caller receives Nothing. The same happens for a mode that none of the branches
-                ' match.
+                ' If the draft has no rows, P019 is returned with status "0". A mode that none
+                ' of the branches match leaves the If without a Return, and the caller receives
+                ' Nothing.
                 StrLclRet = objdraft.FnGetDraft(struniqueid, strPKID)
                 dsdraft = objtll.FnXMLToDS(StrLclRet(1))
-                If dsdraft.Tables(0).Rows.Count > 0 Then
+                If dsdraft.Tables.Count > 0 AndAlso dsdraft.Tables(0).Rows.Count > 0 Then
                     dsdraft = objtll.FnXMLToDS(dsdraft.Tables(0).Rows(0).Item(0))
                     ' Copied by ordinal, so the draft's first table must match the screen table's
                     ' column order.
@@ -869,6 +877,12 @@ Public Class OM_CashierEntity
                     ds.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID") = strPKID
                     ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
+                    Return StrLclRet
+                Else
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P019", "Validation", objtll.FNReadResource("P019", strLang, "MSG"))
+                    ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
+                    StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
+                    StrLclRet(0) = "0"
                     Return StrLclRet
                 End If
                 '</GET_DRAFT_VIEW>
