@@ -63,6 +63,12 @@ Public Class VaultOpeningTests
     End Sub
 
     <Fact>
+    Public Sub ViewReportsADatabaseFailure()
+        Environment.SetEnvironmentVariable("WELNONO_DB", "Data Source=" & IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"), "welnono.db"))
+        Assert.ThrowsAny(Of Exception)(Function() FnVO("FnFetchFrmDB", "V"))
+    End Sub
+
+    <Fact>
     Public Sub HistoryShowsOneStatusRowByItsKey()
         FnVO("FnSetToDB", "E")
         Dim arrRet() As String = FnVO("FnFetchFrmDB", "H", "1")

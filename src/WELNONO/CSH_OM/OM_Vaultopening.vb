@@ -276,6 +276,7 @@ Public Class OM_Vaultopening
             End Select
 
         Catch ex As Exception
+            Throw
         Finally
             objDATxn.FuncCloseConnection(strunqid)
 
