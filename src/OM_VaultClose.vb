@@ -286,11 +286,11 @@ Partial Public Class OM_VaultClose
             Dim arrDenom(2) As String
             strconn = objBbkConfig.GetCnStr
             objtxn.FuncCreateConnection(struniqueid, strconn)
-            arrDenom(0) = objDAL.Fn_CSH_sSelVaultInsGrpID(struniqueid, stroprBrID, "000", strBusnsDt)
+            arrDenom(1) = objDAL.Fn_CSH_sSelVaultInsGrpID(struniqueid, stroprBrID, "000", strBusnsDt)
             arrDenom(0) = objDAL.Fn_CSH_sSelGenVaultAC(struniqueid, "VLT")
 
-            If Not arrDenom(0) = "0" Then
-                strOprIDs = arrDenom(0)
+            If Not arrDenom(1) = "0" Then
+                strOprIDs = arrDenom(1)
             End If
 
             'get denom details
@@ -300,13 +300,14 @@ Partial Public Class OM_VaultClose
                 strOprID = strOprIDs
             End If
 
-            ' The two DAL lookups below receive strOprIDs, not strOprID.
+            ' The two DAL lookups below receive the combined list: the vault account and the
+            ' vault's instrument group.
             If Not strOprID = "0" Then
-                arrDenom = objDAL.Fn_CSH_sSelVaultDenmDetls(struniqueid, "VLT", strOprIDs, stroprBrID, strBusnsDt)
+                arrDenom = objDAL.Fn_CSH_sSelVaultDenmDetls(struniqueid, "VLT", strOprID, stroprBrID, strBusnsDt)
                 If arrDenom(0) = "-1" Then
                     ds.Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomXml") = arrDenom(1)
                     'Getting Details as Sum
-                    arrDenom = objDAL.Fn_CSH_sSelVaultDenomSum(struniqueid, "VLT", strOprIDs, stroprBrID, strBusnsDt)
+                    arrDenom = objDAL.Fn_CSH_sSelVaultDenomSum(struniqueid, "VLT", strOprID, stroprBrID, strBusnsDt)
                     If arrDenom(0) = "-1" Then
                         Dim dsinst As New DataSet
                         Dim dsnewtbl As New DataSet

@@ -24,14 +24,16 @@ Public Class VaultCloseTests
     <Fact>
     Public Sub InitPageShowsTheVaultsDenominations()
         FnOpenVault()
-        FnSql("INSERT INTO FRW_tDenomDetl (DenType, ID, BrID, BusnsDt, CyID, DenAmt, RecdCnt, RecdAmt) VALUES ('VLT', 'VLT001', '001', '2026-12-15', 'INR', 500, 4, 2000)")
+        FnSql("INSERT INTO CSH_tInstLdgrHdr (BrID, BusnDt, InsGrpID, MnuID, CshrID) VALUES ('001', '2026-12-15', 7, 'HM6', '000')")
+        FnSql("INSERT INTO FRW_tDenomDetl (DenType, ID, BrID, BusnsDt, CyID, DenAmt, RecdCnt, RecdAmt) VALUES ('VLT', 'VLT001', '001', '2026-12-15', 'INR', 500, 4, 2000), ('VLT', '7', '001', '2026-12-15', 'INR', 100, 3, 300)")
         Dim arrRet() As String = FnVC("FnInitPage", "N")
         Assert.Equal("-1", arrRet(0))
         Dim ds As DataSet = FnDetail(arrRet(1))
         Dim dr As DataRow = ds.Tables("TBLCONTROL").Rows(0)
         Assert.Equal("Y|V", CStr(dr("IsDenmReq")) & "|" & CStr(dr("CSHDenmDetl_GetDenMode")))
         Assert.Contains("<RecdCnt>4</RecdCnt>", CStr(dr("CSHDenmDetl_DenomXml")))
-        Assert.Contains("Amount=""2000""", CStr(dr("CSHDenmDetl_DenomDet")))
+        Assert.Contains("<RecdCnt>3</RecdCnt>", CStr(dr("CSHDenmDetl_DenomXml")))
+        Assert.Contains("Amount=""2300""", CStr(dr("CSHDenmDetl_DenomDet")))
         Assert.Equal("001|2026-12-15", CStr(ds.Tables("CSH_tCashierDetls").Rows(0)("BrID")) & "|" & CStr(ds.Tables("CSH_tCashierDetls").Rows(0)("BusnsDt")))
     End Sub
 
