@@ -88,7 +88,7 @@ Partial Public Class OM_VaultClose
                 ' vault status check. Any other value leaves the If, and the function returns
                 ' Nothing.
                 If dsreturn.Tables("Table").Rows(0)(0) = "0" Then
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V053", "VALIDATION", objTDll.FNReadResource("V053", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V053", "VALIDATION", objTDll.FNReadResource("V053", strlang, "MSG"), "")
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     StrLclRet(0) = "-1"
                     Return StrLclRet
@@ -166,7 +166,7 @@ Partial Public Class OM_VaultClose
             strCrtdBy = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strCrtdDt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
             strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
-            strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
+            strBusnsDt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
             strDateTime = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
             struniqueid = strCrtdBy & strScreen & strDateTime
             ds.Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_GetDenMode") = "V"

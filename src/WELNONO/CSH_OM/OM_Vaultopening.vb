@@ -77,7 +77,7 @@ Public Class OM_Vaultopening
     Private Function FnGetDenomDet(ByVal dsDen As DataSet) As String
 
         Dim strVLTAC As String
-        Dim strRes As String
+        Dim strRes As String = "0"
         Try
             Dim strArr() As String = New String(2) {}
             Dim strVTLDen As String
