@@ -232,10 +232,10 @@ Partial Public Class OM_CSHInstLdgr
                             If strRes(1) <> "" Then intHdrCnt = CInt(strRes(1))
                             dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("OprID") = stroprID
                             dsCsh.Tables("TBLCONTROL").Rows(0).Item("HdrCnt") = intHdrCnt
-                            ' Grid XML is built only for HM4, HM5 and HM4_ABB outside draft mode
-                            ' "H". Every other case fills BOXML from a fresh call, taking its
-                            ' first element.
-                            If (strMnuId = "HM4" Or strMnuId = "HM5" Or strMnuId = "HM4_ABB") And (strOperation <> "H") Then
+                            ' Grid XML is built only for HM4, HM5, HM4_ABB and HM5_ABB outside
+                            ' draft mode "H". Every other case fills BOXML from a fresh call,
+                            ' taking its first element.
+                            If (strMnuId = "HM4" Or strMnuId = "HM5" Or strMnuId = "HM4_ABB" Or strMnuId = "HM5_ABB") And (strOperation <> "H") Then
                                 dsCsh.Tables("TBLCONTROL").Rows(0).Item("OprtnDet_GrdXml") = FnGetXMLForGrd(strOprGrid)
                             Else
                                 strBOXML = FnGetTxnDetForEdit()(0)
@@ -282,7 +282,8 @@ Partial Public Class OM_CSHInstLdgr
             Dim intRecCnt As Integer
             Dim intRow As Integer
             Dim blnCyFound As Boolean
-            blnStatus = True
+            Dim dsAllRecs As New DataSet
+            blnStatus = False
             dstemp1 = New DataSet
             dstemp1.Tables.Add("Table")
             colCash = dstemp1.Tables(0).Columns
@@ -304,6 +305,7 @@ Partial Public Class OM_CSHInstLdgr
                 dstemp = New DataSet
                 If strXML(intk) <> "" Then
                     dstemp = objTdll.FnXMLToDS(strXML(intk), "")
+                    dsAllRecs.Merge(dstemp)
                     ' Rows are counted before any filtering, so the count equals the number of
                     ' grid rows added.
                     intRecCnt = intRecCnt + dstemp.Tables(0).Rows.Count
@@ -355,6 +357,7 @@ Partial Public Class OM_CSHInstLdgr
 
             ' The table row count is reported for the grid.
             dsCsh.Tables("TBLCONTROL").Rows(0).Item("OprtnDet_GridRecCnt") = intRecCnt
+            dstemp = dsAllRecs
 
             '====================================== Making xml for Denom
             dstemp2 = New DataSet
@@ -372,15 +375,17 @@ Partial Public Class OM_CSHInstLdgr
             If dstemp1.Tables(0).Rows.Count <> 0 Then
                 For inti = 0 To dstemp1.Tables(0).Rows.Count - 1
                     dblTxnAmount = 0
-                    ' dstemp here holds whatever the last pass of the loop above left in it.
+                    ' dstemp here holds the source rows of every string of the loop above.
                     For intRow = 0 To dstemp.Tables(0).Rows.Count - 1
                         ' Only cash options TCSH and BCSH count toward the summary. A source row
-                        ' matches a grid row on currency, amount, account and InsGrpSlNo.
+                        ' matches a grid row on currency, amount, account and InsGrpSlNo. A grid
+                        ' row is one source row, so only its first match counts.
                         If dstemp.Tables(0).Rows(intRow).Item("CyID") = dstemp1.Tables(0).Rows(inti).Item("Cy") And dstemp.Tables(0).Rows(intRow).Item("TxnAmount") = dstemp1.Tables(0).Rows(inti).Item("Amount") And dstemp.Tables(0).Rows(intRow).Item("AcctID") = dstemp1.Tables(0).Rows(inti).Item("AcctID") And (dstemp.Tables(0).Rows(intRow).Item("Option") = "TCSH" Or dstemp.Tables(0).Rows(intRow).Item("Option") = "BCSH") And dstemp.Tables(0).Rows(intRow).Item("InsGrpSlNo") = dstemp1.Tables(0).Rows(inti).Item("InsGrpSlNo") Then
                             dblTxnAmount = dblTxnAmount + dstemp.Tables(0).Rows(intRow).Item("TxnAmount")
                             strTxnTyp = dstemp.Tables(0).Rows(intRow).Item("Option")
                             strCyID = dstemp1.Tables(0).Rows(inti).Item("Cy")
                             blnStatus = True
+                            Exit For
                         End If
                     Next
                     If blnStatus = True Then

@@ -45,6 +45,7 @@ Partial Public Class OM_CSHInstLdgr
                         End If
                     Next
                 Else
+                    blnStatus = False
                     dblTxnAmount = dsTemp.Tables(0).Rows(inti).Item("TxnAmount")
                 End If
                 ' A currency not yet in ITEMDET gets a new row. For example, a first source row
@@ -72,6 +73,7 @@ Partial Public Class OM_CSHInstLdgr
                     For intj = 0 To DsDenom.Tables(0).Rows.Count - 1
                         If dsTemp.Tables(0).Rows(inti).Item("CyID") = DsDenom.Tables(0).Rows(intj).Item("CyID") Then
                             DsDenom.Tables(0).Rows(intj).Item("Amount") = CDbl(DsDenom.Tables(0).Rows(intj).Item("Amount")) + CDbl(dsTemp.Tables(0).Rows(inti).Item("TxnAmount"))
+                            If strIsIDH <> "Y" Then DsDenom.Tables(0).Rows(intj).Item("DenAmt") = CDbl(DsDenom.Tables(0).Rows(intj).Item("DenAmt")) + CDbl(dsTemp.Tables(0).Rows(inti).Item("TxnAmount"))
                         End If
                     Next
                 End If

@@ -248,9 +248,8 @@ Partial Public Class OM_CSHInstLdgr_can
 
                                 dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("OprID") = stroprID
                                 dsCsh.Tables("TBLCONTROL").Rows(0).Item("HdrCnt") = intHdrCnt
-                                ' HM5_ABB is not in this list, so it takes the BOXML path. The
-                                ' held operation "H" always takes that path too.
-                                If (strMnuId = "HM4" Or strMnuId = "HM5" Or strMnuId = "HM4_ABB") And strOperation <> "H" Then
+                                ' The held operation "H" always takes the BOXML path.
+                                If (strMnuId = "HM4" Or strMnuId = "HM5" Or strMnuId = "HM4_ABB" Or strMnuId = "HM5_ABB") And strOperation <> "H" Then
                                     dsCsh.Tables("TBLCONTROL").Rows(0).Item("OprtnDet_GrdXml") = FnGetXMLForGrd(StrTxnDet)
                                 Else
 
@@ -289,7 +288,7 @@ Partial Public Class OM_CSHInstLdgr_can
 
         Try
             Dim dsTabl As DataSet = New DataSet
-            blnStatus = True
+            blnStatus = False
             Dim dsSolColls As New DataSet
             dsSolColls.Tables.Add("Table")
             Dim dsSolColl As DataColumnCollection = dsSolColls.Tables(0).Columns
@@ -315,12 +314,14 @@ Partial Public Class OM_CSHInstLdgr_can
             Dim XMLTot As Integer
 
             Dim dsRecs As DataSet
+            Dim dsAllRecs As New DataSet
             For intk = 0 To strXML.Length - 1
 
                 dsRecs = New DataSet
 
                 If strXML(intk) <> "" Then
                     dsRecs = objTdll.FnXMLToDS(strXML(intk), "")
+                    dsAllRecs.Merge(dsRecs)
                     ' The grid record count is the total number of rows across all non-empty
                     ' chunks.
                     XMLTot += dsRecs.Tables(0).Rows.Count
@@ -375,6 +376,7 @@ Partial Public Class OM_CSHInstLdgr_can
             Next
 
             dsCsh.Tables("TBLCONTROL").Rows(0).Item("OprtnDet_GridRecCnt") = XMLTot
+            dsRecs = dsAllRecs
 
             Dim dsDenomCollection As New DataSet
             dsDenomCollection.Tables.Add("Table")
@@ -392,17 +394,18 @@ Partial Public Class OM_CSHInstLdgr_can
 
                 For inti = 0 To dsSolColls.Tables(0).Rows.Count - 1
                     dblTxnAmount = 0
-                    ' dsRecs here is the chunk parsed last in the loop above, so only that chunk's
-                    ' rows are matched against the grid rows.
+                    ' dsRecs here holds the rows of every chunk parsed in the loop above.
                     For intRec As Integer = 0 To dsRecs.Tables(0).Rows.Count - 1
                         ' Only cash records (option TCSH or BCSH) count toward a grid row. They
-                        ' must match it on currency, amount, account and InsGrpSlNo.
+                        ' must match it on currency, amount, account and InsGrpSlNo. A grid row is
+                        ' one record, so only its first match counts.
                         If dsRecs.Tables(0).Rows(intRec).Item("CyID") = dsSolColls.Tables(0).Rows(inti).Item("Cy") And dsRecs.Tables(0).Rows(intRec).Item("TxnAmount") = dsSolColls.Tables(0).Rows(inti).Item("Amount") And dsRecs.Tables(0).Rows(intRec).Item("AcctID") = dsSolColls.Tables(0).Rows(inti).Item("AcctID") And (dsRecs.Tables(0).Rows(intRec).Item("Option") = "TCSH" Or dsRecs.Tables(0).Rows(intRec).Item("Option") = "BCSH") And dsRecs.Tables(0).Rows(intRec).Item("InsGrpSlNo") = dsSolColls.Tables(0).Rows(inti).Item("InsGrpSlNo") Then
                             dblTxnAmount = dblTxnAmount + dsRecs.Tables(0).Rows(intRec).Item("TxnAmount")
                             strTxnType = dsRecs.Tables(0).Rows(intRec).Item("Option")
 
                             strCyID = dsSolColls.Tables(0).Rows(inti).Item("Cy")
                             blnStatus = True
+                            Exit For
                         End If
                     Next
 

@@ -62,6 +62,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                 End If
                             Next
                         Else
+                            blnStatus = False
                             dblTxnAmount = dsDenom.Tables(0).Rows(inti).Item("TxnAmount")
 
                         End If
@@ -90,13 +91,13 @@ Partial Public Class OM_CSHInstLdgr_can
 
                             For intj = 0 To DSTxDenDet.Tables(0).Rows.Count - 1
                                 If dsDenom.Tables(0).Rows(inti).Item("CyID") = DSTxDenDet.Tables(0).Rows(intj).Item("CyID") Then
-                                    ' A repeat currency adds this row's Amount column, not
-                                    ' TxnAmount, to the stored Amount. DenAmt and TxnType keep
-                                    ' the values from that currency's first row. Example: USD
-                                    ' with TxnAmount 100, then USD with Amount 50, gives one
-                                    ' USD row with Amount 150 and DenAmt 100 (0 when strIsIDH
-                                    ' is "Y").
+                                    ' A repeat currency adds this row's TxnAmount to the stored
+                                    ' Amount and DenAmt. TxnType keeps the value from that
+                                    ' currency's first row. Example: USD with TxnAmount 100, then
+                                    ' USD with TxnAmount 50, gives one USD row with Amount 150 and
+                                    ' DenAmt 150 (0 when strIsIDH is "Y").
                                     DSTxDenDet.Tables(0).Rows(intj).Item("Amount") = CDbl(DSTxDenDet.Tables(0).Rows(intj).Item("Amount")) + CDbl(dsDenom.Tables(0).Rows(inti).Item("TxnAmount"))
+                                    If strIsIDH <> "Y" Then DSTxDenDet.Tables(0).Rows(intj).Item("DenAmt") = CDbl(DSTxDenDet.Tables(0).Rows(intj).Item("DenAmt")) + CDbl(dsDenom.Tables(0).Rows(inti).Item("TxnAmount"))
 
                                 End If
                             Next

@@ -6,7 +6,7 @@ Friend Module InstLdgrPostData
     Friend Const strT As String = "OM_CSHInstLdgr", strC As String = "OM_CSHInstLdgr_can"
     Friend Const strDen As String = "<NewDataSet><Table><CyID>INR</CyID><DenAmt>500</DenAmt><RecdCnt>6</RecdCnt><RecdAmt>3000</RecdAmt><IssdCnt>6</IssdCnt><IssdAmt>3000</IssdAmt></Table></NewDataSet>"
 
-    ''' <summary>H., C., D. name the header, TBLCONTROL, TBLCONTROLDEF; strBO "acct:opr:amount[:prd[:br]],…" gives BOXML, arrSet "Table.Col=value" the other fields.</summary>
+    ''' <summary>H., C., D. name the header, TBLCONTROL, TBLCONTROLDEF; strBO "acct:opr:amount[:prd[:br[:option]]],…" gives BOXML, arrSet "Table.Col=value" the other fields.</summary>
     Friend Function FnIlRun(ByVal strCls As String, ByVal strMethod As String, ByVal strMnu As String, ByVal strTag As String, ByVal strUsr As String, ByVal strBO As String, ByVal ParamArray arrSet() As String) As String()
         Dim colVal As New Dictionary(Of String, String) From {{"H.BusnDt", "2026-12-15"}, {"H.BrID", "001"}, {"H.CyID", "INR"},
             {"H.CVType", If(strMnu = "HM4", "HM4,HS4", "")}, {"H.CshrID", strUsr}, {"H.InsGrpID", "1"}, {"C.OprBrID", "001"},
@@ -15,8 +15,8 @@ Friend Module InstLdgrPostData
         If strBO <> "" Then colVal("C.BOXML") = "<NewDataSet>" & String.Concat(strBO.Split(","c).Select(Function(s)
                 Dim p() As String = s.Split(":"c)
                 intSl += 1
-                Return vbLf & vbTab & String.Format("<ITEMDET OprID=""{1}"" AcctID=""{0}"" BrID=""{4}"" PrdID=""{3}"" CyID=""INR"" TxnAmount=""{2}"" Principal=""{2}"" Option=""TCSH"" InsGrpSlNo=""{5}"" CshrID=""{6}"" OprtnName=""op""/>",
-                    p(0), p(1), p(2), If(p.Length > 3, p(3), "SB01"), If(p.Length > 4, p(4), "001"), intSl, strUsr)
+                Return vbLf & vbTab & String.Format("<ITEMDET OprID=""{1}"" AcctID=""{0}"" BrID=""{4}"" PrdID=""{3}"" CyID=""INR"" TxnAmount=""{2}"" Principal=""{2}"" Option=""{7}"" InsGrpSlNo=""{5}"" CshrID=""{6}"" OprtnName=""op""/>",
+                    p(0), p(1), p(2), If(p.Length > 3, p(3), "SB01"), If(p.Length > 4, p(4), "001"), intSl, strUsr, If(p.Length > 5, p(5), "TCSH"))
             End Function)) & vbLf & "</NewDataSet>"
         For Each strSet As String In arrSet
             colVal(strSet.Substring(0, strSet.IndexOf("="c))) = strSet.Substring(strSet.IndexOf("="c) + 1)
@@ -86,7 +86,7 @@ Public Class InstLdgrPostTests
         Assert.Equal({3000.0, 497000.0}, {FnIlBal("TILL01"), FnIlBal("VLT001")})
         Assert.Equal("O|CSH6/6|VLT0/6", FnIlSql("SELECT (SELECT Status FROM CSH_tCashierDetls) || '|' || GROUP_CONCAT(DenType || RecdCnt || '/' || IssdCnt, '|') FROM FRW_tDenomDetl"))
         For Each strCls As String In {strT, strC}
-            Assert.Contains("CyID=""INR"" Amount=""3000""", FnDetail(FnIlRun(strCls, "FnFetchFrmDB", "HM6", "V", "U01", "")(1)).Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomDet").ToString())
+            Assert.Contains("CyID=""INR"" Amount=""3000"" DenAmt=""3000""", FnDetail(FnIlRun(strCls, "FnFetchFrmDB", "HM6", "V", "U01", "")(1)).Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomDet").ToString())
         Next
         arrRet = FnIlSet(strC, "HM7", "NC", "U01", "VLT001:32:3000:VLT01", "H.AcctID=VLT001", "H.PrdID=CSH01",
             "C.TotalXML=<ITEMDET TxnAmount=""3000""/>", "C.CSHDenmDetl_DenomXml=" & strDen)
@@ -124,6 +124,21 @@ Public Class InstLdgrPostTests
         arrRet = FnIlRun(strC, "FnDeleteFrmDB", "HM4", "D", "U01", "", "H.InsGrpID=1")
         Assert.Equal({"0", "ILP001"}, {arrRet(0), FnIlMsgs(arrRet)})
         Assert.Equal("ILP002", FnIlMsgs(FnIlRun(strT, "FnDeleteFrmDB", "HM4", "D", "U01", "", "H.InsGrpID=2")))
+    End Sub
+
+    <Theory, InlineData(strT), InlineData(strC)>
+    Public Sub SavedGroupsShowTheCashOfEveryOperationAndTheABBGrid(ByVal strCls As String)
+        FnIlSet(strCls, "HM4", "NC", "U01", "SB0001:11:100:SB01:001:TTRF,SB0001:11:700,RD0001:13:40:RD01:001:TTRF")
+        Dim arrRet() As String = FnIlRun(strCls, "FnFetchFrmDB", "HM4", "V", "U01", "")
+        Assert.Equal("<DenomDet>" & vbLf & vbTab & "<ITEMDET CyID=""INR"" Amount=""700"" DenAmt=""700"" TxnType=""TCSH""/>" & vbLf & "</DenomDet>",
+            FnDetail(arrRet(1)).Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomDet").ToString())
+        Dim strItem As String = "<NewDataSet><ITEMDET OprID=""{0}"" AcctID=""{1}"" BrID=""001"" PrdID=""SB01"" CyID=""INR"" TxnAmount=""{2}"" Option=""TCSH"" InsGrpSlNo=""{3}"" OprtnName=""op""/></NewDataSet>|"
+        FnIlSet(strCls, "HM4", "NF", "U01", "", "C.BOXML=" & String.Format(strItem, 11, "SB0002", 400, 1) & String.Format(strItem, 13, "RD0001", 40, 2))
+        arrRet = FnIlRun(strCls, "FnFetchFrmDB", "HM4", "G", "U01", "", "D.HDU_PK_ID=1", "H.CshrID=")
+        Assert.Contains("Amount=""440""", FnDetail(arrRet(1)).Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomDet").ToString())
+        FnIlSet(strCls, "HM5_ABB", "NC", "U01", "SB2001:24:700:SB01:002", "H.BrID=002")
+        arrRet = FnIlRun(strCls, "FnFetchFrmDB", "HM5_ABB", "M", "U01", "", "H.BrID=002", "H.InsGrpID=2")
+        Assert.Equal({"-1", "1"}, {arrRet(0), FnDetail(arrRet(1)).Tables("TBLCONTROL").Rows(0)("OprtnDet_GridRecCnt").ToString()})
     End Sub
 
     <Fact>
