@@ -75,8 +75,8 @@ Partial Public Class OM_CSHInstLdgr
                 strBsnsXML = Replace(strBsnsXML, "/>" & Chr(9) & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & Chr(9) & "<ITEMDET")
                 strOprtnXML = strBsnsXML.Split(CType("|", Char))
 
-                ' strBrValue is reassigned on every pass. Only the last operation's status
-                ' reaches the checks after the loop.
+                ' strBrValue is reassigned on every pass. The loop stops at the first operation
+                ' that fails, so a failure reaches the checks after the loop.
                 For inti = 0 To strOprtnXML.Length - 1         'For the Number of Operations selected 
 
                     dsHdrDet = New DataSet()
@@ -225,6 +225,7 @@ Partial Public Class OM_CSHInstLdgr
                         strBrValue(1) = StrErrMsg
                         strBrValFlg = "Y"
                     End If
+                    If strBrValue(0) <> "-1" Then Exit For
                 Next
 
                 ' This forces success and final approval for the zero-amount vault case,
@@ -396,10 +397,12 @@ Partial Public Class OM_CSHInstLdgr
                         Else
                             strCashPostValue = InstLdgr.FnUpdateInstLdgrEntry(strUniqueID, strXML, "CSH", "CSH", AllowOverride, strOprtnXML.Length + intk)
                         End If
-                        ' Inside this branch element 0 is "-1", so the pending-approval record
-                        ' is always updated after each posting. Its result becomes the status.
-                        If strColValue(0) <> "0" Then
+                        ' The pending-approval record is updated only after a successful
+                        ' posting. Its result becomes the status.
+                        If strCashPostValue(0) = "-1" Then
                             strColValue = objDalTxn.FnUpdateUnauthTxn(strUniqueID, FnRtnXMLForApprvl(dsHdrDet2.Tables(0).Rows(0).Item("OprID")))
+                        Else
+                            strColValue(0) = "0"
                         End If
 
 
@@ -413,7 +416,7 @@ Partial Public Class OM_CSHInstLdgr
                         strColValue(0) = "0"
                         strColValue(1) = StrErrMsg
                     End If
-
+                    If strColValue(0) <> "-1" Then Exit For
                 Next
                 ' Only the last posting's result is used here. Element 4 replaces the message
                 ' only when it is set.
@@ -424,10 +427,9 @@ Partial Public Class OM_CSHInstLdgr
                     strInsGrp = strCashPostValue(1)
                 Else
                     strColValue(0) = "0"
-                    ' This replaces messages gathered in the loop. When no posting ran, the
-                    ' value is Nothing, which VB treats as equal to "", so E001 is reported
-                    ' below.
-                    StrErrMsg = strCashPostValue(1)
+                    ' A failed posting gives its message. Otherwise the messages gathered in the
+                    ' loop stay, and with none E001 is reported below.
+                    If strCashPostValue(0) = "0" Then StrErrMsg = strCashPostValue(1)
                 End If
 
                 If strColValue(0) = "-1" Then

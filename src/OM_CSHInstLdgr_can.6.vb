@@ -282,8 +282,7 @@ Partial Public Class OM_CSHInstLdgr_can
 
                         Else
                             ' A failed business validation returns rows with ERRORNO, CTRL and
-                            ' VALUE. Each row becomes one VALIDATION message. The loop still
-                            ' moves on to the next chunk.
+                            ' VALUE. Each row becomes one VALIDATION message.
                             _ds = objTdll.FnXMLToDS(strResult(1), "")
                             Dim strErrctrl As String
                             For intj = 0 To _ds.Tables(0).Rows.Count - 1
@@ -295,6 +294,8 @@ Partial Public Class OM_CSHInstLdgr_can
                             strResult(1) = StrErrMsg
                             strPartPay = "Y"
                         End If
+                        ' The first chunk that fails stops the loop, so its failure is kept.
+                        If strResult(0) <> "-1" Then Exit For
                     Next
                     'To check the Cheque deposit with and without partial entries'
                     If strDraft = "Y" And strMnuId = "HM7" Then

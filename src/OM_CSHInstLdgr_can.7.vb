@@ -63,8 +63,11 @@ Partial Public Class OM_CSHInstLdgr_can
                         Else
                             strArrKeys = InstLdgr.FnUpdateInstLdgrEntry(strUniqueID, strXML, "CSH", "CSH", AllowOverride, strOprtnXML.Length + intk)
                         End If
-                        If strArrApprv(0) <> "0" Then
+                        ' The unauthorised entry is updated only after a successful posting.
+                        If strArrKeys(0) = "-1" Then
                             strArrApprv = objDalTxn.FnUpdateUnauthTxn(strUniqueID, FnRtnXMLForApprvl(CStr(dsCshXml.Tables(0).Rows(0)("OprID"))))
+                        Else
+                            strArrApprv(0) = "0"
                         End If
                     Else
                         dsValidation = objTdll.FnXMLToDS(strArrApprv(1))
@@ -80,6 +83,7 @@ Partial Public Class OM_CSHInstLdgr_can
                         strArrApprv(0) = "0"
                         strArrApprv(1) = StrErrMsg
                     End If
+                    If strArrApprv(0) <> "-1" Then Exit For
                 Next
 
                 If strArrApprv(0) = "-1" Then
@@ -91,7 +95,8 @@ Partial Public Class OM_CSHInstLdgr_can
                     strInsGrp = strArrKeys(1)
                 Else
                     strArrApprv(0) = "0"
-                    StrErrMsg = strArrKeys(1)
+                    ' Only a failed posting replaces the collected messages with its own.
+                    If strArrKeys(0) = "0" Then StrErrMsg = strArrKeys(1)
                 End If
 
                 'Insert denomination Details

@@ -127,6 +127,19 @@ Public Class InstLdgrPostTests
     End Sub
 
     <Theory, InlineData(strT), InlineData(strC)>
+    Public Sub SaveAndModifyStopAtTheFirstOperationThatFails(ByVal strCls As String)
+        Dim arrRet() As String = FnIlSet(strCls, "HM4", "NC", "U01", "SB0001:11:-5,SB0002:11:100")
+        Assert.Equal({"0", "V002", "0"}, {arrRet(0), FnIlMsgs(arrRet), FnIlSql("SELECT COUNT(*) FROM CSH_tInstLdgrHdr")})
+        FnIlSql("UPDATE FRW_tApprvMnu SET ChkrReq = 'Y' WHERE MnuID = 'HM4'")
+        FnIlSet(strCls, "HM4", "NC", "U01", "SB0001:11:300")
+        arrRet = FnIlSet(strCls, "HM4", "MC", "U01", "SB0001:11:-5,SB0002:11:50")
+        Assert.Equal({"0", "V002"}, {arrRet(0), FnIlMsgs(arrRet)})
+        arrRet = FnIlSet(strCls, "HM4", "MC", "U01", "", "C.BOXML=<NewDataSet><ITEMDET OprID=""11"" AcctID=""SB0001"" BrID=""001"" PrdID=""SB01"" CyID=""USD"" TxnAmount=""50""/></NewDataSet>")
+        Assert.Equal({"0", "V097"}, {arrRet(0), FnIlMsgs(arrRet)})
+        Assert.Equal({"SB0001 300.0", 3000.0}, {FnIlSql("SELECT GROUP_CONCAT(AcctID || ' ' || TxnAmount) FROM CSH_tInstLdgrHdr"), FnIlBal("SB0002")})
+    End Sub
+
+    <Theory, InlineData(strT), InlineData(strC)>
     Public Sub SavedGroupsShowTheCashOfEveryOperationAndTheABBGrid(ByVal strCls As String)
         FnIlSet(strCls, "HM4", "NC", "U01", "SB0001:11:100:SB01:001:TTRF,SB0001:11:700,RD0001:13:40:RD01:001:TTRF")
         Dim arrRet() As String = FnIlRun(strCls, "FnFetchFrmDB", "HM4", "V", "U01", "")
