@@ -81,12 +81,13 @@ Partial Public Class OM_CSHInstLdgr
                             strInsGrp = arrayForInstrLdgr(1)
                             dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("InsGrpID") = arrayForInstrLdgr(1)
                             strXML = objXMLMsg.FuncSetXMLString(ColnEntVar, dsCsh, StrErrMsg)
-                            ' strRetArr(0) is overwritten on every pass, so the checks after the
-                            ' loop see only the last item's result.
+                            ' strRetArr(0) is overwritten on every pass; the first item that
+                            ' fails stops the loop, so the checks after it see that failure.
                             strRetArr(0) = "-1"
                         Else
                             strRetArr(0) = "0"
                             StrErrMsg = arrayForInstrLdgr(1)
+                            Exit For
                         End If
                     Next
                     If strRetArr(0) = "-1" And strMnuId = "HM7" Then

@@ -184,8 +184,10 @@ Partial Public Class OM_CSHInstLdgr_can
                             strXML = objXMLMsg.FuncSetXMLString(ColnEntVar, dsCsh, StrErrMsg)
                             strArrValidation(0) = "-1"
                         Else
+                            ' The first item that fails stops the loop, so its failure is kept.
                             strArrValidation(0) = "0"
                             StrErrMsg = strArrKeys(1)
+                            Exit For
                         End If
                     Next
                     ' HM7 updates the status of existing cash detail rows, while HM6 inserts new
