@@ -27,14 +27,14 @@ Public Class InstLdgrFetchTests
 
     <Fact>
     Public Sub PaymentBeyondThePreviousPendingReducesTheCurrentAndChargesApply()
-        FnIlSql("INSERT INTO SAM_tAcctChrg VALUES ('001', 'RD01', 'RD0001', 'TCSH', 'SVC', 1000, '2026-12-01'); INSERT INTO SAM_tPrdChrg VALUES ('RD01', 'SVC', 'Service', 'F', 15, '1')")
+        FnIlSql(strRDChrg)
         FnIlSet(strT, "HM4", "NC", "U01", "LN0001:12:1500:LN01,RD0001:13:1500:RD01", "C.CSHDenmDetl_DenomXml=" & strDen)
         Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip()
         For Each strCls As String In {strT, strC}
             Dim arrRet() As String = FnIlRun(strCls, "FnFetchFrmDB", "HM4", "M", "U01", "")
             Dim dtApp As DataTable = objTdll.FnXMLToDS(FnCol(arrRet, "TBLCONTROL", "ActualApp")).Tables(0)
-            Assert.Equal({"500", "515", "2015"}, {CStr(dtApp.Select("AcctID = 'LN0001' AND OptnTypeID = '1'")(0)("PendAmt")),
-                CStr(dtApp.Select("AcctID = 'RD0001' AND OptnTypeID = '1'")(0)("PendAmt")), CStr(dtApp.Select("AcctID = 'RD0001' AND OptnTypeID = '1'")(0)("OverDueAmt"))})
+            Dim drRD As DataRow = dtApp.Select("AcctID = 'RD0001' AND OptnTypeID = '1'")(0)
+            Assert.Equal({"500", "515", "2015"}, {CStr(dtApp.Select("AcctID = 'LN0001' AND OptnTypeID = '1'")(0)("PendAmt")), CStr(drRD("PendAmt")), CStr(drRD("OverDueAmt"))})
             Assert.True(objTdll.FnXMLToDS(FnCol(arrRet, "TBLCONTROL", "PendingApp")).Tables("ApprRec").Columns.Contains("PendAmt"))
         Next
         FnIlSql("DELETE FROM SAM_tPrdChrg WHERE PrdID = 'RD01'")

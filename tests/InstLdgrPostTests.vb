@@ -4,6 +4,8 @@ Imports TTDataAccess.FRW.TTDataAccess
 
 Friend Module InstLdgrPostData
     Friend Const strT As String = "OM_CSHInstLdgr", strC As String = "OM_CSHInstLdgr_can"
+    ''' <summary>A flat service charge of 15 on RD0001, due under its instalment (option type 1).</summary>
+    Friend Const strRDChrg As String = "INSERT INTO SAM_tAcctChrg VALUES ('001', 'RD01', 'RD0001', 'TCSH', 'SVC', 1000, '2026-12-01'); INSERT INTO SAM_tPrdChrg VALUES ('RD01', 'SVC', 'Service', 'F', 15, '1')"
     Friend Const strDen As String = "<NewDataSet><Table><CyID>INR</CyID><DenAmt>500</DenAmt><RecdCnt>6</RecdCnt><RecdAmt>3000</RecdAmt><IssdCnt>6</IssdCnt><IssdAmt>3000</IssdAmt></Table></NewDataSet>"
 
     ''' <summary>H., C., D. name the header, TBLCONTROL, TBLCONTROLDEF; strBO "acct:opr:amount[:prd[:br[:option]]],…" gives BOXML, arrSet "Table.Col=value" the other fields.</summary>
