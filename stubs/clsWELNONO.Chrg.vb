@@ -1,5 +1,6 @@
 ' Stand-in for the bank's common data module (WELNONO.DAL_WELNONO.clsWELNONO): the settlement
-' charges of an account (SAM_tAcctChrg), with the time each has run until the business date.
+' charges of an account (SAM_tAcctChrg), with the time each has run until the business date
+' (yyyy-MM-dd or dd-MM-yyyy).
 Imports TTDataAccess.FRW.TTDataAccess
 
 Namespace WELNONO.DAL_WELNONO
@@ -9,7 +10,7 @@ Namespace WELNONO.DAL_WELNONO
             Dim dsChrg As DataSet = New DAComCon().FuncExecuteDataSet(strUniqueID, "SELECT PrdChrgID, Amt, FrmDt FROM SAM_tAcctChrg WHERE BrID = @p0 AND PrdID = @p1 AND AcctID = @p2 AND SetlmntID = @p3",
                 strBrID, strPrdID, strAcctID, strSetlmntID)
             If dsChrg.Tables(0).Rows.Count = 0 Then Return ""
-            Dim dtTo As Date = Date.Parse(strBusnDt, Globalization.CultureInfo.InvariantCulture)
+            Dim dtTo As Date = Date.ParseExact(strBusnDt, {"yyyy-MM-dd", "dd-MM-yyyy"}, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None)
             For Each strCol As String In {"Yrs", "Mnths", "Days", "CalcDays"}
                 dsChrg.Tables(0).Columns.Add(strCol, GetType(String))
             Next

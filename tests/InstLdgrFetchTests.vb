@@ -46,11 +46,15 @@ Public Class InstLdgrFetchTests
     <Fact>
     Public Sub CheckerOpensTheWaitingGroupAndHistoryAndDraftOpen()
         FnIlSql("UPDATE FRW_tApprvMnu SET ChkrReq = 'Y' WHERE MnuID = 'HM4'")
-        FnIlSet(strT, "HM4", "NC", "U01", "SB0001:11:100")
-        Dim arrRet() As String = FnIlRun(strC, "FnFetchFrmDB", "HM4", "U", "U02", "", "D.HDU_PK_ID=1", "H.CshrID=", "H.InsGrpID=")
-        Assert.Equal("-1", arrRet(0))
-        Assert.Equal({"1", "SB0001", "U01", "CUS01", "U"}, {FnCol(arrRet, "CSH_tInstLdgrHdr", "InsGrpID"), FnCol(arrRet, "CSH_tInstLdgrHdr", "AcctID"), FnCol(arrRet, "CSH_tInstLdgrHdr", "CshrID"),
-            FnCol(arrRet, "TBLCONTROL", "CusID"), FnEntVal(arrRet(1), "EVRECSTATUS")})
+        FnIlSet(strT, "HM4", "NC", "U01", "SB0002:11:100,LN0001:12:200:LN01")
+        Dim arrRet() As String = Nothing
+        For Each strCls As String In {strT, strC}
+            arrRet = FnIlRun(strCls, "FnFetchFrmDB", "HM4", "U", "U02", "", "D.HDU_PK_ID=1", "H.CshrID=", "H.InsGrpID=")
+            Assert.Equal("-1", arrRet(0))
+            Assert.Equal({"1", "LN0001", "U01", "CUS01", "U"}, {FnCol(arrRet, "CSH_tInstLdgrHdr", "InsGrpID"), FnCol(arrRet, "CSH_tInstLdgrHdr", "AcctID"), FnCol(arrRet, "CSH_tInstLdgrHdr", "CshrID"),
+                FnCol(arrRet, "TBLCONTROL", "CusID"), FnEntVal(arrRet(1), "EVRECSTATUS")})
+            Assert.Contains("AcctID=""LN0001"" PrdID=""LN01"" BrID=""001"" OptnTypeID=""5"" OverDueAmt=""118.36""", FnCol(arrRet, "TBLCONTROL", "ActualApp"))
+        Next
         FnIlSet(strT, "HM4", "A", "U02", "SB0001:11:100", "H.CshrID=U01")
         arrRet = FnIlRun(strT, "FnFetchFrmDB", "HM4", "H", "U02", "")
         Assert.Equal("-1", arrRet(0))
