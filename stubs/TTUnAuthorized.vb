@@ -41,7 +41,7 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
         ''' <summary>Replaces the screen XML of the waiting entry; (0) "-1" where one waits, else "0".</summary>
         Public Function FnUpdateUnAuth(ByVal strUniqueID As String, ByVal strMnuID As String, ByVal strKeyVal As String, ByVal strBrID As String, ByVal strRemarks As String, ByVal strXml As String, ByVal strCrtdBy As String, ByVal strCrtdDt As String) As String()
             Try
-                Return FnSetStatus(strUniqueID, "Remarks = @p3, ScrXml = @p4, CrtdBy = @p5, CrtdDt = @p6", strMnuID, strKeyVal, strBrID, strRemarks, strXml, strCrtdBy, strCrtdDt)
+                Return FnUpdateWaiting(strUniqueID, "Remarks = @p3, ScrXml = @p4, CrtdBy = @p5, CrtdDt = @p6", strMnuID, strKeyVal, strBrID, strRemarks, strXml, strCrtdBy, strCrtdDt)
             Catch ex As Exception
                 Throw
             End Try
@@ -68,7 +68,7 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
         ''' <summary>Marks the waiting entry rejected; (0) "-1" where one waited, else "0".</summary>
         Public Function FnReject(ByVal strUniqueID As String, ByVal strMnuID As String, ByVal strKeyVal As String, ByVal strBrID As String) As String()
             Try
-                Return FnSetStatus(strUniqueID, "Status = 'R'", strMnuID, strKeyVal, strBrID)
+                Return FnUpdateWaiting(strUniqueID, "Status = 'R'", strMnuID, strKeyVal, strBrID)
             Catch ex As Exception
                 Throw
             End Try
@@ -77,7 +77,7 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
         ''' <summary>Takes the approved entry out of the queue (kept as Status 'A'); (0) "-1" where one waited.</summary>
         Public Function FnDeleteUnAuth(ByVal strUniqueID As String, ByVal strMnuID As String, ByVal strKeyVal As String, ByVal strBrID As String) As String()
             Try
-                Return FnSetStatus(strUniqueID, "Status = 'A'", strMnuID, strKeyVal, strBrID)
+                Return FnUpdateWaiting(strUniqueID, "Status = 'A'", strMnuID, strKeyVal, strBrID)
             Catch ex As Exception
                 Throw
             End Try
@@ -93,7 +93,7 @@ Namespace WELNONOFRW.FRW.TTUnAuthorized
             End Try
         End Function
 
-        Private Function FnSetStatus(ByVal strUniqueID As String, ByVal strSet As String, ByVal ParamArray arrVal() As Object) As String()
+        Private Function FnUpdateWaiting(ByVal strUniqueID As String, ByVal strSet As String, ByVal ParamArray arrVal() As Object) As String()
             Dim intRows As Integer = objDA.FuncExecuteNonQuery(strUniqueID, "UPDATE FRW_tUnAuth SET " & strSet & " WHERE MnuID = @p0 AND KeyVal = @p1 AND BrID = @p2 AND Status = 'U'", arrVal)
             Return New String() {If(intRows > 0, "-1", "0"), "", ""}
         End Function
