@@ -1,7 +1,8 @@
 ' Stand-in for the framework's maker-checker queue (WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized):
-' the instrument-ledger groups that wait for a checker, in FRW_tUnAuthTxn. Each call gets the approval
-' XML (NewDataSet/HeaderDetail: ScrID = menu, OprtnID, a "|"-joined list on approve and reject,
-' BrID, InsGrpID, BusnDt, TxnSrc, CrtdDt, CrtdBy); an entry is the group of a branch and day.
+' the instrument-ledger groups that wait for a checker, in FRW_tUnAuthTxn. Each call but
+' FnGETUnAuthTXN (an entry's id) gets the approval XML (NewDataSet/HeaderDetail: ScrID = menu,
+' OprtnID, a "|"-joined list on approve and reject, BrID, InsGrpID, BusnDt, TxnSrc, CrtdDt, CrtdBy);
+' an entry is the group of a branch and day.
 Namespace WELNONOFRW.FRW.TTUnAuthorized
     Partial Public Class TTUnAuthorized
         Private Const strTxnWhere As String = " WHERE BrID = @p0 AND InsGrpID = @p1 AND BusnDt = @p2"
