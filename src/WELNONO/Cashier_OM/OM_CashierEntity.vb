@@ -139,7 +139,6 @@ Public Class OM_CashierEntity
     Dim objxml As New clsXMLMessage
     Dim objsys As New DAL_WELNONO.clsWELNONO
     Dim objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
-    Dim objtheysdll As New StrManip
     Dim objdraft As New DAL_Draft
     Dim objuna As New TTUnAuthorized
     Dim objtxn As New DAComCon
@@ -242,7 +241,7 @@ Public Class OM_CashierEntity
                     FnAssignToDS(dsby, "CrtdDt", strCrtdDt)
                     FnAssignToDS(dsby, "CrtdBy", strCrtdBy)
                     FnAssignToDS(dsby, "Reject", "N")
-                    StrLclRet = objdal.FuncsCSHInsCashMasDet(struniqueid, objtheysdll.FnDSToXML(dsby), strval, AllowOverride)
+                    StrLclRet = objdal.FuncsCSHInsCashMasDet(struniqueid, objtll.FnDSToXML(dsby), strval, AllowOverride)
                     If StrLclRet(0) = "-1" Then
                         ' The unauthorised entry stores the whole screen dataset, including
                         ' TBLCONTROL. This lets the approve path rebuild ds from it and still set
@@ -356,7 +355,7 @@ Public Class OM_CashierEntity
                     dsby = ds.Copy
                     FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                     FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
-                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(dsby), AllowOverride, strval, strAppVal)
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strval, strAppVal)
                 Else
                     strscreenxml = objtll.FnDSToXML(ds)
                     ' A "0" from this fetch updates the record and inserts new unauthorised
@@ -370,7 +369,7 @@ Public Class OM_CashierEntity
                         dsby = ds.Copy
                         FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                         FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
-                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(dsby), AllowOverride, strstatus, strRej)
+                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strstatus, strRej)
                         ' Unauthorised entries are written only when the update did not return
                         ' "0".
                         If StrLclRet(0) <> "0" Then
@@ -404,7 +403,7 @@ Public Class OM_CashierEntity
                         strstatus = "Y"
                         strRej = "N"
                         dsby = ds.Copy
-                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(dsby), AllowOverride, strstatus, strRej)
+                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strstatus, strRej)
                         If StrLclRet(0) <> "0" Then
                             StrLclRet = objuna.FnUpdateUnAuth(struniqueid, strscreen, strScrMnVal, strBrID, "", strscreenxml, strCrtdBy, strCrtdDt)
                         End If
@@ -498,8 +497,8 @@ Public Class OM_CashierEntity
                     ' That XML becomes ds, and every other column of the row is appended to
                     ' ds.Tables(0) as an extra field. For example, a row with the XML plus two
                     ' columns adds those two columns before the update.
-                    dssupd = objtheysdll.FnXMLToDS(StrLclRet(1))
-                    ds1 = objtheysdll.FnXMLToDS(dssupd.Tables(0).Rows(0).Item(0))
+                    dssupd = objtll.FnXMLToDS(StrLclRet(1))
+                    ds1 = objtll.FnXMLToDS(dssupd.Tables(0).Rows(0).Item(0))
                     ds = ds1.Copy()
                     For i = 1 To dssupd.Tables(0).Columns.Count - 1
                         ' FnAssignToDS adds a new column each time. If a stored column's name
@@ -510,7 +509,7 @@ Public Class OM_CashierEntity
                     objdal.ScrXmlSchema = _ScrXmlSchema
                     strval = strmode
                     strUpdApprove = "Y"
-                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(ds), AllowOverride, strval, strUpdApprove)
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strval, strUpdApprove)
                     ' Each step runs only when the previous one returned "-1". First the record is
                     ' updated as approved, then the balance row is inserted for branch, product
                     ' and account on the business date, then the unauthorised entry is removed.
@@ -563,7 +562,7 @@ Public Class OM_CashierEntity
                 ' The record is updated only when a waiting entry was rejected; commit or rollback
                 ' is decided by the last result.
                 If StrLclRet(0) = "-1" Then
-                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(ds), AllowOverride, strval, strstatus)
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strval, strstatus)
                 End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
@@ -594,7 +593,7 @@ Public Class OM_CashierEntity
                 strtxnflag = "Y"
                 ' Mode "D" goes through the same update routine with "D","N" rather than through
                 ' FnDeleteFrmDB.
-                StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(ds), AllowOverride, strval, strstatus)
+                StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strval, strstatus)
 
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
@@ -659,7 +658,7 @@ Public Class OM_CashierEntity
                 dsnew = New DataSet
                 StrLclRet = objdal.Fn_CSH_sSelRecStatEnt(struniqueid, strBrID, strcashid, strCyID)
                 If StrLclRet(0) <> "0" Then
-                    dsnew = objtheysdll.FnXMLToDS(StrLclRet(1))
+                    dsnew = objtll.FnXMLToDS(StrLclRet(1))
                     objWELNONOGEN.FnChngEntColValues(colnEntVar, "evRecModifiedStatus", dsnew.Tables(0).Rows(0).Item("SendToEdit"))
                     objWELNONOGEN.FnChngEntColValues(colnEntVar, "evModifiedBy", dsnew.Tables(0).Rows(0).Item("LstModBy"))
                     objWELNONOGEN.FnChngEntColValues(colnEntVar, "evModifiedDate", dsnew.Tables(0).Rows(0).Item("LstModDt"))
@@ -748,8 +747,8 @@ Public Class OM_CashierEntity
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
 
                 ElseIf StrLclRet(0) <> "0" Then
-                    dss = objtheysdll.FnXMLToDS(StrLclRet(1))
-                    DsDraftMst = objtheysdll.FnXMLToDS(dss.Tables(0).Rows(0).Item(0))
+                    dss = objtll.FnXMLToDS(StrLclRet(1))
+                    DsDraftMst = objtll.FnXMLToDS(dss.Tables(0).Rows(0).Item(0))
                     ' Columns are copied by ordinal. The stored XML's first table must therefore
                     ' have at least as many columns as the screen table, in the same order.
                     For i As Integer = 0 To ds.Tables(0).Columns.Count - 1
@@ -1005,7 +1004,7 @@ Public Class OM_CashierEntity
             strDatetime = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evDateTime")
             struniqueid = strscreen & strCrtdBy & strDatetime
             ds = objsys.FnRtnListItem(struniqueid, strpurpose, colparam, Nothing)
-            Return objtheysdll.FnDSToXML(ds)
+            Return objtll.FnDSToXML(ds)
         Catch ex As Exception
             Throw
         End Try
@@ -1043,7 +1042,7 @@ Public Class OM_CashierEntity
             ' An empty result leaves DBrId as received.
             If StrLclRet(0) <> "" Then
                 ds1 = New DataSet
-                ds1 = objtheysdll.FnXMLToDS(StrLclRet(0))
+                ds1 = objtll.FnXMLToDS(StrLclRet(0))
                 dsDraft.Tables("CSH_tCashierEntity").Rows(0).Item("DBrId") = ds1.Tables(0).Rows(0).Item("BrName")
             End If
 
