@@ -52,7 +52,7 @@ Public Class OM_CashierEntity
             _ScrXmlSchema = Value
         End Set
     End Property
-    Dim dss As DataSet
+    Dim dsUnAuth As DataSet
     Dim dt As New DataTable
     Dim strscreenxml As String
     Dim strconn As String
@@ -678,8 +678,8 @@ Public Class OM_CashierEntity
                 End If
                 objxml.FuncGetXMLString(StrLclRet(1), colnEntVar, ds, strerrmsg, _ScrXmlSchema)
 
-                dss = New DataSet
-                Dim DsDraftMst As New DataSet
+                dsUnAuth = New DataSet
+                Dim DsUnAuthMst As New DataSet
                 StrLclRet = objuna.FnChkApprv(struniqueid, strscreen)
                 objsys.FnReturnRecStatusEnt(struniqueid, strLang, strscreen, strScrMnVal, colnEntVar, strmode, strBrID, "Y", "N")
                 ' With direct approval, the approved record is returned for editing at once.
@@ -747,12 +747,12 @@ Public Class OM_CashierEntity
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
 
                 ElseIf StrLclRet(0) <> "0" Then
-                    dss = objtll.FnXMLToDS(StrLclRet(1))
-                    DsDraftMst = objtll.FnXMLToDS(dss.Tables(0).Rows(0).Item(0))
+                    dsUnAuth = objtll.FnXMLToDS(StrLclRet(1))
+                    DsUnAuthMst = objtll.FnXMLToDS(dsUnAuth.Tables(0).Rows(0).Item(0))
                     ' Columns are copied by ordinal. The stored XML's first table must therefore
                     ' have at least as many columns as the screen table, in the same order.
                     For i As Integer = 0 To ds.Tables(0).Columns.Count - 1
-                        ds.Tables(0).Rows(0).Item(i) = DsDraftMst.Tables(0).Rows(0).Item(i)
+                        ds.Tables(0).Rows(0).Item(i) = DsUnAuthMst.Tables(0).Rows(0).Item(i)
                     Next
                     If ds.Tables(0).Rows.Count > 0 Then
                         StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
@@ -891,8 +891,8 @@ Public Class OM_CashierEntity
 
                 ' The pending entry is returned as stored, not merged with the request.
                 StrLclRet = objuna.FnGETUnAuth(struniqueid, strPKID)
-                dss = objtll.FnXMLToDS(StrLclRet(1))
-                dsnew = objtll.FnXMLToDS(dss.Tables(0).Rows(0).Item(0))
+                dsUnAuth = objtll.FnXMLToDS(StrLclRet(1))
+                dsnew = objtll.FnXMLToDS(dsUnAuth.Tables(0).Rows(0).Item(0))
                 objsys.FnReturnRecStatusEnt(struniqueid, strLang, strscreen, strScrMnVal, colnEntVar, strmode, strBrID, "N", "N")
                 dsnew.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, dsnew, strerrmsg)
