@@ -349,13 +349,13 @@ Public Class OM_CashierEntity
                 ' With direct approval, the update passes "N","N" and stamps LSTMODDT and LSTMODBY
                 ' on a copy. The other paths pass "Y","N" and keep the change for authorisation.
                 If StrLclRet(0) = "0" Then
-                    Dim strval, strAppVal As String
-                    strval = "N"
+                    Dim strUpdMode, strAppVal As String
+                    strUpdMode = "N"
                     strAppVal = "N"
                     dsby = ds.Copy
                     FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                     FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
-                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strval, strAppVal)
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strUpdMode, strAppVal)
                 Else
                     strscreenxml = objtll.FnDSToXML(ds)
                     ' A "0" from this fetch updates the record and inserts new unauthorised
@@ -363,13 +363,13 @@ Public Class OM_CashierEntity
                     ' entry through FnUpdateUnAuth with the current screen XML.
                     StrRet = objuna.FnFetchFrmUnAuth(struniqueid, strscreen, strScrMnVal, strBrID)
                     If StrRet(0) = "0" Then
-                        Dim strRej, strstatus As String
-                        strstatus = "Y"
-                        strRej = "N"
+                        Dim strAppVal, strUpdMode As String
+                        strUpdMode = "Y"
+                        strAppVal = "N"
                         dsby = ds.Copy
                         FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                         FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
-                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strstatus, strRej)
+                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strUpdMode, strAppVal)
                         ' Unauthorised entries are written only when the update did not return
                         ' "0".
                         If StrLclRet(0) <> "0" Then
@@ -399,11 +399,11 @@ Public Class OM_CashierEntity
                             End If
                         End If
                     Else
-                        Dim strstatus, strRej As String
-                        strstatus = "Y"
-                        strRej = "N"
+                        Dim strUpdMode, strAppVal As String
+                        strUpdMode = "Y"
+                        strAppVal = "N"
                         dsby = ds.Copy
-                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strstatus, strRej)
+                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strUpdMode, strAppVal)
                         If StrLclRet(0) <> "0" Then
                             StrLclRet = objuna.FnUpdateUnAuth(struniqueid, strscreen, strScrMnVal, strBrID, "", strscreenxml, strCrtdBy, strCrtdDt)
                         End If
@@ -492,7 +492,7 @@ Public Class OM_CashierEntity
                 ' are reported as P014, P007, P010 and P008 and are mapped to "-1", so those
                 ' outcomes commit rather than roll back.
                 If StrLclRet(0) = "1" Then
-                    Dim i As Integer, strval, strUpdApprove As String
+                    Dim i As Integer, strUpdApprove As String
                     ' StrLclRet(1) holds a table whose first column carries the stored screen XML.
                     ' That XML becomes ds, and every other column of the row is appended to
                     ' ds.Tables(0) as an extra field. For example, a row with the XML plus two
@@ -507,9 +507,8 @@ Public Class OM_CashierEntity
                         FnAssignToDS(ds, dssupd.Tables(0).Columns(i).ToString, dssupd.Tables(0).Rows(0).Item(i))
                     Next
                     objdal.ScrXmlSchema = _ScrXmlSchema
-                    strval = strmode
                     strUpdApprove = "Y"
-                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strval, strUpdApprove)
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strmode, strUpdApprove)
                     ' Each step runs only when the previous one returned "-1". First the record is
                     ' updated as approved, then the balance row is inserted for branch, product
                     ' and account on the business date, then the unauthorised entry is removed.
@@ -553,16 +552,16 @@ Public Class OM_CashierEntity
                 '</APPROVE_MODULE>
             ElseIf strmode = "R" Then
                 '<REJECT_MODULE>
-                Dim strval, strstatus As String
-                strval = "R"
-                strstatus = "N"
+                Dim strUpdMode, strAppVal As String
+                strUpdMode = "R"
+                strAppVal = "N"
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflag = "Y"
                 StrLclRet = objuna.FnReject(struniqueid, strscreen, strScrMnVal, strBrID)
                 ' The record is updated only when a waiting entry was rejected; commit or rollback
                 ' is decided by the last result.
                 If StrLclRet(0) = "-1" Then
-                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strval, strstatus)
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strUpdMode, strAppVal)
                 End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
@@ -586,14 +585,14 @@ Public Class OM_CashierEntity
 
             ElseIf strmode = "D" Then
                 '<DELETE_MODULE>
-                Dim strval, strstatus As String
-                strval = "D"
-                strstatus = "N"
+                Dim strUpdMode, strAppVal As String
+                strUpdMode = "D"
+                strAppVal = "N"
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflag = "Y"
                 ' Mode "D" goes through the same update routine with "D","N" rather than through
                 ' FnDeleteFrmDB.
-                StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strval, strstatus)
+                StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strUpdMode, strAppVal)
 
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
