@@ -192,7 +192,7 @@ Public Class OM_CashierEntity
                 ' FnAccvald changed before the save.
                 objxml.FuncGetXMLString(StrLclRet(1), colnEntVar, ds, strerrmsg, _ScrXmlSchema)
                 objdal.ScrXmlSchema = _ScrXmlSchema
-                Dim strval, strcashid As String
+                Dim strApprove, strcashid As String
                 strcashid = ds.Tables(0).Rows(0).Item("CashierID")
 
                 ' CODE TO CHECK SI ACCT ID ASSOCIATED WITH SOMEOTHER CASHIER -- START
@@ -229,25 +229,25 @@ Public Class OM_CashierEntity
                     FnAssignToDS(dsby, "LstApprvdDt", strCrtdDt)
                     ' "AUTO" marks a record approved without a separate checker.
                     FnAssignToDS(dsby, "LstApprvdBy", "AUTO")
-                    strval = "Y"
+                    strApprove = "Y"
                     'Inserting into Approved table
-                    StrLclRet = objdal.FuncsCSHInsCashMasDet(struniqueid, objxml.FuncSetXMLString(colnEntVar, dsby, strerrmsg), strval, AllowOverride)
+                    StrLclRet = objdal.FuncsCSHInsCashMasDet(struniqueid, objxml.FuncSetXMLString(colnEntVar, dsby, strerrmsg), strApprove, AllowOverride)
                 Else
                     'Inserting into Draft table
                     dsby = ds.Copy
-                    strval = "N"
+                    strApprove = "N"
                     FnAssignToDS(dsby, "SendToEdit", "Y")
                     FnAssignToDS(dsby, "Approve", "N")
                     FnAssignToDS(dsby, "CrtdDt", strCrtdDt)
                     FnAssignToDS(dsby, "CrtdBy", strCrtdBy)
                     FnAssignToDS(dsby, "Reject", "N")
-                    StrLclRet = objdal.FuncsCSHInsCashMasDet(struniqueid, objtll.FnDSToXML(dsby), strval, AllowOverride)
+                    StrLclRet = objdal.FuncsCSHInsCashMasDet(struniqueid, objtll.FnDSToXML(dsby), strApprove, AllowOverride)
                     If StrLclRet(0) = "-1" Then
                         ' The unauthorised entry stores the whole screen dataset, including
                         ' TBLCONTROL. This lets the approve path rebuild ds from it and still set
                         ' OprBrId there.
                         strScrChangXML = objtll.FnDSToXML(ds)
-                        If strval = "Y" Then
+                        If strApprove = "Y" Then
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P020", "PROCESS", objtll.FNReadResource("P020", strLang, "MSG"))
                         Else
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objtll.FNReadResource("P006", strLang, "MSG"))
@@ -297,7 +297,7 @@ Public Class OM_CashierEntity
                     End If
                 End If
                 If StrLclRet(0) = "-1" Then
-                    If strval = "Y" Then
+                    If strApprove = "Y" Then
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P020", "PROCESS", objtll.FNReadResource("P020", strLang, "MSG"))
                     End If
                     objtxn.FuncCommitTransaction(struniqueid)
