@@ -822,7 +822,6 @@ Public Class OM_CashierEntity
                     ' screen's control data, and TBLCONTROL exists for OprBrId below.
                     dt = ds.Tables("TBLCONTROLDEF").Copy()
                     dssel.Tables.Add(dt)
-                    dt = New DataTable
                     dt = ds.Tables("TBLCONTROL").Copy()
                     dssel.Tables.Add(dt)
 
@@ -909,7 +908,6 @@ Public Class OM_CashierEntity
                 FnAssignToDS(dsobj, "DAcctID", "")
                 dt = ds.Tables("TBLCONTROLDEF").Copy()
                 dsobj.Tables.Add(dt)
-                dt = New DataTable
                 dt = ds.Tables("TBLCONTROL").Copy()
                 dsobj.Tables.Add(dt)
                 objsys.FnReturnRecStatusEnt(struniqueid, strLang, strscreen, strScrMnVal, colnEntVar, strmode, strBrID, "N", "N")
@@ -1040,7 +1038,6 @@ Public Class OM_CashierEntity
             StrLclRet(0) = objBLBusnVal.Fn_sSelBrName(struniqueid, dsDraft.Tables(0).Rows(0).Item("BrId"))
             ' An empty result leaves DBrId as received.
             If StrLclRet(0) <> "" Then
-                ds1 = New DataSet
                 ds1 = objtll.FnXMLToDS(StrLclRet(0))
                 dsDraft.Tables("CSH_tCashierEntity").Rows(0).Item("DBrId") = ds1.Tables(0).Rows(0).Item("BrName")
             End If
