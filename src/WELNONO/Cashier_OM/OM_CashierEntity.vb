@@ -413,12 +413,10 @@ Public Class OM_CashierEntity
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P001", "Process", objtll.FNReadResource("P001", strLang, "MSG"))
-                    StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                     StrLclRet(0) = "-1"
                 Else
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
-                    StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                 End If
                 If StrLclRet(0) = "-1" Then
@@ -446,7 +444,6 @@ Public Class OM_CashierEntity
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
                 End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
-                StrLclRet(1) = strerrmsg
                 StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                 If StrLclRet(0) = "-1" Then
                     objtxn.FuncCommitTransaction(struniqueid)
@@ -472,7 +469,6 @@ Public Class OM_CashierEntity
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
                 End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
-                StrLclRet(1) = strerrmsg
                 StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                 If StrLclRet(0) = "-1" Then
                     objtxn.FuncCommitTransaction(struniqueid)
@@ -566,11 +562,9 @@ Public Class OM_CashierEntity
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P004", "Process", objtll.FNReadResource("P004", strLang, "MSG"))
-                    StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                 Else
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
-                    StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
 
                 End If
