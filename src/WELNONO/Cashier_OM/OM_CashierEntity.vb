@@ -414,7 +414,6 @@ Public Class OM_CashierEntity
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P001", "Process", objtll.FNReadResource("P001", strLang, "MSG"))
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
-                    StrLclRet(0) = "-1"
                 Else
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
@@ -439,7 +438,6 @@ Public Class OM_CashierEntity
 
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P005", "PROCESS", objtll.FNReadResource("P005", strLang, "MSG"))
-                    StrLclRet(0) = "-1"
                 Else
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
                 End If
@@ -464,7 +462,6 @@ Public Class OM_CashierEntity
 
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P005", "PROCESS", objtll.FNReadResource("P005", strLang, "MSG"))
-                    StrLclRet(0) = "-1"
                 Else
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
                 End If
