@@ -52,7 +52,7 @@ Public Class OM_CashierEntity
             _ScrXmlSchema = Value
         End Set
     End Property
-    Dim dss As DataSet
+    Dim dsUnAuth As DataSet
     Dim dt As New DataTable
     Dim strscreenxml As String
     Dim strconn As String
@@ -139,7 +139,6 @@ Public Class OM_CashierEntity
     Dim objxml As New clsXMLMessage
     Dim objsys As New DAL_WELNONO.clsWELNONO
     Dim objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
-    Dim objtheysdll As New StrManip
     Dim objdraft As New DAL_Draft
     Dim objuna As New TTUnAuthorized
     Dim objtxn As New DAComCon
@@ -193,7 +192,7 @@ Public Class OM_CashierEntity
                 ' FnAccvald changed before the save.
                 objxml.FuncGetXMLString(StrLclRet(1), colnEntVar, ds, strerrmsg, _ScrXmlSchema)
                 objdal.ScrXmlSchema = _ScrXmlSchema
-                Dim strval, strcashid As String
+                Dim strApprove, strcashid As String
                 strcashid = ds.Tables(0).Rows(0).Item("CashierID")
 
                 ' CODE TO CHECK SI ACCT ID ASSOCIATED WITH SOMEOTHER CASHIER -- START
@@ -230,25 +229,25 @@ Public Class OM_CashierEntity
                     FnAssignToDS(dsby, "LstApprvdDt", strCrtdDt)
                     ' "AUTO" marks a record approved without a separate checker.
                     FnAssignToDS(dsby, "LstApprvdBy", "AUTO")
-                    strval = "Y"
+                    strApprove = "Y"
                     'Inserting into Approved table
-                    StrLclRet = objdal.FuncsCSHInsCashMasDet(struniqueid, objxml.FuncSetXMLString(colnEntVar, dsby, strerrmsg), strval, AllowOverride)
+                    StrLclRet = objdal.FuncsCSHInsCashMasDet(struniqueid, objxml.FuncSetXMLString(colnEntVar, dsby, strerrmsg), strApprove, AllowOverride)
                 Else
                     'Inserting into Draft table
                     dsby = ds.Copy
-                    strval = "N"
+                    strApprove = "N"
                     FnAssignToDS(dsby, "SendToEdit", "Y")
                     FnAssignToDS(dsby, "Approve", "N")
                     FnAssignToDS(dsby, "CrtdDt", strCrtdDt)
                     FnAssignToDS(dsby, "CrtdBy", strCrtdBy)
                     FnAssignToDS(dsby, "Reject", "N")
-                    StrLclRet = objdal.FuncsCSHInsCashMasDet(struniqueid, objtheysdll.FnDSToXML(dsby), strval, AllowOverride)
+                    StrLclRet = objdal.FuncsCSHInsCashMasDet(struniqueid, objtll.FnDSToXML(dsby), strApprove, AllowOverride)
                     If StrLclRet(0) = "-1" Then
                         ' The unauthorised entry stores the whole screen dataset, including
                         ' TBLCONTROL. This lets the approve path rebuild ds from it and still set
                         ' OprBrId there.
                         strScrChangXML = objtll.FnDSToXML(ds)
-                        If strval = "Y" Then
+                        If strApprove = "Y" Then
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P020", "PROCESS", objtll.FNReadResource("P020", strLang, "MSG"))
                         Else
                             strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objtll.FNReadResource("P006", strLang, "MSG"))
@@ -298,7 +297,7 @@ Public Class OM_CashierEntity
                     End If
                 End If
                 If StrLclRet(0) = "-1" Then
-                    If strval = "Y" Then
+                    If strApprove = "Y" Then
                         strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P020", "PROCESS", objtll.FNReadResource("P020", strLang, "MSG"))
                     End If
                     objtxn.FuncCommitTransaction(struniqueid)
@@ -350,13 +349,13 @@ Public Class OM_CashierEntity
                 ' With direct approval, the update passes "N","N" and stamps LSTMODDT and LSTMODBY
                 ' on a copy. The other paths pass "Y","N" and keep the change for authorisation.
                 If StrLclRet(0) = "0" Then
-                    Dim strval, strAppVal As String
-                    strval = "N"
+                    Dim strUpdMode, strAppVal As String
+                    strUpdMode = "N"
                     strAppVal = "N"
                     dsby = ds.Copy
                     FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                     FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
-                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(dsby), AllowOverride, strval, strAppVal)
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strUpdMode, strAppVal)
                 Else
                     strscreenxml = objtll.FnDSToXML(ds)
                     ' A "0" from this fetch updates the record and inserts new unauthorised
@@ -364,13 +363,13 @@ Public Class OM_CashierEntity
                     ' entry through FnUpdateUnAuth with the current screen XML.
                     StrRet = objuna.FnFetchFrmUnAuth(struniqueid, strscreen, strScrMnVal, strBrID)
                     If StrRet(0) = "0" Then
-                        Dim strRej, strstatus As String
-                        strstatus = "Y"
-                        strRej = "N"
+                        Dim strAppVal, strUpdMode As String
+                        strUpdMode = "Y"
+                        strAppVal = "N"
                         dsby = ds.Copy
                         FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                         FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
-                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(dsby), AllowOverride, strstatus, strRej)
+                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strUpdMode, strAppVal)
                         ' Unauthorised entries are written only when the update did not return
                         ' "0".
                         If StrLclRet(0) <> "0" Then
@@ -400,11 +399,11 @@ Public Class OM_CashierEntity
                             End If
                         End If
                     Else
-                        Dim strstatus, strRej As String
-                        strstatus = "Y"
-                        strRej = "N"
+                        Dim strUpdMode, strAppVal As String
+                        strUpdMode = "Y"
+                        strAppVal = "N"
                         dsby = ds.Copy
-                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(dsby), AllowOverride, strstatus, strRej)
+                        StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(dsby), AllowOverride, strUpdMode, strAppVal)
                         If StrLclRet(0) <> "0" Then
                             StrLclRet = objuna.FnUpdateUnAuth(struniqueid, strscreen, strScrMnVal, strBrID, "", strscreenxml, strCrtdBy, strCrtdDt)
                         End If
@@ -414,12 +413,9 @@ Public Class OM_CashierEntity
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P001", "Process", objtll.FNReadResource("P001", strLang, "MSG"))
-                    StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
-                    StrLclRet(0) = "-1"
                 Else
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
-                    StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                 End If
                 If StrLclRet(0) = "-1" Then
@@ -442,12 +438,10 @@ Public Class OM_CashierEntity
 
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P005", "PROCESS", objtll.FNReadResource("P005", strLang, "MSG"))
-                    StrLclRet(0) = "-1"
                 Else
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
                 End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
-                StrLclRet(1) = strerrmsg
                 StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                 If StrLclRet(0) = "-1" Then
                     objtxn.FuncCommitTransaction(struniqueid)
@@ -468,12 +462,10 @@ Public Class OM_CashierEntity
 
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P005", "PROCESS", objtll.FNReadResource("P005", strLang, "MSG"))
-                    StrLclRet(0) = "-1"
                 Else
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
                 End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
-                StrLclRet(1) = strerrmsg
                 StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                 If StrLclRet(0) = "-1" Then
                     objtxn.FuncCommitTransaction(struniqueid)
@@ -493,13 +485,13 @@ Public Class OM_CashierEntity
                 ' are reported as P014, P007, P010 and P008 and are mapped to "-1", so those
                 ' outcomes commit rather than roll back.
                 If StrLclRet(0) = "1" Then
-                    Dim i As Integer, strval, strUpdApprove As String
+                    Dim i As Integer, strUpdApprove As String
                     ' StrLclRet(1) holds a table whose first column carries the stored screen XML.
                     ' That XML becomes ds, and every other column of the row is appended to
                     ' ds.Tables(0) as an extra field. For example, a row with the XML plus two
                     ' columns adds those two columns before the update.
-                    dssupd = objtheysdll.FnXMLToDS(StrLclRet(1))
-                    ds1 = objtheysdll.FnXMLToDS(dssupd.Tables(0).Rows(0).Item(0))
+                    dssupd = objtll.FnXMLToDS(StrLclRet(1))
+                    ds1 = objtll.FnXMLToDS(dssupd.Tables(0).Rows(0).Item(0))
                     ds = ds1.Copy()
                     For i = 1 To dssupd.Tables(0).Columns.Count - 1
                         ' FnAssignToDS adds a new column each time. If a stored column's name
@@ -508,9 +500,8 @@ Public Class OM_CashierEntity
                         FnAssignToDS(ds, dssupd.Tables(0).Columns(i).ToString, dssupd.Tables(0).Rows(0).Item(i))
                     Next
                     objdal.ScrXmlSchema = _ScrXmlSchema
-                    strval = strmode
                     strUpdApprove = "Y"
-                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(ds), AllowOverride, strval, strUpdApprove)
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strmode, strUpdApprove)
                     ' Each step runs only when the previous one returned "-1". First the record is
                     ' updated as approved, then the balance row is inserted for branch, product
                     ' and account on the business date, then the unauthorised entry is removed.
@@ -554,25 +545,23 @@ Public Class OM_CashierEntity
                 '</APPROVE_MODULE>
             ElseIf strmode = "R" Then
                 '<REJECT_MODULE>
-                Dim strval, strstatus As String
-                strval = "R"
-                strstatus = "N"
+                Dim strUpdMode, strAppVal As String
+                strUpdMode = "R"
+                strAppVal = "N"
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflag = "Y"
                 StrLclRet = objuna.FnReject(struniqueid, strscreen, strScrMnVal, strBrID)
                 ' The record is updated only when a waiting entry was rejected; commit or rollback
                 ' is decided by the last result.
                 If StrLclRet(0) = "-1" Then
-                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(ds), AllowOverride, strval, strstatus)
+                    StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strUpdMode, strAppVal)
                 End If
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "P004", "Process", objtll.FNReadResource("P004", strLang, "MSG"))
-                    StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
                 Else
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "E001", "ERROR", objtll.FNReadResource("E001", strLang, "MSG"))
-                    StrLclRet(1) = strerrmsg
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
 
                 End If
@@ -587,14 +576,14 @@ Public Class OM_CashierEntity
 
             ElseIf strmode = "D" Then
                 '<DELETE_MODULE>
-                Dim strval, strstatus As String
-                strval = "D"
-                strstatus = "N"
+                Dim strUpdMode, strAppVal As String
+                strUpdMode = "D"
+                strAppVal = "N"
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflag = "Y"
                 ' Mode "D" goes through the same update routine with "D","N" rather than through
                 ' FnDeleteFrmDB.
-                StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtheysdll.FnDSToXML(ds), AllowOverride, strval, strstatus)
+                StrLclRet = objdal.FuncsCSHUpdCashMasDet(struniqueid, objtll.FnDSToXML(ds), AllowOverride, strUpdMode, strAppVal)
 
                 ds.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 If StrLclRet(0) = "-1" Then
@@ -659,7 +648,7 @@ Public Class OM_CashierEntity
                 dsnew = New DataSet
                 StrLclRet = objdal.Fn_CSH_sSelRecStatEnt(struniqueid, strBrID, strcashid, strCyID)
                 If StrLclRet(0) <> "0" Then
-                    dsnew = objtheysdll.FnXMLToDS(StrLclRet(1))
+                    dsnew = objtll.FnXMLToDS(StrLclRet(1))
                     objWELNONOGEN.FnChngEntColValues(colnEntVar, "evRecModifiedStatus", dsnew.Tables(0).Rows(0).Item("SendToEdit"))
                     objWELNONOGEN.FnChngEntColValues(colnEntVar, "evModifiedBy", dsnew.Tables(0).Rows(0).Item("LstModBy"))
                     objWELNONOGEN.FnChngEntColValues(colnEntVar, "evModifiedDate", dsnew.Tables(0).Rows(0).Item("LstModDt"))
@@ -679,8 +668,8 @@ Public Class OM_CashierEntity
                 End If
                 objxml.FuncGetXMLString(StrLclRet(1), colnEntVar, ds, strerrmsg, _ScrXmlSchema)
 
-                dss = New DataSet
-                Dim DsDraftMst As New DataSet
+                dsUnAuth = New DataSet
+                Dim DsUnAuthMst As New DataSet
                 StrLclRet = objuna.FnChkApprv(struniqueid, strscreen)
                 objsys.FnReturnRecStatusEnt(struniqueid, strLang, strscreen, strScrMnVal, colnEntVar, strmode, strBrID, "Y", "N")
                 ' With direct approval, the approved record is returned for editing at once.
@@ -748,12 +737,12 @@ Public Class OM_CashierEntity
                     StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
 
                 ElseIf StrLclRet(0) <> "0" Then
-                    dss = objtheysdll.FnXMLToDS(StrLclRet(1))
-                    DsDraftMst = objtheysdll.FnXMLToDS(dss.Tables(0).Rows(0).Item(0))
+                    dsUnAuth = objtll.FnXMLToDS(StrLclRet(1))
+                    DsUnAuthMst = objtll.FnXMLToDS(dsUnAuth.Tables(0).Rows(0).Item(0))
                     ' Columns are copied by ordinal. The stored XML's first table must therefore
                     ' have at least as many columns as the screen table, in the same order.
                     For i As Integer = 0 To ds.Tables(0).Columns.Count - 1
-                        ds.Tables(0).Rows(0).Item(i) = DsDraftMst.Tables(0).Rows(0).Item(i)
+                        ds.Tables(0).Rows(0).Item(i) = DsUnAuthMst.Tables(0).Rows(0).Item(i)
                     Next
                     If ds.Tables(0).Rows.Count > 0 Then
                         StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, ds, strerrmsg)
@@ -824,7 +813,6 @@ Public Class OM_CashierEntity
                     ' screen's control data, and TBLCONTROL exists for OprBrId below.
                     dt = ds.Tables("TBLCONTROLDEF").Copy()
                     dssel.Tables.Add(dt)
-                    dt = New DataTable
                     dt = ds.Tables("TBLCONTROL").Copy()
                     dssel.Tables.Add(dt)
 
@@ -892,8 +880,8 @@ Public Class OM_CashierEntity
 
                 ' The pending entry is returned as stored, not merged with the request.
                 StrLclRet = objuna.FnGETUnAuth(struniqueid, strPKID)
-                dss = objtll.FnXMLToDS(StrLclRet(1))
-                dsnew = objtll.FnXMLToDS(dss.Tables(0).Rows(0).Item(0))
+                dsUnAuth = objtll.FnXMLToDS(StrLclRet(1))
+                dsnew = objtll.FnXMLToDS(dsUnAuth.Tables(0).Rows(0).Item(0))
                 objsys.FnReturnRecStatusEnt(struniqueid, strLang, strscreen, strScrMnVal, colnEntVar, strmode, strBrID, "N", "N")
                 dsnew.Tables("TBLCONTROL").Rows(0).Item("OprBrId") = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evBrId")
                 StrLclRet(1) = objxml.FuncSetXMLString(colnEntVar, dsnew, strerrmsg)
@@ -911,7 +899,6 @@ Public Class OM_CashierEntity
                 FnAssignToDS(dsobj, "DAcctID", "")
                 dt = ds.Tables("TBLCONTROLDEF").Copy()
                 dsobj.Tables.Add(dt)
-                dt = New DataTable
                 dt = ds.Tables("TBLCONTROL").Copy()
                 dsobj.Tables.Add(dt)
                 objsys.FnReturnRecStatusEnt(struniqueid, strLang, strscreen, strScrMnVal, colnEntVar, strmode, strBrID, "N", "N")
@@ -1005,7 +992,7 @@ Public Class OM_CashierEntity
             strDatetime = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evDateTime")
             struniqueid = strscreen & strCrtdBy & strDatetime
             ds = objsys.FnRtnListItem(struniqueid, strpurpose, colparam, Nothing)
-            Return objtheysdll.FnDSToXML(ds)
+            Return objtll.FnDSToXML(ds)
         Catch ex As Exception
             Throw
         End Try
@@ -1042,8 +1029,7 @@ Public Class OM_CashierEntity
             StrLclRet(0) = objBLBusnVal.Fn_sSelBrName(struniqueid, dsDraft.Tables(0).Rows(0).Item("BrId"))
             ' An empty result leaves DBrId as received.
             If StrLclRet(0) <> "" Then
-                ds1 = New DataSet
-                ds1 = objtheysdll.FnXMLToDS(StrLclRet(0))
+                ds1 = objtll.FnXMLToDS(StrLclRet(0))
                 dsDraft.Tables("CSH_tCashierEntity").Rows(0).Item("DBrId") = ds1.Tables(0).Rows(0).Item("BrName")
             End If
 
