@@ -10,23 +10,17 @@ Imports WELNONOFRW
 Public Class OM_VaultClose
 
     Private objDenom As New FRW.TTDenomination.clsDenomination
-    Private objBbkConfig As New FRW.CBS_Config.CBS_Config
     Private objBConfg As New FRW.CBS_Config.CBS_Config
     Private ObjBL As New BL.BL_VaultClose
     Private objuna As New FRW.TTUnAuthorized.TTUnAuthorized
-    Private objdrft As New FRW.TTDraft.DAL_Draft
     Private objDAL As New DAL.DAL_VaultClose
     Private ObjWELNONO As New DAL_WELNONO.clsWELNONO
     Private objTDll As New FRW.TTDeveloper.StrManip
     Private objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
     Private objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
-    Private objSys As New FRW.TTDeveloper.StrManip
     Private Dsparam As New DataSet
     Private strscreenxml As String
     Private dssupd As New DataSet
-    Private ds1 As New DataSet
-    Private objtll As New FRW.TTDeveloper.StrManip
-    Private objttdev As New FRW.TTDeveloper.StrManip
     Private objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
     Private stroprBrID As String
     Private strOperation As String
@@ -35,19 +29,15 @@ Public Class OM_VaultClose
     Private strCyID As String
     Private strUserID As String
     Private strMsgID As String
-    Private passval As String
     Private mode As String
-    Private Returnval As String
     Private dsby As New DataSet
     Private strFetch As String
-    Private str As String
     Private strerrmsg As String
 
     Private XMLSchema As String
     Private _ScrXmlCaption As String
 
     Private strconn As String
-    Private objxml As New FRW.TTXMLMessage.clsXMLMessage
     Private strDateTime As String
     ''' <summary>
     ''' StrRet(2) declares three slots, 0 to 2. Slot 0 carries the status and slot 1 the screen
@@ -56,7 +46,6 @@ Public Class OM_VaultClose
     Private StrRet(2) As String
     Private strScreen As String
     Private StrLclRet(2) As String
-    Private StrLRet(2) As String
     Private strCrtdBy As String
     Private strMnuid As String
     Private objdraft As New FRW.TTDraft.DAL_Draft
@@ -69,24 +58,17 @@ Public Class OM_VaultClose
     Private strBusnsDt As String
     Private struniqueid As String
     Private strScrMnVal As String
-    Private strmode As String
     Private tranmode1 As Boolean
     Private tranmode2 As Boolean
-    Private strtxnflag As String
     Private strScrChangXML As String
     Private strPKID As String
     Private strlang As String
     Private strBrId As String
     Private strBrName As String
     Private DsSel As New DataSet
-    Private dssnew As New DataSet
-    Private dss1 As New DataSet
     Private ColnEntVar() As Collection
     Private dsreturn As DataSet
-    Private dsret As DataSet
     Private dsdraft As DataSet
-    Private dss As DataSet
-    Private dsnew As DataSet
     Private ds As DataSet = New DataSet
     Private strIsDenmReq As String
     Private stroprID As String

@@ -72,11 +72,11 @@ Partial Public Class OM_VaultClose
             ' The key joins the user id, screen id and request date-time. The same key opens
             ' the connection, begins the transaction and is passed to every DAL call below.
             struniqueid = strCrtdBy & strScreen & strDateTime
-            passval = objTDll.FnDSToXML(ds)
+            strscreenxml = objTDll.FnDSToXML(ds)
             ' Only the "E" operation touches the database. Any other mode ends without a
             ' Return and yields Nothing.
             If mode = "E" Then
-                strconn = objBbkConfig.GetCnStr
+                strconn = objBConfg.GetCnStr
                 tranmode1 = objtxn.FuncCreateConnection(struniqueid, strconn)
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflg = "Y"
@@ -284,7 +284,7 @@ Partial Public Class OM_VaultClose
             Dim strOprID As String
             Dim strOprIDs As String
             Dim arrDenom(2) As String
-            strconn = objBbkConfig.GetCnStr
+            strconn = objBConfg.GetCnStr
             objtxn.FuncCreateConnection(struniqueid, strconn)
             arrDenom(1) = objDAL.Fn_CSH_sSelVaultInsGrpID(struniqueid, stroprBrID, "000", strBusnsDt)
             arrDenom(0) = objDAL.Fn_CSH_sSelGenVaultAC(struniqueid, "VLT")
