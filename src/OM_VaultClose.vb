@@ -281,8 +281,8 @@ Partial Public Class OM_VaultClose
     ''' </summary>
     Private Function FnGetDenomDet() As String
         Try
-            Dim strOprID As String
-            Dim strOprIDs As String
+            Dim strDenomIDs As String
+            Dim strVltGrpID As String
             Dim arrDenom(2) As String
             strconn = objBConfg.GetCnStr
             objtxn.FuncCreateConnection(struniqueid, strconn)
@@ -290,26 +290,26 @@ Partial Public Class OM_VaultClose
             arrDenom(0) = objDAL.Fn_CSH_sSelGenVaultAC(struniqueid, "VLT")
 
             If Not arrDenom(1) = "0" Then
-                strOprIDs = arrDenom(1)
+                strVltGrpID = arrDenom(1)
             End If
 
             'get denom details
             If Not arrDenom(0) = "0" Then
-                strOprID = arrDenom(0) & "," & strOprIDs
+                strDenomIDs = arrDenom(0) & "," & strVltGrpID
             Else
-                strOprID = strOprIDs
+                strDenomIDs = strVltGrpID
             End If
 
             ' The two DAL lookups below receive the combined list: the vault account and the
             ' vault's instrument group.
-            If Not strOprID = "0" Then
-                arrDenom = objDAL.Fn_CSH_sSelVaultDenmDetls(struniqueid, "VLT", strOprID, stroprBrID, strBusnsDt)
+            If Not strDenomIDs = "0" Then
+                arrDenom = objDAL.Fn_CSH_sSelVaultDenmDetls(struniqueid, "VLT", strDenomIDs, stroprBrID, strBusnsDt)
                 If arrDenom(0) = "-1" Then
                     ds.Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomXml") = arrDenom(1)
                     'Getting Details as Sum
-                    arrDenom = objDAL.Fn_CSH_sSelVaultDenomSum(struniqueid, "VLT", strOprID, stroprBrID, strBusnsDt)
+                    arrDenom = objDAL.Fn_CSH_sSelVaultDenomSum(struniqueid, "VLT", strDenomIDs, stroprBrID, strBusnsDt)
                     If arrDenom(0) = "-1" Then
-                        Dim dsinst As New DataSet
+                        Dim dsCySum As New DataSet
                         Dim dsnewtbl As New DataSet
                         Dim dsrowins As DataRow
                         Dim dsColn As DataColumnCollection
@@ -326,21 +326,21 @@ Partial Public Class OM_VaultClose
                             .Add("Amount", System.Type.GetType("System.String"))
                             .Add("DenAmt", System.Type.GetType("System.String"))
                         End With
-                        dsinst = objTDll.FnXMLToDS(arrDenom(1), "")
+                        dsCySum = objTDll.FnXMLToDS(arrDenom(1), "")
                         dsrowins = dsnewtbl.Tables(0).NewRow
                         ' The ITEMDET row is added before the empty check, so an empty sum
                         ' result still yields one row with blank columns.
                         dsnewtbl.Tables(0).Rows.Add(dsrowins)
-                        If dsinst.Tables.Count <> 0 AndAlso dsinst.Tables(0).Rows.Count <> 0 Then
+                        If dsCySum.Tables.Count <> 0 AndAlso dsCySum.Tables(0).Rows.Count <> 0 Then
                             With dsnewtbl.Tables(0)
-                                For i = 0 To dsinst.Tables(0).Rows.Count - 1
+                                For i = 0 To dsCySum.Tables(0).Rows.Count - 1
                                     If i > 0 Then .Rows.Add(.NewRow())
                                     With .Rows(i)
-                                        .Item("CyID") = dsinst.Tables(0).Rows(i).Item("CyID")
+                                        .Item("CyID") = dsCySum.Tables(0).Rows(i).Item("CyID")
                                         ' Amount and DenAmt both take Total, so a source row
                                         ' with Total "2500" gives "2500" in each column.
-                                        .Item("Amount") = dsinst.Tables(0).Rows(i).Item("Total")
-                                        .Item("DenAmt") = dsinst.Tables(0).Rows(i).Item("Total")
+                                        .Item("Amount") = dsCySum.Tables(0).Rows(i).Item("Total")
+                                        .Item("DenAmt") = dsCySum.Tables(0).Rows(i).Item("Total")
                                     End With
                                 Next
                             End With
