@@ -97,14 +97,12 @@ Partial Public Class OM_VaultClose
                     StrLclRet = objDAL.FuncChkVaultstatus(struniqueid, strBrId, strBusnsDt)
                     If StrLclRet(0) = "0" Then
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P018", "PROCESS", objTDll.FNReadResource("P018", strlang, "MSG"), "")
-                        StrLclRet(1) = strerrmsg
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Else
                         ' The update receives the full request XML, not the parsed DataSet.
                         StrLclRet = objDAL.FuncVaultUpdate(struniqueid, strBrId, strBusnsDt, strXml, strlang, mode, strMnuid)
                         If StrLclRet(0) = "-1" Then
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P017", "PROCESS", objTDll.FNReadResource("P017", strlang, "MSG"), "")
-                            StrLclRet(1) = strerrmsg
                             StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         Else
                             ' For any status other than "-1", slot 1 of the DAL result is
@@ -118,7 +116,6 @@ Partial Public Class OM_VaultClose
                     ' outcome only from the messages in slot 1.
                     If StrLclRet(0) = "-1" Then
                         objtxn.FuncCommitTransaction(struniqueid)
-                        StrLclRet(0) = "-1"
                         objtxn.FuncCloseConnection(struniqueid)
                     Else
                         objtxn.FuncRollbackTransaction(struniqueid)
@@ -309,16 +306,13 @@ Partial Public Class OM_VaultClose
                     'Getting Details as Sum
                     arrDenom = objDAL.Fn_CSH_sSelVaultDenomSum(struniqueid, "VLT", strDenomIDs, stroprBrID, strBusnsDt)
                     If arrDenom(0) = "-1" Then
-                        Dim dsCySum As New DataSet
+                        Dim dsCySum As DataSet
                         Dim dsnewtbl As New DataSet
                         Dim dsrowins As DataRow
                         Dim dsColn As DataColumnCollection
-                        dsnewtbl = New DataSet
-                        dsnewtbl = New DataSet
                         dsnewtbl.Tables.Add("Table")
                         dsColn = dsnewtbl.Tables(0).Columns
                         dsnewtbl.Tables(0).TableName = "ITEMDET"
-                        Dim count As Integer = 0
                         Dim i As Integer
                         dsnewtbl.DataSetName = "DenomDet"
                         With dsColn
