@@ -43,9 +43,8 @@ Public Class OM_Vaultopening
     Dim objdal As New DAL_VaultOpening
 
     Dim objxmlmsg As New FRW.TTXMLMessage.clsXMLMessage
-    Dim objsys As New DAL_WELNONO.clsWELNONO
+    Dim objWELNONO As New DAL_WELNONO.clsWELNONO
     Dim objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
-    Dim objtheysdll As New FRW.TTDeveloper.StrManip
     Dim objdraft As New FRW.TTDraft.DAL_Draft
     Dim objuna As New FRW.TTUnAuthorized.TTUnAuthorized
     Dim objDATxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
@@ -53,7 +52,6 @@ Public Class OM_Vaultopening
     Dim objthedll As New FRW.TTDeveloper.StrManip
     Dim objconfig As New FRW.CBS_Config.CBS_Config
     Dim objbl As New BL_VaultOpening
-    Dim objBSyGen As New WELNONOGEN.clsWELNONOGEN
     Dim ds As New DataSet
 
     Public Property ScrXmlCaption() As String
@@ -238,7 +236,7 @@ Public Class OM_Vaultopening
                         dsStat.DataSetName = "DETAIL"
                         dsStat.Tables(0).TableName = "CSH_tVaultDetls"
                         StrLclRet(0) = "-1"
-                        objsys.FnReturnRecStatusEnt(strunqid, strLang, strMnuID, strScrMVal, colnEntVar, strmode, strbrid, "N", "N")
+                        objWELNONO.FnReturnRecStatusEnt(strunqid, strLang, strMnuID, strScrMVal, colnEntVar, strmode, strbrid, "N", "N")
                         StrLclRet(1) = objxmlmsg.FuncSetXMLString(colnEntVar, dsStat, StrErrMsg)
                     Else
                         StrLclRet(0) = "1"
@@ -270,7 +268,7 @@ Public Class OM_Vaultopening
                     'Call function to fetch denominations of the vault
                     FnGetDenomDet(dsobj)
                     StrLclRet(0) = "-1"
-                    objsys.FnReturnRecStatusEnt(strunqid, strLang, strMnuID, strScrMVal, colnEntVar, strmode, "Y", "N", "N")
+                    objWELNONO.FnReturnRecStatusEnt(strunqid, strLang, strMnuID, strScrMVal, colnEntVar, strmode, "Y", "N", "N")
                     StrLclRet(1) = objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg)
                     Return StrLclRet
             End Select
