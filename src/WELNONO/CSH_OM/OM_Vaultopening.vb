@@ -98,7 +98,7 @@ Public Class OM_Vaultopening
                         Dim colDenom As DataColumnCollection
                         Dim Row As DataRow
                         Dim dsDenom As DataSet
-                        Dim dsvltxml As New DataSet
+                        Dim dsCySum As New DataSet
                         dsDenom = New DataSet
                         dsDenom = New DataSet
                         dsDenom.Tables.Add("Table")
@@ -112,15 +112,15 @@ Public Class OM_Vaultopening
                             .Add("Amount", Type.GetType("System.String"))
                             .Add("DenAmt", Type.GetType("System.String"))
                         End With
-                        dsvltxml = objthedll.FnXMLToDS(strArr(1), "")
+                        dsCySum = objthedll.FnXMLToDS(strArr(1), "")
                         Row = dsDenom.Tables(0).NewRow()
                         dsDenom.Tables(0).Rows.Add(Row)
-                        For i = 0 To dsvltxml.Tables(0).Rows.Count - 1
+                        For i = 0 To dsCySum.Tables(0).Rows.Count - 1
                             If i > 0 Then dsDenom.Tables(0).Rows.Add(dsDenom.Tables(0).NewRow())
                             With dsDenom.Tables(0).Rows(i)
-                                .Item("CyID") = dsvltxml.Tables(0).Rows(i).Item("CyID")
-                                .Item("Amount") = dsvltxml.Tables(0).Rows(i).Item("Total")
-                                .Item("DenAmt") = dsvltxml.Tables(0).Rows(i).Item("Total")
+                                .Item("CyID") = dsCySum.Tables(0).Rows(i).Item("CyID")
+                                .Item("Amount") = dsCySum.Tables(0).Rows(i).Item("Total")
+                                .Item("DenAmt") = dsCySum.Tables(0).Rows(i).Item("Total")
                             End With
                         Next
                         dsDen.Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomDet") = objthedll.FnXMLInAttrFrmt(dsDenom)
@@ -150,7 +150,7 @@ Public Class OM_Vaultopening
         Try
             Dim dsStat As New DataSet
             Dim StrLclRet(2) As String
-            Dim str(2) As String
+            Dim arrStat(2) As String
             'Adding the filters in collections and xml to dataset
             'convert the xml into dataset
             ds.DataSetName = "DETAIL"
@@ -163,9 +163,9 @@ Public Class OM_Vaultopening
             FnGetDenomDet(ds)
             'get the status
             objDATxn.FuncCreateConnection(strunqid, strconn)
-            str = objdal.FnCsh_sSelStatView(strunqid, strbrid, strbusndt)
-            If str(0) = "1" Then
-                dsStat = objthedll.FnXMLToDS(str(1), "")
+            arrStat = objdal.FnCsh_sSelStatView(strunqid, strbrid, strbusndt)
+            If arrStat(0) = "1" Then
+                dsStat = objthedll.FnXMLToDS(arrStat(1), "")
                 If dsStat.Tables.Count <> 0 AndAlso dsStat.Tables(0).Rows.Count <> 0 Then
                     ds.Tables("CSH_tVaultDetls").Rows(0)("Status") = dsStat.Tables(0).Rows(0)("Status")
                 End If
@@ -412,26 +412,26 @@ Public Class OM_Vaultopening
 
         DS = New DataSet
 
-        Dim ds4 As DataSet
-        ds4 = New DataSet
+        Dim dsEnt As DataSet
+        dsEnt = New DataSet
 
 
         objxmlmsg.FuncGetXMLString(strXML, colnEntVar, DS, StrErrMsg, _ScrXmlSchema)
 
-        objxmlmsg.FuncGetXMLString(strXML, ds4, DS, StrErrMsg)
+        objxmlmsg.FuncGetXMLString(strXML, dsEnt, DS, StrErrMsg)
 
-        strScrID = ds4.Tables(0).Rows(0)("evScrId")
-        strUsrID = ds4.Tables(0).Rows(0)("evUsrId")
-        strmode = ds4.Tables(0).Rows(0)("evOprtnTag")
-        strMnuID = ds4.Tables(0).Rows(0)("evMnuId")
-        strCrtdDt = ds4.Tables(0).Rows(0)("evLogDt")
-        strLang = ds4.Tables(0).Rows(0)("evUsrBrwLang")
-        strdatetime = ds4.Tables(0).Rows(0)("evDateTime")
+        strScrID = dsEnt.Tables(0).Rows(0)("evScrId")
+        strUsrID = dsEnt.Tables(0).Rows(0)("evUsrId")
+        strmode = dsEnt.Tables(0).Rows(0)("evOprtnTag")
+        strMnuID = dsEnt.Tables(0).Rows(0)("evMnuId")
+        strCrtdDt = dsEnt.Tables(0).Rows(0)("evLogDt")
+        strLang = dsEnt.Tables(0).Rows(0)("evUsrBrwLang")
+        strdatetime = dsEnt.Tables(0).Rows(0)("evDateTime")
         strTblName = DS.Tables(0).TableName
         strunqid = strUsrID & strMnuID & strdatetime
         strconn = objconfig.GetCnStr
-        strbrid = ds4.Tables(0).Rows(0)("evBrId")
-        strbusndt = ds4.Tables(0).Rows(0)("evBusnsDt")
+        strbrid = dsEnt.Tables(0).Rows(0)("evBrId")
+        strbusndt = dsEnt.Tables(0).Rows(0)("evBusnsDt")
         strScrMVal = strbrid & "|" & strbusndt
 
         'Store the handoff para to xml
