@@ -98,13 +98,11 @@ Public Class OM_Vaultopening
                         Dim colDenom As DataColumnCollection
                         Dim Row As DataRow
                         Dim dsDenom As DataSet
-                        Dim dsCySum As New DataSet
-                        dsDenom = New DataSet
+                        Dim dsCySum As DataSet
                         dsDenom = New DataSet
                         dsDenom.Tables.Add("Table")
                         colDenom = dsDenom.Tables(0).Columns
                         dsDenom.Tables(0).TableName = "ITEMDET"
-                        Dim k As Integer = 0
                         dsDenom.DataSetName = "DenomDet"
                         Dim i As Integer
                         With colDenom
@@ -148,7 +146,7 @@ Public Class OM_Vaultopening
     Public Function FnInitPage(ByVal strxml As String) As String()
 
         Try
-            Dim dsStat As New DataSet
+            Dim dsStat As DataSet
             Dim StrLclRet(2) As String
             Dim arrStat(2) As String
             'Adding the filters in collections and xml to dataset
