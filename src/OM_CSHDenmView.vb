@@ -330,16 +330,14 @@ Public Class OM_CSHDenmView
                 ' it, without re-serialising the screen data.
                 If arrMsg(0) = "-1" Then
                     Dim DrItemDet As DataRow
-                    Dim DSCyDet As New DataSet
+                    Dim DSCyDet As DataSet
                     Dim dsDenom As DataSet = New DataSet
-                    dsDenom = New DataSet
 
                     ''Create a Dataset
                     Dim objColnDet As DataColumnCollection
                     dsDenom.Tables.Add("Table")
                     objColnDet = dsDenom.Tables(0).Columns
                     dsDenom.Tables(0).TableName = "ITEMDET"
-                    Dim intRowIdx As Integer = 0
                     dsDenom.DataSetName = "DenomDet"
                     With objColnDet
                         .Add("CyID", Type.GetType("System.String"))
