@@ -58,8 +58,8 @@ Public Class OM_VaultClose
     Private strBusnsDt As String
     Private struniqueid As String
     Private strScrMnVal As String
-    Private tranmode1 As Boolean
-    Private tranmode2 As Boolean
+    Private blnConnOpened As Boolean
+    Private blnTxnBegun As Boolean
     Private strScrChangXML As String
     Private strPKID As String
     Private strlang As String

@@ -77,8 +77,8 @@ Partial Public Class OM_VaultClose
             ' Return and yields Nothing.
             If mode = "E" Then
                 strconn = objBConfg.GetCnStr
-                tranmode1 = objtxn.FuncCreateConnection(struniqueid, strconn)
-                tranmode2 = objtxn.FuncBeginTransaction(struniqueid, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
+                blnConnOpened = objtxn.FuncCreateConnection(struniqueid, strconn)
+                blnTxnBegun = objtxn.FuncBeginTransaction(struniqueid, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflg = "Y"
                 objDAL.ScrXmlSchema = XMLSchema
                 StrLclRet(0) = ObjBL.FuncSelectDetails(struniqueid, strBrId, strBrName, strBusnsDt)
