@@ -78,7 +78,6 @@ Public Class OM_Vaultopening
         Dim strRes As String = "0"
         Try
             Dim strArr() As String = New String(2) {}
-            Dim strVTLDen As String
             strconn = objconfig.GetCnStr
             objDATxn.FuncCreateConnection(strunqid, strconn)
             strArr(0) = objdal.Fn_CSH_sSelGenVaultAC(strunqid, "VLT")
@@ -292,12 +291,6 @@ Public Class OM_Vaultopening
 
         Try
 
-            Dim dsSub As New DataSet
-            Dim dsTransfer As New DataSet
-            Dim strRetArr(2) As String
-            Dim ArrVal(2) As String
-            Dim FuncName As String
-            Dim dtTran As DateTime, dtBusD As DateTime
             FnAssgnEvToStr(XMLStr, colnEntVar, dsobj)
 
             objDATxn.FuncCreateConnection(strunqid, strconn)
