@@ -42,9 +42,9 @@ Namespace Global.WELNONO.CASHIERS.DAL
         End Function
 
         ''' <summary>(0) "-1" and (1) the XML of the denomination rows of that kind and ID (or comma list of IDs) for the day; (0) "0" where there are none.</summary>
-        Public Function Fn_CSH_sSelVaultDenmDetls(ByVal strUniqueID As String, ByVal strType As String, ByVal strAcctID As String, ByVal strBrID As String, ByVal strBusnDt As String) As String()
+        Public Function Fn_CSH_sSelVaultDenmDetls(ByVal strUniqueID As String, ByVal strType As String, ByVal strIDs As String, ByVal strBrID As String, ByVal strBusnDt As String) As String()
             Try
-                Dim dsDenom As DataSet = objDA.FuncExecuteDataSet(strUniqueID, "SELECT CyID, DenAmt, SUM(RecdCnt) AS RecdCnt, SUM(RecdAmt) AS RecdAmt, SUM(IssdCnt) AS IssdCnt, SUM(IssdAmt) AS IssdAmt, SUM(TxnAmount) AS TxnAmount FROM FRW_tDenomDetl WHERE DenType = @p0 AND instr(',' || @p1 || ',', ',' || ID || ',') > 0 AND BrID = @p2 AND BusnsDt = @p3 GROUP BY CyID, DenAmt ORDER BY CyID, DenAmt DESC", strType, strAcctID, strBrID, strBusnDt)
+                Dim dsDenom As DataSet = objDA.FuncExecuteDataSet(strUniqueID, "SELECT CyID, DenAmt, SUM(RecdCnt) AS RecdCnt, SUM(RecdAmt) AS RecdAmt, SUM(IssdCnt) AS IssdCnt, SUM(IssdAmt) AS IssdAmt, SUM(TxnAmount) AS TxnAmount FROM FRW_tDenomDetl WHERE DenType = @p0 AND instr(',' || @p1 || ',', ',' || ID || ',') > 0 AND BrID = @p2 AND BusnsDt = @p3 GROUP BY CyID, DenAmt ORDER BY CyID, DenAmt DESC", strType, strIDs, strBrID, strBusnDt)
                 If dsDenom.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
                 Return New String() {"-1", objTDll.FnDSToXML(dsDenom), ""}
             Catch ex As Exception
@@ -53,9 +53,9 @@ Namespace Global.WELNONO.CASHIERS.DAL
         End Function
 
         ''' <summary>(0) "-1" and (1) the XML of the rows CyID, Total (received less issued) per currency, for one ID or a comma list of IDs; no rows where nothing is held.</summary>
-        Public Function Fn_CSH_sSelVaultDenomSum(ByVal strUniqueID As String, ByVal strType As String, ByVal strAcctID As String, ByVal strBrID As String, ByVal strBusnDt As String) As String()
+        Public Function Fn_CSH_sSelVaultDenomSum(ByVal strUniqueID As String, ByVal strType As String, ByVal strIDs As String, ByVal strBrID As String, ByVal strBusnDt As String) As String()
             Try
-                Return New String() {"-1", objTDll.FnDSToXML(objDA.FuncExecuteDataSet(strUniqueID, "SELECT CyID, SUM(RecdAmt) - SUM(IssdAmt) AS Total FROM FRW_tDenomDetl WHERE DenType = @p0 AND instr(',' || @p1 || ',', ',' || ID || ',') > 0 AND BrID = @p2 AND BusnsDt = @p3 GROUP BY CyID ORDER BY CyID", strType, strAcctID, strBrID, strBusnDt)), ""}
+                Return New String() {"-1", objTDll.FnDSToXML(objDA.FuncExecuteDataSet(strUniqueID, "SELECT CyID, SUM(RecdAmt) - SUM(IssdAmt) AS Total FROM FRW_tDenomDetl WHERE DenType = @p0 AND instr(',' || @p1 || ',', ',' || ID || ',') > 0 AND BrID = @p2 AND BusnsDt = @p3 GROUP BY CyID ORDER BY CyID", strType, strIDs, strBrID, strBusnDt)), ""}
             Catch ex As Exception
                 Throw
             End Try
