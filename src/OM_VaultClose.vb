@@ -72,13 +72,13 @@ Partial Public Class OM_VaultClose
             ' The key joins the user id, screen id and request date-time. The same key opens
             ' the connection, begins the transaction and is passed to every DAL call below.
             struniqueid = strCrtdBy & strScreen & strDateTime
-            passval = objTDll.FnDSToXML(ds)
+            strscreenxml = objTDll.FnDSToXML(ds)
             ' Only the "E" operation touches the database. Any other mode ends without a
             ' Return and yields Nothing.
             If mode = "E" Then
-                strconn = objBbkConfig.GetCnStr
-                tranmode1 = objtxn.FuncCreateConnection(struniqueid, strconn)
-                tranmode2 = objtxn.FuncBeginTransaction(struniqueid, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
+                strconn = objBConfg.GetCnStr
+                blnConnOpened = objtxn.FuncCreateConnection(struniqueid, strconn)
+                blnTxnBegun = objtxn.FuncBeginTransaction(struniqueid, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflg = "Y"
                 objDAL.ScrXmlSchema = XMLSchema
                 StrLclRet(0) = ObjBL.FuncSelectDetails(struniqueid, strBrId, strBrName, strBusnsDt)
@@ -97,14 +97,12 @@ Partial Public Class OM_VaultClose
                     StrLclRet = objDAL.FuncChkVaultstatus(struniqueid, strBrId, strBusnsDt)
                     If StrLclRet(0) = "0" Then
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P018", "PROCESS", objTDll.FNReadResource("P018", strlang, "MSG"), "")
-                        StrLclRet(1) = strerrmsg
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Else
                         ' The update receives the full request XML, not the parsed DataSet.
                         StrLclRet = objDAL.FuncVaultUpdate(struniqueid, strBrId, strBusnsDt, strXml, strlang, mode, strMnuid)
                         If StrLclRet(0) = "-1" Then
                             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P017", "PROCESS", objTDll.FNReadResource("P017", strlang, "MSG"), "")
-                            StrLclRet(1) = strerrmsg
                             StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         Else
                             ' For any status other than "-1", slot 1 of the DAL result is
@@ -118,7 +116,6 @@ Partial Public Class OM_VaultClose
                     ' outcome only from the messages in slot 1.
                     If StrLclRet(0) = "-1" Then
                         objtxn.FuncCommitTransaction(struniqueid)
-                        StrLclRet(0) = "-1"
                         objtxn.FuncCloseConnection(struniqueid)
                     Else
                         objtxn.FuncRollbackTransaction(struniqueid)
@@ -281,44 +278,41 @@ Partial Public Class OM_VaultClose
     ''' </summary>
     Private Function FnGetDenomDet() As String
         Try
-            Dim strOprID As String
-            Dim strOprIDs As String
+            Dim strDenomIDs As String
+            Dim strVltGrpID As String
             Dim arrDenom(2) As String
-            strconn = objBbkConfig.GetCnStr
+            strconn = objBConfg.GetCnStr
             objtxn.FuncCreateConnection(struniqueid, strconn)
             arrDenom(1) = objDAL.Fn_CSH_sSelVaultInsGrpID(struniqueid, stroprBrID, "000", strBusnsDt)
             arrDenom(0) = objDAL.Fn_CSH_sSelGenVaultAC(struniqueid, "VLT")
 
             If Not arrDenom(1) = "0" Then
-                strOprIDs = arrDenom(1)
+                strVltGrpID = arrDenom(1)
             End If
 
             'get denom details
             If Not arrDenom(0) = "0" Then
-                strOprID = arrDenom(0) & "," & strOprIDs
+                strDenomIDs = arrDenom(0) & "," & strVltGrpID
             Else
-                strOprID = strOprIDs
+                strDenomIDs = strVltGrpID
             End If
 
             ' The two DAL lookups below receive the combined list: the vault account and the
             ' vault's instrument group.
-            If Not strOprID = "0" Then
-                arrDenom = objDAL.Fn_CSH_sSelVaultDenmDetls(struniqueid, "VLT", strOprID, stroprBrID, strBusnsDt)
+            If Not strDenomIDs = "0" Then
+                arrDenom = objDAL.Fn_CSH_sSelVaultDenmDetls(struniqueid, "VLT", strDenomIDs, stroprBrID, strBusnsDt)
                 If arrDenom(0) = "-1" Then
                     ds.Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomXml") = arrDenom(1)
                     'Getting Details as Sum
-                    arrDenom = objDAL.Fn_CSH_sSelVaultDenomSum(struniqueid, "VLT", strOprID, stroprBrID, strBusnsDt)
+                    arrDenom = objDAL.Fn_CSH_sSelVaultDenomSum(struniqueid, "VLT", strDenomIDs, stroprBrID, strBusnsDt)
                     If arrDenom(0) = "-1" Then
-                        Dim dsinst As New DataSet
+                        Dim dsCySum As DataSet
                         Dim dsnewtbl As New DataSet
                         Dim dsrowins As DataRow
                         Dim dsColn As DataColumnCollection
-                        dsnewtbl = New DataSet
-                        dsnewtbl = New DataSet
                         dsnewtbl.Tables.Add("Table")
                         dsColn = dsnewtbl.Tables(0).Columns
                         dsnewtbl.Tables(0).TableName = "ITEMDET"
-                        Dim count As Integer = 0
                         Dim i As Integer
                         dsnewtbl.DataSetName = "DenomDet"
                         With dsColn
@@ -326,21 +320,21 @@ Partial Public Class OM_VaultClose
                             .Add("Amount", System.Type.GetType("System.String"))
                             .Add("DenAmt", System.Type.GetType("System.String"))
                         End With
-                        dsinst = objTDll.FnXMLToDS(arrDenom(1), "")
+                        dsCySum = objTDll.FnXMLToDS(arrDenom(1), "")
                         dsrowins = dsnewtbl.Tables(0).NewRow
                         ' The ITEMDET row is added before the empty check, so an empty sum
                         ' result still yields one row with blank columns.
                         dsnewtbl.Tables(0).Rows.Add(dsrowins)
-                        If dsinst.Tables.Count <> 0 AndAlso dsinst.Tables(0).Rows.Count <> 0 Then
+                        If dsCySum.Tables.Count <> 0 AndAlso dsCySum.Tables(0).Rows.Count <> 0 Then
                             With dsnewtbl.Tables(0)
-                                For i = 0 To dsinst.Tables(0).Rows.Count - 1
+                                For i = 0 To dsCySum.Tables(0).Rows.Count - 1
                                     If i > 0 Then .Rows.Add(.NewRow())
                                     With .Rows(i)
-                                        .Item("CyID") = dsinst.Tables(0).Rows(i).Item("CyID")
+                                        .Item("CyID") = dsCySum.Tables(0).Rows(i).Item("CyID")
                                         ' Amount and DenAmt both take Total, so a source row
                                         ' with Total "2500" gives "2500" in each column.
-                                        .Item("Amount") = dsinst.Tables(0).Rows(i).Item("Total")
-                                        .Item("DenAmt") = dsinst.Tables(0).Rows(i).Item("Total")
+                                        .Item("Amount") = dsCySum.Tables(0).Rows(i).Item("Total")
+                                        .Item("DenAmt") = dsCySum.Tables(0).Rows(i).Item("Total")
                                     End With
                                 Next
                             End With

@@ -43,9 +43,8 @@ Public Class OM_Vaultopening
     Dim objdal As New DAL_VaultOpening
 
     Dim objxmlmsg As New FRW.TTXMLMessage.clsXMLMessage
-    Dim objsys As New DAL_WELNONO.clsWELNONO
+    Dim objWELNONO As New DAL_WELNONO.clsWELNONO
     Dim objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
-    Dim objtheysdll As New FRW.TTDeveloper.StrManip
     Dim objdraft As New FRW.TTDraft.DAL_Draft
     Dim objuna As New FRW.TTUnAuthorized.TTUnAuthorized
     Dim objDATxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
@@ -53,7 +52,6 @@ Public Class OM_Vaultopening
     Dim objthedll As New FRW.TTDeveloper.StrManip
     Dim objconfig As New FRW.CBS_Config.CBS_Config
     Dim objbl As New BL_VaultOpening
-    Dim objBSyGen As New WELNONOGEN.clsWELNONOGEN
     Dim ds As New DataSet
 
     Public Property ScrXmlCaption() As String
@@ -80,7 +78,6 @@ Public Class OM_Vaultopening
         Dim strRes As String = "0"
         Try
             Dim strArr() As String = New String(2) {}
-            Dim strVTLDen As String
             strconn = objconfig.GetCnStr
             objDATxn.FuncCreateConnection(strunqid, strconn)
             strArr(0) = objdal.Fn_CSH_sSelGenVaultAC(strunqid, "VLT")
@@ -100,13 +97,11 @@ Public Class OM_Vaultopening
                         Dim colDenom As DataColumnCollection
                         Dim Row As DataRow
                         Dim dsDenom As DataSet
-                        Dim dsvltxml As New DataSet
-                        dsDenom = New DataSet
+                        Dim dsCySum As DataSet
                         dsDenom = New DataSet
                         dsDenom.Tables.Add("Table")
                         colDenom = dsDenom.Tables(0).Columns
                         dsDenom.Tables(0).TableName = "ITEMDET"
-                        Dim k As Integer = 0
                         dsDenom.DataSetName = "DenomDet"
                         Dim i As Integer
                         With colDenom
@@ -114,15 +109,15 @@ Public Class OM_Vaultopening
                             .Add("Amount", Type.GetType("System.String"))
                             .Add("DenAmt", Type.GetType("System.String"))
                         End With
-                        dsvltxml = objthedll.FnXMLToDS(strArr(1), "")
+                        dsCySum = objthedll.FnXMLToDS(strArr(1), "")
                         Row = dsDenom.Tables(0).NewRow()
                         dsDenom.Tables(0).Rows.Add(Row)
-                        For i = 0 To dsvltxml.Tables(0).Rows.Count - 1
+                        For i = 0 To dsCySum.Tables(0).Rows.Count - 1
                             If i > 0 Then dsDenom.Tables(0).Rows.Add(dsDenom.Tables(0).NewRow())
                             With dsDenom.Tables(0).Rows(i)
-                                .Item("CyID") = dsvltxml.Tables(0).Rows(i).Item("CyID")
-                                .Item("Amount") = dsvltxml.Tables(0).Rows(i).Item("Total")
-                                .Item("DenAmt") = dsvltxml.Tables(0).Rows(i).Item("Total")
+                                .Item("CyID") = dsCySum.Tables(0).Rows(i).Item("CyID")
+                                .Item("Amount") = dsCySum.Tables(0).Rows(i).Item("Total")
+                                .Item("DenAmt") = dsCySum.Tables(0).Rows(i).Item("Total")
                             End With
                         Next
                         dsDen.Tables("TBLCONTROL").Rows(0)("CSHDenmDetl_DenomDet") = objthedll.FnXMLInAttrFrmt(dsDenom)
@@ -150,9 +145,9 @@ Public Class OM_Vaultopening
     Public Function FnInitPage(ByVal strxml As String) As String()
 
         Try
-            Dim dsStat As New DataSet
+            Dim dsStat As DataSet
             Dim StrLclRet(2) As String
-            Dim str(2) As String
+            Dim arrStat(2) As String
             'Adding the filters in collections and xml to dataset
             'convert the xml into dataset
             ds.DataSetName = "DETAIL"
@@ -165,9 +160,9 @@ Public Class OM_Vaultopening
             FnGetDenomDet(ds)
             'get the status
             objDATxn.FuncCreateConnection(strunqid, strconn)
-            str = objdal.FnCsh_sSelStatView(strunqid, strbrid, strbusndt)
-            If str(0) = "1" Then
-                dsStat = objthedll.FnXMLToDS(str(1), "")
+            arrStat = objdal.FnCsh_sSelStatView(strunqid, strbrid, strbusndt)
+            If arrStat(0) = "1" Then
+                dsStat = objthedll.FnXMLToDS(arrStat(1), "")
                 If dsStat.Tables.Count <> 0 AndAlso dsStat.Tables(0).Rows.Count <> 0 Then
                     ds.Tables("CSH_tVaultDetls").Rows(0)("Status") = dsStat.Tables(0).Rows(0)("Status")
                 End If
@@ -238,7 +233,7 @@ Public Class OM_Vaultopening
                         dsStat.DataSetName = "DETAIL"
                         dsStat.Tables(0).TableName = "CSH_tVaultDetls"
                         StrLclRet(0) = "-1"
-                        objsys.FnReturnRecStatusEnt(strunqid, strLang, strMnuID, strScrMVal, colnEntVar, strmode, strbrid, "N", "N")
+                        objWELNONO.FnReturnRecStatusEnt(strunqid, strLang, strMnuID, strScrMVal, colnEntVar, strmode, strbrid, "N", "N")
                         StrLclRet(1) = objxmlmsg.FuncSetXMLString(colnEntVar, dsStat, StrErrMsg)
                     Else
                         StrLclRet(0) = "1"
@@ -270,7 +265,7 @@ Public Class OM_Vaultopening
                     'Call function to fetch denominations of the vault
                     FnGetDenomDet(dsobj)
                     StrLclRet(0) = "-1"
-                    objsys.FnReturnRecStatusEnt(strunqid, strLang, strMnuID, strScrMVal, colnEntVar, strmode, "Y", "N", "N")
+                    objWELNONO.FnReturnRecStatusEnt(strunqid, strLang, strMnuID, strScrMVal, colnEntVar, strmode, "Y", "N", "N")
                     StrLclRet(1) = objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg)
                     Return StrLclRet
             End Select
@@ -296,12 +291,6 @@ Public Class OM_Vaultopening
 
         Try
 
-            Dim dsSub As New DataSet
-            Dim dsTransfer As New DataSet
-            Dim strRetArr(2) As String
-            Dim ArrVal(2) As String
-            Dim FuncName As String
-            Dim dtTran As DateTime, dtBusD As DateTime
             FnAssgnEvToStr(XMLStr, colnEntVar, dsobj)
 
             objDATxn.FuncCreateConnection(strunqid, strconn)
@@ -414,26 +403,26 @@ Public Class OM_Vaultopening
 
         DS = New DataSet
 
-        Dim ds4 As DataSet
-        ds4 = New DataSet
+        Dim dsEnt As DataSet
+        dsEnt = New DataSet
 
 
         objxmlmsg.FuncGetXMLString(strXML, colnEntVar, DS, StrErrMsg, _ScrXmlSchema)
 
-        objxmlmsg.FuncGetXMLString(strXML, ds4, DS, StrErrMsg)
+        objxmlmsg.FuncGetXMLString(strXML, dsEnt, DS, StrErrMsg)
 
-        strScrID = ds4.Tables(0).Rows(0)("evScrId")
-        strUsrID = ds4.Tables(0).Rows(0)("evUsrId")
-        strmode = ds4.Tables(0).Rows(0)("evOprtnTag")
-        strMnuID = ds4.Tables(0).Rows(0)("evMnuId")
-        strCrtdDt = ds4.Tables(0).Rows(0)("evLogDt")
-        strLang = ds4.Tables(0).Rows(0)("evUsrBrwLang")
-        strdatetime = ds4.Tables(0).Rows(0)("evDateTime")
+        strScrID = dsEnt.Tables(0).Rows(0)("evScrId")
+        strUsrID = dsEnt.Tables(0).Rows(0)("evUsrId")
+        strmode = dsEnt.Tables(0).Rows(0)("evOprtnTag")
+        strMnuID = dsEnt.Tables(0).Rows(0)("evMnuId")
+        strCrtdDt = dsEnt.Tables(0).Rows(0)("evLogDt")
+        strLang = dsEnt.Tables(0).Rows(0)("evUsrBrwLang")
+        strdatetime = dsEnt.Tables(0).Rows(0)("evDateTime")
         strTblName = DS.Tables(0).TableName
         strunqid = strUsrID & strMnuID & strdatetime
         strconn = objconfig.GetCnStr
-        strbrid = ds4.Tables(0).Rows(0)("evBrId")
-        strbusndt = ds4.Tables(0).Rows(0)("evBusnsDt")
+        strbrid = dsEnt.Tables(0).Rows(0)("evBrId")
+        strbusndt = dsEnt.Tables(0).Rows(0)("evBusnsDt")
         strScrMVal = strbrid & "|" & strbusndt
 
         'Store the handoff para to xml
