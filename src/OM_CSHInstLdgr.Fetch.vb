@@ -68,7 +68,7 @@ Partial Public Class OM_CSHInstLdgr
 
                             Dim dsdetl As New DataSet
 
-                            Dim strDraftXml As String = dsApproval.Tables(0).Rows(0).Item("BusnDt")
+                            Dim strApprBusnDt As String = dsApproval.Tables(0).Rows(0).Item("BusnDt")
 
                             strRes = objDalTxn.Fn_CSH_sSelInstLdgrKeyFlds(strUniqueID, stroprID, strOprBrID, strInsGrp, strBusnDt)
                             dsdetl = objTdll.FnXMLToDS(strRes(1), "")

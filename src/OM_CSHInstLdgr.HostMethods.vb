@@ -31,7 +31,7 @@ Partial Public Class OM_CSHInstLdgr
 
         Try
             Dim strRtn(2) As String             ''Define A String Array to hold return string from fuction call
-            Dim strRtnOprID(2) As String
+            Dim strRtnCshAcct(2) As String
             Dim strValidationStCd As String
 
             strConn = objBConfg.GetCnStr
@@ -55,11 +55,11 @@ Partial Public Class OM_CSHInstLdgr
 
                 If strLgn.Length > 1 Then
                     strRtnLoginName = objLgn.fnLoginUser(strUniqueID, strLgn(0), strLgn(1))
-                    strRtnOprID(0) = strRtnLoginName(0)
+                    strRtnCshAcct(0) = strRtnLoginName(0)
 
-                    If strRtnOprID(0) = "0" Then
+                    If strRtnCshAcct(0) = "0" Then
                         StrErrMsg = strRtnLoginName(1)
-                        Return strRtnOprID(0)
+                        Return strRtnCshAcct(0)
                     End If
 
                 Else
@@ -96,17 +96,17 @@ Partial Public Class OM_CSHInstLdgr
             If (strRtn(0) = "-1") Or (strRtn(0) <> "-1" And AllowOverride = True) Then
 
 
-                strRtnOprID = objDalTxn.Fn_CSH_sSelCshAcctID(strUniqueID, strOprBrID,
+                strRtnCshAcct = objDalTxn.Fn_CSH_sSelCshAcctID(strUniqueID, strOprBrID,
                                                              dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CshrID"),
                                                              strMnuId,
                                                              dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("OprID"),
                                                              dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CyID"), strBusnDt)
 
-                ' On success, strRtnOprID(1) is an XML result. Table 0 carries product and
+                ' On success, strRtnCshAcct(1) is an XML result. Table 0 carries product and
                 ' operation values, and table 1 carries the cashier account.
-                If strRtnOprID(0) = "-1" Then
+                If strRtnCshAcct(0) = "-1" Then
                     dsDum = New DataSet
-                    dsDum = objTdll.FnXMLToDS(strRtnOprID(1), "")
+                    dsDum = objTdll.FnXMLToDS(strRtnCshAcct(1), "")
                     If dsDum.Tables.Count <> 0 Then
                         If dsDum.Tables(0).Rows.Count <> 0 Then
                             dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID") = dsDum.Tables(0).Rows(0).Item("PrdID")
@@ -125,9 +125,9 @@ Partial Public Class OM_CSHInstLdgr
                                 If dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("AcctID") <> "" Then
                                     If objBLCom.Fn_SAM_sSelChkACNo(strUniqueID, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("BrID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("AcctID")) <> "0" Then
                                         Call FnFetchAppropDet()
-                                        strRtnOprID(0) = "-1"
+                                        strRtnCshAcct(0) = "-1"
                                     Else
-                                        strRtnOprID(0) = "0"
+                                        strRtnCshAcct(0) = "0"
                                         Dim strMsg As String = objXMLMsg.FnGetMsg("V002", strLang, "AcctID", "CSH_tInstLdgrHdr", ScrXmlCaption)
                                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", strMsg, "")
 
@@ -139,8 +139,8 @@ Partial Public Class OM_CSHInstLdgr
                             Dim strMsg As String = objXMLMsg.FnGetMsg("V097", strLang, "", "", ScrXmlCaption)
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V097", "VALIDATION", strMsg, "")
 
-                            strRtnOprID(0) = "0"
-                            Return strRtnOprID(0)
+                            strRtnCshAcct(0) = "0"
+                            Return strRtnCshAcct(0)
                         End If
                     End If
 
@@ -148,18 +148,18 @@ Partial Public Class OM_CSHInstLdgr
 
             Else
 
-                strRtnOprID(0) = "0"
+                strRtnCshAcct(0) = "0"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strRtn(0), strValidationStCd, objTdll.FNReadResource(strRtn(0), strLang, "MSG"), "")
 
             End If
             ' evOMSplValue mirrors the result, but only on this path. The early returns above
             ' leave it unchanged.
-            If strRtnOprID(0) = "0" Then
+            If strRtnCshAcct(0) = "0" Then
                 Call objBnkSysGen.FnChngEntColValues(ColnEntVar, "evOMSplValue", "0")
             Else
                 Call objBnkSysGen.FnChngEntColValues(ColnEntVar, "evOMSplValue", "-1")      ''setting spl invoke value
             End If
-            Return strRtnOprID(0)
+            Return strRtnCshAcct(0)
         Catch Ex As Exception
             Throw
         Finally
@@ -397,7 +397,7 @@ Partial Public Class OM_CSHInstLdgr
         Try
             Dim strRtn(2) As String
 
-            Dim strRtnLoginName(2) As String
+            Dim strDelRet(2) As String
             Call FnAsgnXMLToStrVar(strXml, ColnEntVar, dsCsh)
             strConn = objBConfg.GetCnStr
             objTxn.FuncCreateConnection(strUniqueID, strConn)
@@ -423,18 +423,18 @@ Partial Public Class OM_CSHInstLdgr
 
             If strRtn(0) = "-1" Then
                 objTxn.FuncCommitTransaction(strUniqueID)
-                strRtnLoginName(0) = "-1"
+                strDelRet(0) = "-1"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P002", "Process", objTdll.FNReadResource("P002", strLang, "MSG"), "")
             Else
                 objTxn.FuncRollbackTransaction(strUniqueID)
-                strRtnLoginName(0) = "0"
+                strDelRet(0) = "0"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgID, "Process", objTdll.FNReadResource(strMsgID, strLang, "MSG"), "")
             End If
 
             ' The reply array holds the result flag in element 0 and the response XML in element
             ' 1.
-            strRtnLoginName(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsCsh, StrErrMsg)
-            Return strRtnLoginName
+            strDelRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsCsh, StrErrMsg)
+            Return strDelRet
         Catch Ex As Exception
             If strTxnFlg = "Y" Then objTxn.FuncRollbackTransaction(strUniqueID)
             Throw
