@@ -237,7 +237,7 @@ Partial Public Class OM_CSHInstLdgr
             Dim dsPnd As New DataSet : Dim dsAct As New DataSet
             Dim iCntr1 As Integer
             Dim AmtTemp As Double
-            Dim dvPnd As DataView
+            Dim dvAct As DataView
             strOprtnType = objDalTxn.Fn_SAM_sSelOprtnType(strUniqueID, stroprID)
             strPendingApp = dsCsh.Tables("TBLCONTROL").Rows(0)("PendingApp")
             strActualApp = dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp")
@@ -248,13 +248,13 @@ Partial Public Class OM_CSHInstLdgr
 
             If strActualApp <> "" Then
                 dsAct = objTdll.FnXMLToDS(strActualApp, "")
-                dvPnd = New DataView(dsAct.Tables(0))
+                dvAct = New DataView(dsAct.Tables(0))
                 ' Only the first DView row's account, product and branch are matched. If ActualApp
                 ' already holds them, nothing is fetched or changed, so each combination is
                 ' fetched once.
-                dvPnd.Table.DefaultView.RowFilter = "AcctID='" & DView.Table.DefaultView.Item(0)("AcctID") & "' and PrdID='" & DView.Table.DefaultView.Item(0)("PrdID") & "' and BrID='" & DView.Table.DefaultView.Item(0)("BrID") & "'"
+                dvAct.Table.DefaultView.RowFilter = "AcctID='" & DView.Table.DefaultView.Item(0)("AcctID") & "' and PrdID='" & DView.Table.DefaultView.Item(0)("PrdID") & "' and BrID='" & DView.Table.DefaultView.Item(0)("BrID") & "'"
 
-                If dvPnd.Table.DefaultView.Count = 0 Then
+                If dvAct.Table.DefaultView.Count = 0 Then
                     dsPnd = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, DView.Table.DefaultView.Item(0)("AcctID"), DView.Table.DefaultView.Item(0)("PrdID"), DView.Table.DefaultView.Item(0)("BrID"), DView.Table.DefaultView.Item(0)("OprID"), strBusnDt, strBusnDt, strOprtnType), "")
                     If dsPnd.Tables.Count = 0 Then dsPnd.Tables.Add("ApprRec") ' an account with no dues gives no ApprRec table
                     For iCntr1 = 0 To dsPnd.Tables("ApprRec").Rows.Count - 1

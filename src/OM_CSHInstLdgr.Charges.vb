@@ -26,8 +26,8 @@ Partial Public Class OM_CSHInstLdgr
     Private Function FnFrameBO(ByVal StrUnqID As String, ByRef DsXsInt As DataSet, ByRef DsApp As DataSet, ByVal DsOM As DataSet)
         Try
             Dim DsXsIntRw As DataRow
-            Dim DsXsIntOvrDue As Integer = 0
-            Dim DsDsAdjChrg As New DataSet
+            Dim intXsIntOvrDue As Integer = 0
+            Dim dsXsIntRev As New DataSet
             Dim dv As DataView
             Dim i, j, k As Integer
             Dim arrString(2) As String
@@ -41,12 +41,12 @@ Partial Public Class OM_CSHInstLdgr
                     ' For each filtered row i, j finds that same row in ApprRec, so each row's
                     ' amount is taken once.
                     If DsApp.Tables("ApprRec").Rows(j).Item("BrID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("BrID") And DsApp.Tables("ApprRec").Rows(j).Item("PrdID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID") And DsApp.Tables("ApprRec").Rows(j).Item("AcctID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("AcctID") And DsApp.Tables("ApprRec").Rows(j) Is dv.Table.DefaultView(i).Row Then
-                        ' DsXsIntOvrDue is 0 until the first transaction row is created; once it
+                        ' intXsIntOvrDue is 0 until the first transaction row is created; once it
                         ' is set, later matches take the ElseIf branch instead of adding another
                         ' row.
-                        If DsXsIntOvrDue = 0 And dv.Table.DefaultView(i).Item("OptnTypeID") <> 1 And dv.Table.DefaultView(i).Item("OverDueAmt") < 0 Then
+                        If intXsIntOvrDue = 0 And dv.Table.DefaultView(i).Item("OptnTypeID") <> 1 And dv.Table.DefaultView(i).Item("OverDueAmt") < 0 Then
                             '**************generating the TTxnInsts dataset
-                            DsXsIntOvrDue = 2 ' the set DS is generated
+                            intXsIntOvrDue = 2 ' the set DS is generated
 
                             ' The row is added before it is filled so that Rows.Count - 1 in the
                             ' With block addresses it.
@@ -82,21 +82,21 @@ Partial Public Class OM_CSHInstLdgr
                                 ' the keys and amounts set.
                                 arrString = Fn_SAM_sGetXsIntRev(StrUnqID, strMnuId, stroprID, DsApp.Tables("ApprRec").Rows(j).Item("OptnTypeID"), DsApp.Tables("ApprRec").Rows(j).Item("PrdID"))
                                 If arrString(0) = "-1" Then
-                                    DsDsAdjChrg = objTdll.FnXMLToDS(arrString(1), "")
+                                    dsXsIntRev = objTdll.FnXMLToDS(arrString(1), "")
 
                                     ' The posting fields come from the first row of the returned
                                     ' data set. Option takes SetlmntID.
-                                    .Item("AOprtnID") = DsDsAdjChrg.Tables(0).Rows(0).Item("AOprtnID")
-                                    .Item("TxnProduct") = DsDsAdjChrg.Tables(0).Rows(0).Item("TxnProduct")
-                                    .Item("TxnACNo") = DsDsAdjChrg.Tables(0).Rows(0).Item("TxnACNo")
-                                    .Item("Option") = DsDsAdjChrg.Tables(0).Rows(0).Item("SetlmntID")
-                                    .Item("HeadName") = DsDsAdjChrg.Tables(0).Rows(0).Item("HeadName")
-                                    .Item("GLHeadGrp") = DsDsAdjChrg.Tables(0).Rows(0).Item("GLHeadGrp")
-                                    .Item("VchType") = DsDsAdjChrg.Tables(0).Rows(0).Item("VchType")
-                                    .Item("GLType") = DsDsAdjChrg.Tables(0).Rows(0).Item("GLType")
-                                    .Item("GLHead") = DsDsAdjChrg.Tables(0).Rows(0).Item("GLHead")
-                                    .Item("AutoCr") = DsDsAdjChrg.Tables(0).Rows(0).Item("AutoCr")
-                                    .Item("IDHID") = DsDsAdjChrg.Tables(0).Rows(0).Item("IDHID")
+                                    .Item("AOprtnID") = dsXsIntRev.Tables(0).Rows(0).Item("AOprtnID")
+                                    .Item("TxnProduct") = dsXsIntRev.Tables(0).Rows(0).Item("TxnProduct")
+                                    .Item("TxnACNo") = dsXsIntRev.Tables(0).Rows(0).Item("TxnACNo")
+                                    .Item("Option") = dsXsIntRev.Tables(0).Rows(0).Item("SetlmntID")
+                                    .Item("HeadName") = dsXsIntRev.Tables(0).Rows(0).Item("HeadName")
+                                    .Item("GLHeadGrp") = dsXsIntRev.Tables(0).Rows(0).Item("GLHeadGrp")
+                                    .Item("VchType") = dsXsIntRev.Tables(0).Rows(0).Item("VchType")
+                                    .Item("GLType") = dsXsIntRev.Tables(0).Rows(0).Item("GLType")
+                                    .Item("GLHead") = dsXsIntRev.Tables(0).Rows(0).Item("GLHead")
+                                    .Item("AutoCr") = dsXsIntRev.Tables(0).Rows(0).Item("AutoCr")
+                                    .Item("IDHID") = dsXsIntRev.Tables(0).Rows(0).Item("IDHID")
 
                                     .Item("OprID") = stroprID
                                     .Item("CyID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CyID")
@@ -134,7 +134,7 @@ Partial Public Class OM_CSHInstLdgr
                                 End If
                             End With
                             '*************end Generting the TTxnsInt 
-                        ElseIf DsXsIntOvrDue <> 0 And dv.Table.DefaultView(i).Item("OptnTypeID") <> 1 And dv.Table.DefaultView(i).Item("OverDueAmt") < 0 Then
+                        ElseIf intXsIntOvrDue <> 0 And dv.Table.DefaultView(i).Item("OptnTypeID") <> 1 And dv.Table.DefaultView(i).Item("OverDueAmt") < 0 Then
                             ' Later matches update the last row added rather than creating a new
                             ' one.
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
@@ -145,7 +145,7 @@ Partial Public Class OM_CSHInstLdgr
                     End If
                 Next
             Next
-            DsXsIntOvrDue = 0
+            intXsIntOvrDue = 0
         Catch
             ' A bare Throw keeps the original stack trace.
             Throw
@@ -186,7 +186,7 @@ Partial Public Class OM_CSHInstLdgr
     ''' </summary>
     Private Function FnAppendAdjChrgs(ByVal StrUnqID As String, ByVal DsChrg As DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String) As DataSet
         Dim dsChrgAdj, DSAdhoc, DsApp As DataSet
-        Dim strChrg, strAcctID As String
+        Dim strAppXml, strFilter As String
         Dim dview As DataView
         Dim i As Integer
         Try
@@ -194,19 +194,19 @@ Partial Public Class OM_CSHInstLdgr
             DSAdhoc = New DataSet
             DsApp = New DataSet
             ' ActualApp must already hold the approval rows as XML.
-            strChrg = dsCsh.Tables("TBLCONTROL").Rows(0).Item("ActualApp")
+            strAppXml = dsCsh.Tables("TBLCONTROL").Rows(0).Item("ActualApp")
 
             ' Only the first row of the charge result is used.
             dsChrgAdj = ObjChrgCal.FnChrgRoutine(StrUnqID, StrPrdID, DsChrg.Tables(0).Rows(intChrg).Item("PrdChrgID"), DsChrg.Tables(0).Rows(intChrg).Item("Amt"), DsChrg.Tables(0).Rows(intChrg).Item("Yrs"), DsChrg.Tables(0).Rows(intChrg).Item("Mnths"), DsChrg.Tables(0).Rows(intChrg).Item("Days"), DsChrg.Tables(0).Rows(intChrg).Item("CalcDays"))
-            DsApp = objTdll.FnXMLToDS(strChrg, "")
+            DsApp = objTdll.FnXMLToDS(strAppXml, "")
             For i = 0 To DsApp.Tables(0).Rows.Count - 1
                 dview = New DataView(DsApp.Tables(0))
                 ' This filter looks for a row of the same account whose OverDueAmt already equals
                 ' the charge and that has the same option type. If such a row exists, the charge
                 ' is not added again.
-                strAcctID = "AcctID='" & DsApp.Tables(0).Rows(i).Item("AcctID") & "' and BrID='" & DsApp.Tables(0).Rows(i).Item("BrID") & "' And PrdID='" & DsApp.Tables(0).Rows(i).Item("PrdID") & "' AND OverDueAmt='" & CDbl(dsChrgAdj.Tables(0).Rows(0).Item("ChrgAmt")) & "' AND OptnTypeID='" & dsChrgAdj.Tables(0).Rows(0).Item("OptnTypeID") & "'"
+                strFilter = "AcctID='" & DsApp.Tables(0).Rows(i).Item("AcctID") & "' and BrID='" & DsApp.Tables(0).Rows(i).Item("BrID") & "' And PrdID='" & DsApp.Tables(0).Rows(i).Item("PrdID") & "' AND OverDueAmt='" & CDbl(dsChrgAdj.Tables(0).Rows(0).Item("ChrgAmt")) & "' AND OptnTypeID='" & dsChrgAdj.Tables(0).Rows(0).Item("OptnTypeID") & "'"
 
-                dview.Table.DefaultView.RowFilter = strAcctID
+                dview.Table.DefaultView.RowFilter = strFilter
                 If dview.Table.DefaultView.Count = 0 Then
                     If dsChrgAdj.Tables(0).Rows(0).Item("OptnTypeID") = DsApp.Tables(0).Rows(i).Item("OptnTypeID") Then
                         ' Example: OverDueAmt 100 and ChrgAmt 15 give 115. PendAmt, CurrDueAmt and
@@ -253,7 +253,7 @@ Partial Public Class OM_CSHInstLdgr
     End Function
     Private Function FnAppendAdjChrgs_Fetch(ByVal StrUnqID As String, ByVal DsChrg As DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String, ByRef DsAppr As DataSet) As DataSet
         Dim dsChrgAdj, DSAdhoc, DsApp As DataSet
-        Dim strChrg, strAcctID As String
+        Dim strFilter As String
         Dim dview As DataView
         Dim i As Integer
         Try
@@ -265,9 +265,9 @@ Partial Public Class OM_CSHInstLdgr
             DsApp = DsAppr
             For i = 0 To DsApp.Tables(0).Rows.Count - 1
                 dview = New DataView(DsApp.Tables(0))
-                strAcctID = "AcctID='" & DsApp.Tables(0).Rows(i).Item("AcctID") & "' and BrID='" & DsApp.Tables(0).Rows(i).Item("BrID") & "' And PrdID='" & DsApp.Tables(0).Rows(i).Item("PrdID") & "' AND OverDueAmt='" & CDbl(dsChrgAdj.Tables(0).Rows(0).Item("ChrgAmt")) & "' AND OptnTypeID='" & dsChrgAdj.Tables(0).Rows(0).Item("OptnTypeID") & "'"
+                strFilter = "AcctID='" & DsApp.Tables(0).Rows(i).Item("AcctID") & "' and BrID='" & DsApp.Tables(0).Rows(i).Item("BrID") & "' And PrdID='" & DsApp.Tables(0).Rows(i).Item("PrdID") & "' AND OverDueAmt='" & CDbl(dsChrgAdj.Tables(0).Rows(0).Item("ChrgAmt")) & "' AND OptnTypeID='" & dsChrgAdj.Tables(0).Rows(0).Item("OptnTypeID") & "'"
 
-                dview.Table.DefaultView.RowFilter = strAcctID
+                dview.Table.DefaultView.RowFilter = strFilter
                 If dview.Table.DefaultView.Count = 0 Then
                     If dsChrgAdj.Tables(0).Rows(0).Item("OptnTypeID") = DsApp.Tables(0).Rows(i).Item("OptnTypeID") Then
                         DsApp.Tables(0).Rows(i).Item("OptnAmt") = 0

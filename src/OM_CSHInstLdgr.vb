@@ -68,7 +68,7 @@ Partial Public Class OM_CSHInstLdgr
             dsApprOD1 = New DataSet
             Dim dvApprOD As DataView
             Dim StrBOXml As String
-            Dim StrArrVchDet(2) As String
+            Dim StrArrSetlmnt(2) As String
             ' The unique ID is the user ID, menu ID and timestamp joined together. It is passed to
             ' every DAL call below.
             strUniqueID = strUserID + strMnuId + strDateTime
@@ -112,11 +112,11 @@ Partial Public Class OM_CSHInstLdgr
                         dsCsh.Tables("TBLCONTROL").Rows(0)("PendingApp") = strPendingApp
                         dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp") = strActualApp
                         'Code for Setlmnt-Charges Framing
-                        StrArrVchDet = objDalTxn.Fn_SAM_sGetSetlmnt(strUniqueID, strMnuId, stroprID)
+                        StrArrSetlmnt = objDalTxn.Fn_SAM_sGetSetlmnt(strUniqueID, strMnuId, stroprID)
                         ' "-1" in the first slot means settlement details were found. The second
                         ' slot holds their XML.
-                        If StrArrVchDet(0) = "-1" Then
-                            Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, StrArrVchDet(1))
+                        If StrArrSetlmnt(0) = "-1" Then
+                            Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, StrArrSetlmnt(1))
                             strActualApp = dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp")
                         End If
                         'Code for Setlmnt-Charges Framing
@@ -179,9 +179,9 @@ Partial Public Class OM_CSHInstLdgr
                             dsCsh.Tables("TBLCONTROL").Rows(0)("PendingApp") = strPendingApp
                             dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp") = strActualApp
                             'Code for Setlmnt-Charges Framing
-                            StrArrVchDet = objDalTxn.Fn_SAM_sGetSetlmnt(strUniqueID, strMnuId, stroprID)
-                            If StrArrVchDet(0) = "-1" Then
-                                Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, StrArrVchDet(1))
+                            StrArrSetlmnt = objDalTxn.Fn_SAM_sGetSetlmnt(strUniqueID, strMnuId, stroprID)
+                            If StrArrSetlmnt(0) = "-1" Then
+                                Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, StrArrSetlmnt(1))
                                 strActualApp = dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp")
                             End If
                             'Code for Setlmnt-Charges Framing
