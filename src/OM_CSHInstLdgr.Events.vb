@@ -87,7 +87,7 @@ Partial Public Class OM_CSHInstLdgr
             ' field.
             Dim strResult() As String = New String(2) {}
             Dim strLclResult() As String = New String(2) {}
-            Dim DsTempErrorXml As New DataSet
+            Dim dsAcctDesc As New DataSet
 
             ' Defaults to success, so a control ID with no branch, or one whose field is empty,
             ' returns "-1".
@@ -164,13 +164,13 @@ Partial Public Class OM_CSHInstLdgr
                         ' writes strAcctID back into the header's AcctID.
                         StrLclRet = objDalTxn.FnGetDescFld(strUniqueID, strBrID, strPrdID, strAcctID)
                         If StrLclRet(0) = "-1" Then
-                            DsTempErrorXml = objTdll.FnXMLToDS(StrLclRet(1), "")
+                            dsAcctDesc = objTdll.FnXMLToDS(StrLclRet(1), "")
                             ' Only the table count is checked here. The first table is expected to
                             ' hold at least one row.
-                            If DsTempErrorXml.Tables.Count > 0 Then
+                            If dsAcctDesc.Tables.Count > 0 Then
                                 dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("AcctID") = strAcctID
-                                dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("DBrID") = DsTempErrorXml.Tables(0).Rows(0)("BrName")
-                                dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("DAcctID") = DsTempErrorXml.Tables(0).Rows(0)("AccountName")
+                                dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("DBrID") = dsAcctDesc.Tables(0).Rows(0)("BrName")
+                                dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("DAcctID") = dsAcctDesc.Tables(0).Rows(0)("AccountName")
                             End If
                         End If
                         If strMnuId = "HM4" Or strMnuId = "HM5" Or strMnuId = "HM4_ABB" Or strMnuId = "HM5_ABB" Then
@@ -212,17 +212,17 @@ Partial Public Class OM_CSHInstLdgr
 
                         End If
                     Else
-                        Dim DTErrorCode As New DataSet
+                        Dim dsErrorCode As New DataSet
                         FnTaskGroup(dsCsh, "TXTAcctID", Nothing, Nothing, Nothing, Nothing, "Y"c, "TXTAcctID", False)
                         strResult(0) = "0"
                         ' On failure, element 1 holds error XML. Each row's ERRORNO, CTRL and
                         ' VALUE become one appended message.
-                        DTErrorCode = objTdll.FnXMLToDS(strResult(1), "")
+                        dsErrorCode = objTdll.FnXMLToDS(strResult(1), "")
                         'When strResult(0) <> "-1", the account is invalid for the operation because the account belongs to another operation. So wrong account is selected
-                        For inti = 0 To DTErrorCode.Tables(0).Rows.Count - 1
-                            Dim StrLclErmsg As String = objXMLMsg.FnGetMsg(DTErrorCode.Tables(0).Rows(inti).Item("ERRORNO"), strLang, DTErrorCode.Tables(0).Rows(inti).Item("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
-                            StrLclErmsg = StrLclErmsg + " " + DTErrorCode.Tables(0).Rows(inti).Item("VALUE")
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, DTErrorCode.Tables(0).Rows(inti).Item("ERRORNO"), "VALIDATION", StrLclErmsg, "")
+                        For inti = 0 To dsErrorCode.Tables(0).Rows.Count - 1
+                            Dim StrLclErmsg As String = objXMLMsg.FnGetMsg(dsErrorCode.Tables(0).Rows(inti).Item("ERRORNO"), strLang, dsErrorCode.Tables(0).Rows(inti).Item("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
+                            StrLclErmsg = StrLclErmsg + " " + dsErrorCode.Tables(0).Rows(inti).Item("VALUE")
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsErrorCode.Tables(0).Rows(inti).Item("ERRORNO"), "VALIDATION", StrLclErmsg, "")
                         Next
                         'EndR5
                     End If

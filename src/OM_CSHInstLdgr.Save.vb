@@ -52,7 +52,7 @@ Partial Public Class OM_CSHInstLdgr
             Dim strCashPostValue(4) As String
             Dim strChkAmtValue(2) As String
             Dim strChkComVaultAmt As String = "N"
-            Dim dsChkAmtVal As New DataSet
+            Dim dsValdnErr As New DataSet
             Dim strBrValFlg As String = "N"
             Dim dsBrValDataSet As New DataSet
             strInsGrp = ""
@@ -215,11 +215,11 @@ Partial Public Class OM_CSHInstLdgr
                         End If
                     Else
                         Dim strMsg As String
-                        dsChkAmtVal = objTdll.FnXMLToDS(strBrValue(1), "")
-                        For intj = 0 To dsChkAmtVal.Tables(0).Rows.Count - 1
-                            strMsg = objXMLMsg.FnGetMsg(dsChkAmtVal.Tables(0).Rows(intj)("ERRORNO"), strLang, dsChkAmtVal.Tables(0).Rows(intj)("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
-                            strMsg = strMsg + " " + dsChkAmtVal.Tables(0).Rows(intj)("VALUE")
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsChkAmtVal.Tables(0).Rows(intj)("ERRORNO"), "VALIDATION", strMsg, "")
+                        dsValdnErr = objTdll.FnXMLToDS(strBrValue(1), "")
+                        For intj = 0 To dsValdnErr.Tables(0).Rows.Count - 1
+                            strMsg = objXMLMsg.FnGetMsg(dsValdnErr.Tables(0).Rows(intj)("ERRORNO"), strLang, dsValdnErr.Tables(0).Rows(intj)("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
+                            strMsg = strMsg + " " + dsValdnErr.Tables(0).Rows(intj)("VALUE")
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsValdnErr.Tables(0).Rows(intj)("ERRORNO"), "VALIDATION", strMsg, "")
                         Next
                         strBrValue(0) = "0"
                         strBrValue(1) = StrErrMsg

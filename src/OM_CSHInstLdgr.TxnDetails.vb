@@ -15,8 +15,8 @@ Partial Public Class OM_CSHInstLdgr
         Try
             Dim dsCshTxn As DataSet
             Dim intHdrUnqID As Integer = 1
-            Dim intTblColCnt As Integer = 1
-            Dim intResColCnt As Integer = 0
+            Dim intSlNoTbl As Integer = 1
+            Dim intDetTbl As Integer = 0
             Dim intNoOfRows As Integer
             Dim intDRCnt As Integer
             Dim dblnetamt As Double
@@ -133,15 +133,15 @@ Partial Public Class OM_CSHInstLdgr
                     If dsHdrDet.Tables.Count <> 0 Then
                         If Not dsHdrDet.Tables(0).Columns.Contains("Msg") Then
                             intNoOfRows = 1
-                            intResColCnt = 0
+                            intDetTbl = 0
                             ' Table 1 lists the group serial numbers and table 0 holds their
                             ' detail rows. Each serial number yields exactly one result row.
-                            For i = 0 To dsHdrDet.Tables(intTblColCnt).Rows.Count - 1
-                                dv = New DataView(dsHdrDet.Tables(intResColCnt))
+                            For i = 0 To dsHdrDet.Tables(intSlNoTbl).Rows.Count - 1
+                                dv = New DataView(dsHdrDet.Tables(intDetTbl))
                                 ' All reads below go through dv.Table.DefaultView, so this filter
                                 ' selects the rows. At least one detail row must match, because
                                 ' row 0 is read.
-                                dv.Table.DefaultView.RowFilter = "InsGrpSlNo ='" & dsHdrDet.Tables(intTblColCnt).Rows(i).Item("InsGrpSlNo") & "'"
+                                dv.Table.DefaultView.RowFilter = "InsGrpSlNo ='" & dsHdrDet.Tables(intSlNoTbl).Rows(i).Item("InsGrpSlNo") & "'"
                                 dv.RowStateFilter = DataViewRowState.ModifiedCurrent
                                 dr = dsResult.Tables(0).NewRow
                                 dsResult.Tables(0).Rows.Add(dr)
@@ -202,7 +202,7 @@ Partial Public Class OM_CSHInstLdgr
                                     .Item("IDHID") = dv.Table.DefaultView(0).Item("IDHID")
                                     .Item("AutoCr") = dv.Table.DefaultView(0).Item("AutoCr")
 
-                                    If dsHdrDet.Tables(intResColCnt).Columns.Contains("Purpose") Then
+                                    If dsHdrDet.Tables(intDetTbl).Columns.Contains("Purpose") Then
                                         .Item("Purpose") = dv.Table.DefaultView(0).Item("Purpose")
                                     End If
                                     .Item("GLHeadGrp") = dv.Table.DefaultView(0).Item("GLHeadGrp")

@@ -242,10 +242,10 @@ Partial Public Class OM_CSHInstLdgr
         Dim xDoc As New Xml.XmlDocument
         xDoc.XmlResolver = Nothing
         xDoc.LoadXml(Str)
-        Dim objAttr As Xml.XmlNodeList
-        objAttr = xDoc.GetElementsByTagName(TagName)
-        If objAttr.Count > 0 Then
-            Return objAttr(0).InnerXml
+        Dim objNodes As Xml.XmlNodeList
+        objNodes = xDoc.GetElementsByTagName(TagName)
+        If objNodes.Count > 0 Then
+            Return objNodes(0).InnerXml
         Else
             Return ""
         End If
