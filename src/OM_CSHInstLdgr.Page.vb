@@ -174,14 +174,12 @@ Partial Public Class OM_CSHInstLdgr
             ' agree with the header. Only row 0 of each table is changed, so any further rows keep
             ' their old account.
             If dsCsh.Tables("TBLCONTROL").Rows(0).Item("OprTag") = "M" And strMnuId = "HM4" Then
-                Dim dsTemp As New DataSet
                 Dim dsMod As New DataSet
-                Dim dsModD3 As DataSet
-                dsModD3 = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0).Item("BOXML"), "")
-                dsModD3.Tables(0).Rows(0).Item("AcctID") = strAcctID
-                dsCsh.Tables("TBLCONTROL").Rows(0).Item("BOXML") = objTdll.FnDSToXML(dsModD3)
+                Dim dsBO As DataSet
+                dsBO = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0).Item("BOXML"), "")
+                dsBO.Tables(0).Rows(0).Item("AcctID") = strAcctID
+                dsCsh.Tables("TBLCONTROL").Rows(0).Item("BOXML") = objTdll.FnDSToXML(dsBO)
 
-                dsdummy = New DataSet
                 ' The grid XML holds a second XML document in ITEMDET.XMLStr. Both the outer row
                 ' and the inner document are updated, then re-serialised from the inside out.
                 dsdummy = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0).Item("OprtnDet_GrdXml"), "")
@@ -192,8 +190,6 @@ Partial Public Class OM_CSHInstLdgr
                 dsCsh.Tables("TBLCONTROL").Rows(0).Item("OprtnDet_GrdXml") = objTdll.FnDSToXML(dsdummy)
 
 
-                dsdummy = New DataSet
-                dsMod = New DataSet
                 ' This uses the same layout as the grid XML. The outer account is set on the first
                 ' table, and the nested XMLStr is read from ITEMDET.
                 dsdummy = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0).Item("OprtnDetl"), "")
@@ -205,7 +201,6 @@ Partial Public Class OM_CSHInstLdgr
 
 
 
-                dsdummy = New DataSet
                 dsMod = New DataSet
                 ' ActualApp has no nested document, so only its first row is updated.
                 dsdummy = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0).Item("ActualApp"), "")
