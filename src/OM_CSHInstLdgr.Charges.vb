@@ -164,7 +164,6 @@ Partial Public Class OM_CSHInstLdgr
         Dim strALoanChrgs As String
         Try
             DsChrg = New DataSet
-            dsAdjChrg = New DataSet
             strALoanChrgs = objBnkSys.Fn_SAM_sGetChrgs(StrUnqID, strMnuId, stroprID, Setlmnt, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("BrID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("AcctID"), strBusnDt)
             ' An empty charge string leaves DsChrg with no tables, so nothing is applied.
             If strALoanChrgs <> "" Then DsChrg = objTdll.FnXMLToDS(strALoanChrgs, "")
@@ -185,14 +184,11 @@ Partial Public Class OM_CSHInstLdgr
     ''' the charge's OptnTypeID. It returns the updated approval rows.
     ''' </summary>
     Private Function FnAppendAdjChrgs(ByVal StrUnqID As String, ByVal DsChrg As DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String) As DataSet
-        Dim dsChrgAdj, DSAdhoc, DsApp As DataSet
+        Dim dsChrgAdj, DsApp As DataSet
         Dim strAppXml, strFilter As String
         Dim dview As DataView
         Dim i As Integer
         Try
-            dsChrgAdj = New DataSet
-            DSAdhoc = New DataSet
-            DsApp = New DataSet
             ' ActualApp must already hold the approval rows as XML.
             strAppXml = dsCsh.Tables("TBLCONTROL").Rows(0).Item("ActualApp")
 
@@ -236,7 +232,6 @@ Partial Public Class OM_CSHInstLdgr
         Dim strALoanChrgs As String
         Try
             DsChrg = New DataSet
-            dsAdjChrg = New DataSet
             strALoanChrgs = objBnkSys.Fn_SAM_sGetChrgs(StrUnqID, strMnuId, stroprID, Dview.Table.DefaultView.Item(0).Item("SetGLHeadID"), Dview.Table.DefaultView.Item(0).Item("BrID"), Dview.Table.DefaultView.Item(0).Item("PrdID"), Dview.Table.DefaultView.Item(0).Item("AcctID"), strBusnDt)
             If strALoanChrgs <> "" Then DsChrg = objTdll.FnXMLToDS(strALoanChrgs, "")
             If DsChrg.Tables.Count > 0 Then
@@ -252,14 +247,11 @@ Partial Public Class OM_CSHInstLdgr
         End Try
     End Function
     Private Function FnAppendAdjChrgs_Fetch(ByVal StrUnqID As String, ByVal DsChrg As DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String, ByRef DsAppr As DataSet) As DataSet
-        Dim dsChrgAdj, DSAdhoc, DsApp As DataSet
+        Dim dsChrgAdj, DsApp As DataSet
         Dim strFilter As String
         Dim dview As DataView
         Dim i As Integer
         Try
-            dsChrgAdj = New DataSet
-            DSAdhoc = New DataSet
-            DsApp = New DataSet
 
             dsChrgAdj = ObjChrgCal.FnChrgRoutine(StrUnqID, StrPrdID, DsChrg.Tables(0).Rows(intChrg).Item("PrdChrgID"), DsChrg.Tables(0).Rows(intChrg).Item("Amt"), DsChrg.Tables(0).Rows(intChrg).Item("Yrs"), DsChrg.Tables(0).Rows(intChrg).Item("Mnths"), DsChrg.Tables(0).Rows(intChrg).Item("Days"), DsChrg.Tables(0).Rows(intChrg).Item("CalcDays"))
             DsApp = DsAppr

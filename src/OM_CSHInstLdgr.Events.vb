@@ -86,7 +86,6 @@ Partial Public Class OM_CSHInstLdgr
             ' FnGetDenomDet and FnOnCashBusnActNew do the same, while FnInitCashOpen uses the
             ' field.
             Dim strResult() As String = New String(2) {}
-            Dim strLclResult() As String = New String(2) {}
             Dim dsAcctDesc As New DataSet
 
             ' Defaults to success, so a control ID with no branch, or one whose field is empty,

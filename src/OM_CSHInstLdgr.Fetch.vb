@@ -27,7 +27,6 @@ Partial Public Class OM_CSHInstLdgr
             strConn = objBConfg.GetCnStr
             objTxn.FuncCreateConnection(strUniqueID, strConn)
 
-            ReDim strRes(2)
             dsApproval = New DataSet
             dsCsh = New DataSet
             ' The incoming screen XML must be parsed into dsCsh and ColnEntVar first, because
@@ -48,17 +47,14 @@ Partial Public Class OM_CSHInstLdgr
                     With objApprval
                         strRes = .FnGETUnAuthTXN(strUniqueID, strPKID)
                     End With
-                    dsApproval = New DataSet
                     dsApproval = objTdll.FnXMLToDS(strRes(1), "")
                     With dsApproval
                         If .Tables(0).Rows.Count <> 0 Then
-                            strOprBrID = strOprBrID
                             stroprID = .Tables(0).Rows(0).Item("OprtnID")
                             strInsGrp = .Tables(0).Rows(0).Item("InsGrpID")
                             ' The business date is turned into dd-MM-yyyy here so that the
                             ' header-count and key-field lookups below both receive that form.
                             strBusnDt = Format(CDate(strBusnDt), "dd-MM-yyyy")
-                            strMnuId = strMnuId
                             strRes = objDalTxn.Fn_CSH_sSelHdrCntForInsGrpID(strUniqueID, strInsGrp, strOprBrID, strBusnDt, strIsIDH)
 
                             ' An empty result leaves the header count at 0.
@@ -188,7 +184,6 @@ Partial Public Class OM_CSHInstLdgr
             Dim strRes(2) As String
             Dim strEditOrAuth As String
             strConn = objBConfg.GetCnStr
-            ReDim strRes(2)
 
             If (strOperation = "M") Or (strOperation = "H") Or (strOperation = "V") Then
 

@@ -105,7 +105,6 @@ Partial Public Class OM_CSHInstLdgr
                 ' On success, strRtnCshAcct(1) is an XML result. Table 0 carries product and
                 ' operation values, and table 1 carries the cashier account.
                 If strRtnCshAcct(0) = "-1" Then
-                    dsDum = New DataSet
                     dsDum = objTdll.FnXMLToDS(strRtnCshAcct(1), "")
                     If dsDum.Tables.Count <> 0 Then
                         If dsDum.Tables(0).Rows.Count <> 0 Then
@@ -178,7 +177,6 @@ Partial Public Class OM_CSHInstLdgr
     Private Function FnBuildVaultDenomDetl() As String
         Try
             Dim dsTxn As DataSet
-            dsTxn = New DataSet
             dsTxn = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0).Item("CSHDenmDetl_DenomXml"), "")
             If dsTxn.Tables(0).Rows.Count <> 0 Then
                 For inti = 0 To dsTxn.Tables(0).Rows.Count - 1

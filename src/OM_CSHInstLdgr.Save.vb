@@ -50,10 +50,8 @@ Partial Public Class OM_CSHInstLdgr
             Dim strCollValue(2) As String
             Dim strBrValue(2) As String
             Dim strCashPostValue(4) As String
-            Dim strChkAmtValue(2) As String
             Dim strChkComVaultAmt As String = "N"
             Dim dsValdnErr As New DataSet
-            Dim strBrValFlg As String = "N"
             Dim dsBrValDataSet As New DataSet
             strInsGrp = ""
 
@@ -63,7 +61,6 @@ Partial Public Class OM_CSHInstLdgr
                 objTxn.FuncBeginTransaction(strUniqueID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strTxnFlg = "Y"
                 Dim dsTmp As DataSet
-                dsTmp = New DataSet()
 
                 strBsnsXML = Replace(strBsnsXML, Chr(10), "")
                 ' Line feeds are removed first so that only a tab separates consecutive
@@ -80,7 +77,6 @@ Partial Public Class OM_CSHInstLdgr
                 For inti = 0 To strOprtnXML.Length - 1         'For the Number of Operations selected 
 
                     dsHdrDet = New DataSet()
-                    dsTmp = New DataSet()
 
                     '**** For Binding SessionId to XML
                     dsTmp = objTdll.FnXMLToDS(strOprtnXML(inti), "")
@@ -100,7 +96,6 @@ Partial Public Class OM_CSHInstLdgr
                     dsCsh.Tables("TBLCONTROL").Rows(0).Item("BOXML") = strOprtnXML(inti)
 
                     Dim dsOprIDDet As DataSet
-                    dsOprIDDet = New DataSet
                     dsOprIDDet = objTdll.FnXMLToDS(strOprtnXML(inti), "")
                     If dsOprIDDet.Tables.Count <> 0 Then
                         If dsOprIDDet.Tables(0).Rows.Count <> 0 Then
@@ -111,7 +106,6 @@ Partial Public Class OM_CSHInstLdgr
                     'Change for Cash Vault
                     If strMnuId = "HM7" Then
                         Dim dsChkAmtDt As DataSet
-                        dsChkAmtDt = New DataSet
                         ' This call reads strBrID, strPrdID and strCshrID before they are
                         ' refreshed from the header below. The refreshed values only take
                         ' effect for the next operation.
@@ -223,7 +217,6 @@ Partial Public Class OM_CSHInstLdgr
                         Next
                         strBrValue(0) = "0"
                         strBrValue(1) = StrErrMsg
-                        strBrValFlg = "Y"
                     End If
                     If strBrValue(0) <> "-1" Then Exit For
                 Next
@@ -364,7 +357,6 @@ Partial Public Class OM_CSHInstLdgr
 
             dsHdrUnqDet = New DataSet
             dsHdrDet = New DataSet
-            dsHdrDet2 = New DataSet
 
             ' The incoming XML is parsed into dsCsh before any operation is processed.
             objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsCsh, StrErrMsg, XMLSchema)

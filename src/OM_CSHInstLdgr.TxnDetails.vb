@@ -21,7 +21,6 @@ Partial Public Class OM_CSHInstLdgr
             Dim intDRCnt As Integer
             Dim dblnetamt As Double
             Dim strRecStat() As String = New String(2) {}
-            Dim strResult1() As String = New String(2) {}
             Dim i As Integer
             Dim dr As DataRow
             Dim dv As DataView
@@ -87,7 +86,6 @@ Partial Public Class OM_CSHInstLdgr
                 End If
             End If
             FnInitBsnOprDS()
-            dsCshTxn = New DataSet
             strRecStat = objDalTxn.Fn_CSH_sCSelOprtnIDVInsGID(strUniqueID, strOprBrID, strInsGrp, strOperation, strIsIDH, strBusnDt)
             ' An empty result ends the load with approve enabled and reject disabled. M and V
             ' report different codes, so the caller can tell the two apart.
@@ -301,9 +299,7 @@ Partial Public Class OM_CSHInstLdgr
     ''' </summary>
     Private Function FnInitBsnOprDS()
         Try
-            Dim strCntlData(2) As String
             Dim DCltn As DataColumnCollection
-            Dim drDet As DataRow
             dsResult = New DataSet()
             dsResult.Tables.Add("ITEMDET")
             DCltn = dsResult.Tables(0).Columns
@@ -329,7 +325,6 @@ Partial Public Class OM_CSHInstLdgr
         Try
             Dim strCntlData(2) As String
             Dim DCltn As DataColumnCollection
-            Dim drDet As DataRow
             Dim intC As Integer
             dsResult = New DataSet()
             dsResult.Tables.Add("ITEMDET")

@@ -91,8 +91,7 @@ Partial Public Class OM_CSHInstLdgr
     Private Function FnRtnXMLForApprvl(ByVal strOprID As String) As String
         Try
             dsApproval = New DataSet
-            Dim RetXMLApproval As String, drApproval As DataRow, dcApproval As DataColumnCollection
-            Dim strOPNameVal(2) As String
+            Dim drApproval As DataRow, dcApproval As DataColumnCollection
             With dsApproval
                 .DataSetName = "DETAIL"
                 .Tables.Add("Table")
@@ -163,7 +162,6 @@ Partial Public Class OM_CSHInstLdgr
             ' For menu HM4, CVType holds "menu,screen" and replaces both IDs. With fewer than two
             ' parts, the IDs stay as they are.
             If strMnuId = "HM4" Then
-                ReDim strval(1)
                 strval = CStr(dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CVType")).Split(",")
                 If strval.Length > 1 Then
                     strMnuId = strval(0)

@@ -64,8 +64,6 @@ Partial Public Class OM_CSHInstLdgr
     Private Function FnFetchAppropDet() As String
         Try
             Dim dsApprOD, dsApprOD1 As DataSet
-            dsApprOD = New DataSet
-            dsApprOD1 = New DataSet
             Dim dvApprOD As DataView
             Dim StrBOXml As String
             Dim StrArrSetlmnt(2) As String
@@ -233,11 +231,8 @@ Partial Public Class OM_CSHInstLdgr
     'Framing Penalty amount if Setoff option selected
     Private Function Fn_DEP_sCalcPenalty(ByVal StrUnqID As String, ByRef DsCsh As DataSet, ByVal strPnlAmtXml As String, ByRef DsApprop As DataSet) As String
         Try
-            Dim DsPenalty As DataSet
             Dim DsPenaltyDtls As DataSet
             Dim Intcnt As Integer
-            DsPenaltyDtls = New DataSet
-            DsPenalty = New DataSet
 
             DsPenaltyDtls = objTdll.FnXMLToDS(strPnlAmtXml, "")
             ' VB And does not short-circuit. Every column named in the condition must exist on
@@ -271,11 +266,8 @@ Partial Public Class OM_CSHInstLdgr
     ''' </summary>
     Private Function Fn_DEP_sCalcPenalty_Fetch(ByVal StrUnqID As String, ByVal strPnlAmtXml As String, ByRef DsApprop As DataSet) As String
         Try
-            Dim DsPenalty As DataSet
             Dim DsPenaltyDtls As DataSet
             Dim Intcnt As Integer
-            DsPenaltyDtls = New DataSet
-            DsPenalty = New DataSet
 
             DsPenaltyDtls = objTdll.FnXMLToDS(strPnlAmtXml, "")
             For Intcnt = 0 To DsApprop.Tables(0).Rows.Count - 1
@@ -309,7 +301,6 @@ Partial Public Class OM_CSHInstLdgr
             Dim dsAppr As DataSet
             Dim dsCharge As DataSet
             Dim StrChrgXML As String
-            dsAppr = New DataSet
             dsCharge = New DataSet
             StrChrgXML = ""
             dsAppr = objTdll.FnXMLToDS(AppropXml, "")
