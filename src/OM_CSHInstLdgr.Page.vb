@@ -98,7 +98,7 @@ Partial Public Class OM_CSHInstLdgr
             If strMnuId = "HM5" Or strMnuId = "HM4" Or strMnuId = "HM4_ABB" Or strMnuId = "HM5_ABB" Then
                 dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CVType") = "HM4,HS4"
                 objBnkSysGen.FnChngEntColValues(ColnEntVar, "EVRECSTATUS", "")
-                FnTaskGroup(dsCsh, "TTNInsGrpID", Chr(0), Chr(0), Chr(0), Chr(0), Chr(0), "TTNInsGrpID", False)
+                FnTaskGroup(dsCsh, "TTNInsGrpID", Nothing, Nothing, Nothing, Nothing, Nothing, "TTNInsGrpID", False)
             End If
            
             strRet(0) = "-1"

@@ -62,14 +62,14 @@ Partial Public Class OM_CSHInstLdgr
                 strTxnFlg = "Y"
                 Dim dsTmp As DataSet
 
-                strBsnsXML = Replace(strBsnsXML, Chr(10), "")
+                strBsnsXML = Replace(strBsnsXML, vbLf, "")
                 ' Line feeds are removed first so that only a tab separates consecutive
                 ' ITEMDET elements. The tab is needed for the split marker to match. Each
                 ' "/>", tab, "<ITEMDET" boundary becomes "/></NewDataSet>|<NewDataSet>", tab,
                 ' "<ITEMDET". This gives one NewDataSet document per operation: three items
                 ' give three documents. Items separated by any other whitespace stay in one
                 ' document.
-                strBsnsXML = Replace(strBsnsXML, "/>" & Chr(9) & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & Chr(9) & "<ITEMDET")
+                strBsnsXML = Replace(strBsnsXML, "/>" & vbTab & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & vbTab & "<ITEMDET")
                 strOprtnXML = strBsnsXML.Split(CType("|", Char))
 
                 ' strBrValue is reassigned on every pass. The loop stops at the first operation
@@ -365,8 +365,8 @@ Partial Public Class OM_CSHInstLdgr
                 objTxn.FuncBeginTransaction(strUniqueID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strTxnFlg = "Y"
 
-                strBsnsXML = Replace(strBsnsXML, Chr(10), "")
-                strBsnsXML = Replace(strBsnsXML, "/>" & Chr(9) & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & Chr(9) & "<ITEMDET")
+                strBsnsXML = Replace(strBsnsXML, vbLf, "")
+                strBsnsXML = Replace(strBsnsXML, "/>" & vbTab & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & vbTab & "<ITEMDET")
                 strOprtnXML = strBsnsXML.Split(CType("|", Char))
                 Dim strMsg As String
 
