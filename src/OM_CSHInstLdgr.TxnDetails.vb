@@ -17,7 +17,6 @@ Partial Public Class OM_CSHInstLdgr
             Dim intHdrUnqID As Integer = 1
             Dim intSlNoTbl As Integer = 1
             Dim intDetTbl As Integer = 0
-            Dim intNoOfRows As Integer
             Dim intDRCnt As Integer
             Dim dblnetamt As Double
             Dim strRecStat() As String = New String(2) {}
@@ -130,7 +129,6 @@ Partial Public Class OM_CSHInstLdgr
                     dsHdrDet = objTdll.FnXMLToDS(strRecStat(1), "")
                     If dsHdrDet.Tables.Count <> 0 Then
                         If Not dsHdrDet.Tables(0).Columns.Contains("Msg") Then
-                            intNoOfRows = 1
                             intDetTbl = 0
                             ' Table 1 lists the group serial numbers and table 0 holds their
                             ' detail rows. Each serial number yields exactly one result row.

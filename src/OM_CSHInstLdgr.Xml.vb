@@ -236,10 +236,10 @@ Partial Public Class OM_CSHInstLdgr
     ''' <summary>
     ''' Returns "" when the tag is absent, unlike SetTagValue, which needs the tag to exist.
     ''' </summary>
-    Private Function GetTagValue(ByVal Str As String, ByVal TagName As String) As String
+    Private Function GetTagValue(ByVal XMLStr As String, ByVal TagName As String) As String
         Dim xDoc As New Xml.XmlDocument
         xDoc.XmlResolver = Nothing
-        xDoc.LoadXml(Str)
+        xDoc.LoadXml(XMLStr)
         Dim objNodes As Xml.XmlNodeList
         objNodes = xDoc.GetElementsByTagName(TagName)
         If objNodes.Count > 0 Then
