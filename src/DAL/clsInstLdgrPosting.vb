@@ -124,11 +124,11 @@ Namespace Global.WELNONO.CASHIERS.DAL
         ''' <summary>Moves the balances of the group's waiting lines and marks them final.</summary>
         Private Sub FnMakeFinal(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strBusnDt As String, ByVal strGrp As String, ByVal strUsrID As String, ByVal strLogDt As String)
             Dim ds As DataSet = objDA.FuncExecuteDataSet(strUniqueID, "SELECT PKID, InsType, DrCr, TxnAmount, AcctBrID, PrdID, AcctID, TxnBrID, TxnPrdID, TxnAcctNo FROM CSH_tInstLdgrHdr" & strGrpWhere & " AND Approve = 'N' AND Reject = 'N'", strBrID, strBusnDt, strGrp)
-            Const strBal As String = "UPDATE SAM_tAcct SET Balance = Balance + @p3 WHERE BrID = @p0 AND PrdID = @p1 AND AcctID = @p2"
+            Const strBalUpd As String = "UPDATE SAM_tAcct SET Balance = Balance + @p3 WHERE BrID = @p0 AND PrdID = @p1 AND AcctID = @p2"
             For Each dr As DataRow In ds.Tables(0).Rows
                 Dim dblAmt As Double = CDbl(dr("TxnAmount")) * If(CStr(dr("DrCr")) = "D", -1, 1)
-                objDA.FuncExecuteNonQuery(strUniqueID, strBal, dr("AcctBrID"), dr("PrdID"), dr("AcctID"), dblAmt)
-                objDA.FuncExecuteNonQuery(strUniqueID, strBal, dr("TxnBrID"), dr("TxnPrdID"), dr("TxnAcctNo"), If(CStr(dr("InsType")) = "VAULT", -dblAmt, dblAmt))
+                objDA.FuncExecuteNonQuery(strUniqueID, strBalUpd, dr("AcctBrID"), dr("PrdID"), dr("AcctID"), dblAmt)
+                objDA.FuncExecuteNonQuery(strUniqueID, strBalUpd, dr("TxnBrID"), dr("TxnPrdID"), dr("TxnAcctNo"), If(CStr(dr("InsType")) = "VAULT", -dblAmt, dblAmt))
                 objDA.FuncExecuteNonQuery(strUniqueID, "UPDATE CSH_tInstLdgrHdr SET Approve = 'Y', LstApprvdBy = @p1, LstApprvdDt = @p2 WHERE PKID = @p0", dr("PKID"), strUsrID, strLogDt)
             Next
         End Sub
