@@ -25,7 +25,7 @@ Partial Public Class OM_CSHInstLdgr
     ''' </summary>
     Private Function FnFrameBO(ByVal StrUnqID As String, ByRef DsXsInt As DataSet, ByRef DsApp As DataSet, ByVal DsOM As DataSet)
         Try
-            Dim DsXsIntRw As DataRow
+            Dim drXsInt As DataRow
             Dim intXsIntOvrDue As Integer = 0
             Dim dsXsIntRev As New DataSet
             Dim dv As DataView
@@ -50,8 +50,8 @@ Partial Public Class OM_CSHInstLdgr
 
                             ' The row is added before it is filled so that Rows.Count - 1 in the
                             ' With block addresses it.
-                            DsXsIntRw = DsXsInt.Tables(0).NewRow
-                            DsXsInt.Tables(0).Rows.Add(DsXsIntRw)
+                            drXsInt = DsXsInt.Tables(0).NewRow
+                            DsXsInt.Tables(0).Rows.Add(drXsInt)
 
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
                                 ' Every GL head column listed in DsOprDet starts at 0.0 rather
