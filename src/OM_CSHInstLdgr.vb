@@ -64,11 +64,9 @@ Partial Public Class OM_CSHInstLdgr
     Private Function FnFetchAppropDet() As String
         Try
             Dim dsApprOD, dsApprOD1 As DataSet
-            dsApprOD = New DataSet
-            dsApprOD1 = New DataSet
             Dim dvApprOD As DataView
             Dim StrBOXml As String
-            Dim StrArrVchDet(2) As String
+            Dim StrArrSetlmnt(2) As String
             ' The unique ID is the user ID, menu ID and timestamp joined together. It is passed to
             ' every DAL call below.
             strUniqueID = strUserID + strMnuId + strDateTime
@@ -112,11 +110,11 @@ Partial Public Class OM_CSHInstLdgr
                         dsCsh.Tables("TBLCONTROL").Rows(0)("PendingApp") = strPendingApp
                         dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp") = strActualApp
                         'Code for Setlmnt-Charges Framing
-                        StrArrVchDet = objDalTxn.Fn_SAM_sGetSetlmnt(strUniqueID, strMnuId, stroprID)
+                        StrArrSetlmnt = objDalTxn.Fn_SAM_sGetSetlmnt(strUniqueID, strMnuId, stroprID)
                         ' "-1" in the first slot means settlement details were found. The second
                         ' slot holds their XML.
-                        If StrArrVchDet(0) = "-1" Then
-                            Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, StrArrVchDet(1))
+                        If StrArrSetlmnt(0) = "-1" Then
+                            Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, StrArrSetlmnt(1))
                             strActualApp = dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp")
                         End If
                         'Code for Setlmnt-Charges Framing
@@ -179,9 +177,9 @@ Partial Public Class OM_CSHInstLdgr
                             dsCsh.Tables("TBLCONTROL").Rows(0)("PendingApp") = strPendingApp
                             dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp") = strActualApp
                             'Code for Setlmnt-Charges Framing
-                            StrArrVchDet = objDalTxn.Fn_SAM_sGetSetlmnt(strUniqueID, strMnuId, stroprID)
-                            If StrArrVchDet(0) = "-1" Then
-                                Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, StrArrVchDet(1))
+                            StrArrSetlmnt = objDalTxn.Fn_SAM_sGetSetlmnt(strUniqueID, strMnuId, stroprID)
+                            If StrArrSetlmnt(0) = "-1" Then
+                                Fn_SAM_sFrameChrgs(strUniqueID, dsCsh, StrArrSetlmnt(1))
                                 strActualApp = dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp")
                             End If
                             'Code for Setlmnt-Charges Framing
@@ -233,11 +231,8 @@ Partial Public Class OM_CSHInstLdgr
     'Framing Penalty amount if Setoff option selected
     Private Function Fn_DEP_sCalcPenalty(ByVal StrUnqID As String, ByRef DsCsh As DataSet, ByVal strPnlAmtXml As String, ByRef DsApprop As DataSet) As String
         Try
-            Dim DsPenalty As DataSet
             Dim DsPenaltyDtls As DataSet
             Dim Intcnt As Integer
-            DsPenaltyDtls = New DataSet
-            DsPenalty = New DataSet
 
             DsPenaltyDtls = objTdll.FnXMLToDS(strPnlAmtXml, "")
             ' VB And does not short-circuit. Every column named in the condition must exist on
@@ -271,11 +266,8 @@ Partial Public Class OM_CSHInstLdgr
     ''' </summary>
     Private Function Fn_DEP_sCalcPenalty_Fetch(ByVal StrUnqID As String, ByVal strPnlAmtXml As String, ByRef DsApprop As DataSet) As String
         Try
-            Dim DsPenalty As DataSet
             Dim DsPenaltyDtls As DataSet
             Dim Intcnt As Integer
-            DsPenaltyDtls = New DataSet
-            DsPenalty = New DataSet
 
             DsPenaltyDtls = objTdll.FnXMLToDS(strPnlAmtXml, "")
             For Intcnt = 0 To DsApprop.Tables(0).Rows.Count - 1
@@ -309,7 +301,6 @@ Partial Public Class OM_CSHInstLdgr
             Dim dsAppr As DataSet
             Dim dsCharge As DataSet
             Dim StrChrgXML As String
-            dsAppr = New DataSet
             dsCharge = New DataSet
             StrChrgXML = ""
             dsAppr = objTdll.FnXMLToDS(AppropXml, "")

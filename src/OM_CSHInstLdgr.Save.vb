@@ -50,10 +50,8 @@ Partial Public Class OM_CSHInstLdgr
             Dim strCollValue(2) As String
             Dim strBrValue(2) As String
             Dim strCashPostValue(4) As String
-            Dim strChkAmtValue(2) As String
             Dim strChkComVaultAmt As String = "N"
-            Dim dsChkAmtVal As New DataSet
-            Dim strBrValFlg As String = "N"
+            Dim dsValdnErr As New DataSet
             Dim dsBrValDataSet As New DataSet
             strInsGrp = ""
 
@@ -63,16 +61,15 @@ Partial Public Class OM_CSHInstLdgr
                 objTxn.FuncBeginTransaction(strUniqueID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strTxnFlg = "Y"
                 Dim dsTmp As DataSet
-                dsTmp = New DataSet()
 
-                strBsnsXML = Replace(strBsnsXML, Chr(10), "")
+                strBsnsXML = Replace(strBsnsXML, vbLf, "")
                 ' Line feeds are removed first so that only a tab separates consecutive
                 ' ITEMDET elements. The tab is needed for the split marker to match. Each
                 ' "/>", tab, "<ITEMDET" boundary becomes "/></NewDataSet>|<NewDataSet>", tab,
                 ' "<ITEMDET". This gives one NewDataSet document per operation: three items
                 ' give three documents. Items separated by any other whitespace stay in one
                 ' document.
-                strBsnsXML = Replace(strBsnsXML, "/>" & Chr(9) & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & Chr(9) & "<ITEMDET")
+                strBsnsXML = Replace(strBsnsXML, "/>" & vbTab & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & vbTab & "<ITEMDET")
                 strOprtnXML = strBsnsXML.Split(CType("|", Char))
 
                 ' strBrValue is reassigned on every pass. The loop stops at the first operation
@@ -80,7 +77,6 @@ Partial Public Class OM_CSHInstLdgr
                 For inti = 0 To strOprtnXML.Length - 1         'For the Number of Operations selected 
 
                     dsHdrDet = New DataSet()
-                    dsTmp = New DataSet()
 
                     '**** For Binding SessionId to XML
                     dsTmp = objTdll.FnXMLToDS(strOprtnXML(inti), "")
@@ -100,7 +96,6 @@ Partial Public Class OM_CSHInstLdgr
                     dsCsh.Tables("TBLCONTROL").Rows(0).Item("BOXML") = strOprtnXML(inti)
 
                     Dim dsOprIDDet As DataSet
-                    dsOprIDDet = New DataSet
                     dsOprIDDet = objTdll.FnXMLToDS(strOprtnXML(inti), "")
                     If dsOprIDDet.Tables.Count <> 0 Then
                         If dsOprIDDet.Tables(0).Rows.Count <> 0 Then
@@ -111,7 +106,6 @@ Partial Public Class OM_CSHInstLdgr
                     'Change for Cash Vault
                     If strMnuId = "HM7" Then
                         Dim dsChkAmtDt As DataSet
-                        dsChkAmtDt = New DataSet
                         ' This call reads strBrID, strPrdID and strCshrID before they are
                         ' refreshed from the header below. The refreshed values only take
                         ' effect for the next operation.
@@ -215,15 +209,14 @@ Partial Public Class OM_CSHInstLdgr
                         End If
                     Else
                         Dim strMsg As String
-                        dsChkAmtVal = objTdll.FnXMLToDS(strBrValue(1), "")
-                        For intj = 0 To dsChkAmtVal.Tables(0).Rows.Count - 1
-                            strMsg = objXMLMsg.FnGetMsg(dsChkAmtVal.Tables(0).Rows(intj)("ERRORNO"), strLang, dsChkAmtVal.Tables(0).Rows(intj)("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
-                            strMsg = strMsg + " " + dsChkAmtVal.Tables(0).Rows(intj)("VALUE")
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsChkAmtVal.Tables(0).Rows(intj)("ERRORNO"), "VALIDATION", strMsg, "")
+                        dsValdnErr = objTdll.FnXMLToDS(strBrValue(1), "")
+                        For intj = 0 To dsValdnErr.Tables(0).Rows.Count - 1
+                            strMsg = objXMLMsg.FnGetMsg(dsValdnErr.Tables(0).Rows(intj)("ERRORNO"), strLang, dsValdnErr.Tables(0).Rows(intj)("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
+                            strMsg = strMsg + " " + dsValdnErr.Tables(0).Rows(intj)("VALUE")
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsValdnErr.Tables(0).Rows(intj)("ERRORNO"), "VALIDATION", strMsg, "")
                         Next
                         strBrValue(0) = "0"
                         strBrValue(1) = StrErrMsg
-                        strBrValFlg = "Y"
                     End If
                     If strBrValue(0) <> "-1" Then Exit For
                 Next
@@ -364,7 +357,6 @@ Partial Public Class OM_CSHInstLdgr
 
             dsHdrUnqDet = New DataSet
             dsHdrDet = New DataSet
-            dsHdrDet2 = New DataSet
 
             ' The incoming XML is parsed into dsCsh before any operation is processed.
             objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsCsh, StrErrMsg, XMLSchema)
@@ -373,8 +365,8 @@ Partial Public Class OM_CSHInstLdgr
                 objTxn.FuncBeginTransaction(strUniqueID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 strTxnFlg = "Y"
 
-                strBsnsXML = Replace(strBsnsXML, Chr(10), "")
-                strBsnsXML = Replace(strBsnsXML, "/>" & Chr(9) & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & Chr(9) & "<ITEMDET")
+                strBsnsXML = Replace(strBsnsXML, vbLf, "")
+                strBsnsXML = Replace(strBsnsXML, "/>" & vbTab & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & vbTab & "<ITEMDET")
                 strOprtnXML = strBsnsXML.Split(CType("|", Char))
                 Dim strMsg As String
 

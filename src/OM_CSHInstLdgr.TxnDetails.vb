@@ -15,13 +15,11 @@ Partial Public Class OM_CSHInstLdgr
         Try
             Dim dsCshTxn As DataSet
             Dim intHdrUnqID As Integer = 1
-            Dim intTblColCnt As Integer = 1
-            Dim intResColCnt As Integer = 0
-            Dim intNoOfRows As Integer
+            Dim intSlNoTbl As Integer = 1
+            Dim intDetTbl As Integer = 0
             Dim intDRCnt As Integer
             Dim dblnetamt As Double
             Dim strRecStat() As String = New String(2) {}
-            Dim strResult1() As String = New String(2) {}
             Dim i As Integer
             Dim dr As DataRow
             Dim dv As DataView
@@ -87,7 +85,6 @@ Partial Public Class OM_CSHInstLdgr
                 End If
             End If
             FnInitBsnOprDS()
-            dsCshTxn = New DataSet
             strRecStat = objDalTxn.Fn_CSH_sCSelOprtnIDVInsGID(strUniqueID, strOprBrID, strInsGrp, strOperation, strIsIDH, strBusnDt)
             ' An empty result ends the load with approve enabled and reject disabled. M and V
             ' report different codes, so the caller can tell the two apart.
@@ -132,16 +129,15 @@ Partial Public Class OM_CSHInstLdgr
                     dsHdrDet = objTdll.FnXMLToDS(strRecStat(1), "")
                     If dsHdrDet.Tables.Count <> 0 Then
                         If Not dsHdrDet.Tables(0).Columns.Contains("Msg") Then
-                            intNoOfRows = 1
-                            intResColCnt = 0
+                            intDetTbl = 0
                             ' Table 1 lists the group serial numbers and table 0 holds their
                             ' detail rows. Each serial number yields exactly one result row.
-                            For i = 0 To dsHdrDet.Tables(intTblColCnt).Rows.Count - 1
-                                dv = New DataView(dsHdrDet.Tables(intResColCnt))
+                            For i = 0 To dsHdrDet.Tables(intSlNoTbl).Rows.Count - 1
+                                dv = New DataView(dsHdrDet.Tables(intDetTbl))
                                 ' All reads below go through dv.Table.DefaultView, so this filter
                                 ' selects the rows. At least one detail row must match, because
                                 ' row 0 is read.
-                                dv.Table.DefaultView.RowFilter = "InsGrpSlNo ='" & dsHdrDet.Tables(intTblColCnt).Rows(i).Item("InsGrpSlNo") & "'"
+                                dv.Table.DefaultView.RowFilter = "InsGrpSlNo ='" & dsHdrDet.Tables(intSlNoTbl).Rows(i).Item("InsGrpSlNo") & "'"
                                 dv.RowStateFilter = DataViewRowState.ModifiedCurrent
                                 dr = dsResult.Tables(0).NewRow
                                 dsResult.Tables(0).Rows.Add(dr)
@@ -202,7 +198,7 @@ Partial Public Class OM_CSHInstLdgr
                                     .Item("IDHID") = dv.Table.DefaultView(0).Item("IDHID")
                                     .Item("AutoCr") = dv.Table.DefaultView(0).Item("AutoCr")
 
-                                    If dsHdrDet.Tables(intResColCnt).Columns.Contains("Purpose") Then
+                                    If dsHdrDet.Tables(intDetTbl).Columns.Contains("Purpose") Then
                                         .Item("Purpose") = dv.Table.DefaultView(0).Item("Purpose")
                                     End If
                                     .Item("GLHeadGrp") = dv.Table.DefaultView(0).Item("GLHeadGrp")
@@ -301,9 +297,7 @@ Partial Public Class OM_CSHInstLdgr
     ''' </summary>
     Private Function FnInitBsnOprDS()
         Try
-            Dim strCntlData(2) As String
             Dim DCltn As DataColumnCollection
-            Dim drDet As DataRow
             dsResult = New DataSet()
             dsResult.Tables.Add("ITEMDET")
             DCltn = dsResult.Tables(0).Columns
@@ -329,7 +323,6 @@ Partial Public Class OM_CSHInstLdgr
         Try
             Dim strCntlData(2) As String
             Dim DCltn As DataColumnCollection
-            Dim drDet As DataRow
             Dim intC As Integer
             dsResult = New DataSet()
             dsResult.Tables.Add("ITEMDET")

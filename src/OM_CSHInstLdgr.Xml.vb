@@ -91,8 +91,7 @@ Partial Public Class OM_CSHInstLdgr
     Private Function FnRtnXMLForApprvl(ByVal strOprID As String) As String
         Try
             dsApproval = New DataSet
-            Dim RetXMLApproval As String, drApproval As DataRow, dcApproval As DataColumnCollection
-            Dim strOPNameVal(2) As String
+            Dim drApproval As DataRow, dcApproval As DataColumnCollection
             With dsApproval
                 .DataSetName = "DETAIL"
                 .Tables.Add("Table")
@@ -163,7 +162,6 @@ Partial Public Class OM_CSHInstLdgr
             ' For menu HM4, CVType holds "menu,screen" and replaces both IDs. With fewer than two
             ' parts, the IDs stay as they are.
             If strMnuId = "HM4" Then
-                ReDim strval(1)
                 strval = CStr(dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CVType")).Split(",")
                 If strval.Length > 1 Then
                     strMnuId = strval(0)
@@ -238,14 +236,14 @@ Partial Public Class OM_CSHInstLdgr
     ''' <summary>
     ''' Returns "" when the tag is absent, unlike SetTagValue, which needs the tag to exist.
     ''' </summary>
-    Private Function GetTagValue(ByVal Str As String, ByVal TagName As String) As String
+    Private Function GetTagValue(ByVal XMLStr As String, ByVal TagName As String) As String
         Dim xDoc As New Xml.XmlDocument
         xDoc.XmlResolver = Nothing
-        xDoc.LoadXml(Str)
-        Dim objAttr As Xml.XmlNodeList
-        objAttr = xDoc.GetElementsByTagName(TagName)
-        If objAttr.Count > 0 Then
-            Return objAttr(0).InnerXml
+        xDoc.LoadXml(XMLStr)
+        Dim objNodes As Xml.XmlNodeList
+        objNodes = xDoc.GetElementsByTagName(TagName)
+        If objNodes.Count > 0 Then
+            Return objNodes(0).InnerXml
         Else
             Return ""
         End If
