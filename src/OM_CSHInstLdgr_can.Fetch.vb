@@ -57,14 +57,11 @@ Partial Public Class OM_CSHInstLdgr_can
                         dsApproval = objTdll.FnXMLToDS(StrRetval(1), "")
                         With dsApproval
                             If .Tables(0).Rows.Count <> 0 Then
-                                strOprBrID = strOprBrID
                                 stroprID = .Tables(0).Rows(0).Item("OprtnID")
                                 strInsGrp = .Tables(0).Rows(0).Item("InsGrpID")
                                 ' The business date is reformatted before the header-count and
                                 ' key-field queries. CDate parses it with the current culture.
                                 strBusnDt = Format(CDate(strBusnDt), "dd-MM-yyyy")
-
-                                strMnuId = strMnuId
 
                                 StrRetval = objDalTxn.Fn_CSH_sSelHdrCntForInsGrpID(strUniqueID, strInsGrp, strOprBrID, strBusnDt, strIsIDH)
                                 If StrRetval(1) <> "" Then
