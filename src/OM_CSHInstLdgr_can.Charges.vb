@@ -16,12 +16,9 @@ Partial Public Class OM_CSHInstLdgr_can
             Dim intGl As Integer
             Dim intRow As Integer
             Dim newRwAppRec As System.Data.DataRow
-            Dim StrXMLStrt As String
             Dim DsXMLStrt As New System.Data.DataSet
             Dim intIPID As Integer
             Dim arr(2) As String
-            Dim strDRVchType As String
-            Dim iAmt As Decimal
             Dim dvChkAmt As System.Data.DataView
             Dim intChkAmt As Integer
             Dim intChargeExist As Integer
@@ -170,7 +167,6 @@ Partial Public Class OM_CSHInstLdgr_can
     Private Function FnAppendAdjChrgs(ByVal StrUnqID As String, ByVal DsChrg As System.Data.DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String) As System.Data.DataSet
         Try
             Dim DsChrgCalc As New System.Data.DataSet
-            Dim DsApp As New System.Data.DataSet
             Dim KeyView As System.Data.DataView
             Dim DsRtnApp As New System.Data.DataSet
             Dim intRow As Integer
@@ -235,11 +231,9 @@ Partial Public Class OM_CSHInstLdgr_can
     Private Function FnAppendAdjChrgs_Fetch(ByVal StrUnqID As String, ByVal DsChrg As System.Data.DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String, ByRef DsAppr As System.Data.DataSet) As System.Data.DataSet
         Try
             Dim DsChrgCalc As New System.Data.DataSet
-            Dim DsApp As New System.Data.DataSet
             Dim KeyView As System.Data.DataView
             Dim DsRtnApp As New System.Data.DataSet
             Dim intRow As Integer
-            Dim strApp As String
             Dim StrFilterApp As String
             DsChrgCalc = ObjChrgCal.FnChrgRoutine(StrUnqID, StrPrdID, DsChrg.Tables(0).Rows(intChrg)("PrdChrgID"), DsChrg.Tables(0).Rows(intChrg)("Amt"), DsChrg.Tables(0).Rows(intChrg)("Yrs"), DsChrg.Tables(0).Rows(intChrg)("Mnths"), DsChrg.Tables(0).Rows(intChrg)("Days"), DsChrg.Tables(0).Rows(intChrg)("CalcDays"))
             DsRtnApp = DsAppr

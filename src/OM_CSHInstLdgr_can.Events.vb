@@ -19,7 +19,7 @@ Partial Public Class OM_CSHInstLdgr_can
 #End Region
     Private Function FnOnEvntRaise(ByVal CtlID As String, ByVal EventName As String) As String()
         Try
-            Dim StrLclRetVal(2), StrOthBnkRet(2) As String
+            Dim StrLclRetVal(2) As String
             Dim dsLcl As New DataSet
             ' Results use "-1" for success; "0" or a message code means a validation failure, and
             ' the message text is appended to StrErrMsg rather than thrown.
@@ -248,7 +248,7 @@ Partial Public Class OM_CSHInstLdgr_can
     End Function
     Private Function FnOnCshOpngNew(Optional ByVal AllowOverride As Boolean = False)
         Try
-            Dim StrLclRetVal, strLclRetVal1(2), strLclRetVal2(2) As String
+            Dim strLclRetVal1(2), strLclRetVal2(2) As String
             Dim strErrMsgNo, VldType As String
             strConn = objBConfg.GetCnStr
             objTxn.FuncCreateConnection(strUniqueID, strConn)

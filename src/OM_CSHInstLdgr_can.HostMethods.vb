@@ -392,9 +392,7 @@ Partial Public Class OM_CSHInstLdgr_can
         Try
             Dim StrResult(2) As String
             dsDum = New DataSet
-            Dim dsMixLimit As DataSet
             dsCsh = New DataSet
-            dsMixLimit = New DataSet
 
             objXMLMsg.FuncGetXMLString(strXmlMsg, ColnEntVar, dsCsh, StrErrMsg, XMLSchema)
             FnAsgnXMLToStrVar(strXmlMsg, ColnEntVar, dsCsh)

@@ -63,14 +63,11 @@ Partial Public Class OM_CSHInstLdgr_can
 
             Dim strResult() As String
             Dim strApprov() As String
-            Dim dsApprov As DataSet
             Dim strDraft As String
             strDraft = "N"
             ReDim strResult(2)
             ReDim strApprov(2)
             Dim _ds As New DataSet
-            Dim strPartPay As String
-            strPartPay = "N"
             Dim dsTemp As New DataSet
             strInsGrp = ""
             Dim strInsGroup() As String
@@ -86,7 +83,6 @@ Partial Public Class OM_CSHInstLdgr_can
 
                 'For inserting the denomination details'
 
-                Dim dsTemp1 As New DataSet
                 ' This path runs without operation XML and only records denominations. It
                 ' commits and returns only when that insert returns "-1". Otherwise control
                 ' reaches the final Return with the unchanged result.
@@ -122,7 +118,6 @@ Partial Public Class OM_CSHInstLdgr_can
                     objTxn.FuncBeginTransaction(strUniqueID, DAComCon.UdtTransactionLevel.ReadUnCommitted)
                     strTxnFlg = "Y"
 
-                    Dim dsTemp1 As New DataSet
 
                     ' '**************************************************************LOOP CONTROL*****************************************************
                     strBsnsXML = Replace(strBsnsXML, vbLf, "")
@@ -134,7 +129,7 @@ Partial Public Class OM_CSHInstLdgr_can
                     ' breaks it apart.
                     strBsnsXML = Replace(strBsnsXML, "/>" & vbTab & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & vbTab & "<ITEMDET")
                     strOprtnXML = strBsnsXML.Split("|")
-                    Dim ds, dsMulti, dsb, dsApprDet As DataSet
+                    Dim ds, dsMulti, dsb As DataSet
                     Dim strOperationID As String
                     For inti = 0 To strOprtnXML.Length - 1
                         '******************************************************************'''Validation parameter'''
@@ -292,7 +287,6 @@ Partial Public Class OM_CSHInstLdgr_can
                             Next
                             strResult(0) = "0"
                             strResult(1) = StrErrMsg
-                            strPartPay = "Y"
                         End If
                         ' The first chunk that fails stops the loop, so its failure is kept.
                         If strResult(0) <> "-1" Then Exit For

@@ -10,13 +10,11 @@ Partial Public Class OM_CSHInstLdgr_can
         Dim TotAmt As Double
         Dim i As Integer
         Try
-            Dim dsSel As DataSet
-            Dim strHdrID, strIDHOProper As Integer
+            Dim strHdrID As Integer
             Dim intTokenNo As Integer = 1
-            Dim k As Integer
             Dim intHdrunqID As Integer = 1
             Dim strHdrDetRowCount As Integer = 0
-            Dim strResult(2), strMsgResult(2) As String
+            Dim strResult(2) As String
             dsDum = New DataSet
             dsHdrDet = New DataSet
             dsResult = New DataSet
@@ -133,7 +131,6 @@ Partial Public Class OM_CSHInstLdgr_can
                         dsHdrDet = objTdll.FnXMLToDS(strResult(1), "")
                         If dsHdrDet.Tables.Count <> 0 Then
                             If Not dsHdrDet.Tables(0).Columns.Contains("Msg") Then
-                                strIDHOProper = 1
                                 strHdrID = 0
                                 For i = 0 To dsHdrDet.Tables(1).Rows.Count - 1
                                     Dim dv As New DataView(dsHdrDet.Tables(strHdrID))

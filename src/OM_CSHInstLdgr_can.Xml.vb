@@ -28,7 +28,6 @@ Partial Public Class OM_CSHInstLdgr_can
             'Variable Declaration
             Dim dsDenom As New DataSet
             Dim DSTxDenDet As New DataSet
-            Dim dt As DataTable
             Dim dc As DataColumnCollection
             DSTxDenDet.Tables.Add("Table")
             dc = DSTxDenDet.Tables(0).Columns
@@ -121,8 +120,6 @@ Partial Public Class OM_CSHInstLdgr_can
             Dim dtHeader As DataTable
             Dim dcHeader As DataColumnCollection
             Dim drHeader As DataRow
-            Dim strKey() As String
-            ReDim strKey(2)
             With dsApproval
                 .DataSetName = "DETAIL"
                 .Tables.Add("Table")
@@ -175,8 +172,6 @@ Partial Public Class OM_CSHInstLdgr_can
     ''' </summary>
     Private Function FnAsgnXMLToStrVar(ByRef strXML As String, ByRef Coln() As Collection, ByRef DS As DataSet)
         Try
-            'Variable Declaration
-            Dim arrstrData() As String
             DS = New DataSet
             'Converting into XML
             objXMLMsg.FuncGetXMLString(strXML, Coln, DS, StrErrMsg, XMLSchema)
@@ -240,7 +235,6 @@ Partial Public Class OM_CSHInstLdgr_can
 
     Private Function FnIsHisReq(ByVal Coln() As Collection) As String
         Try
-            Dim strHIS As String
             Dim strAccessRights As String
             Dim arrstrData() As String
             strAccessRights = objBnkSysGen.FnRtnEntColValue(Coln, "EVACCESSRIGHTS")

@@ -288,7 +288,6 @@ Partial Public Class OM_CSHInstLdgr_can
     ''' </summary>
     Private Function Fn_DEP_sCalcPenalty(ByVal StrUnqID As String, ByRef DsCsh As DataSet, ByVal strPnlAmtXml As String, ByRef DsApprop As DataSet) As String
         Try
-            Dim DsApp As New DataSet
             Dim DsPnlAmt As New DataSet
             Dim i As Integer
             DsPnlAmt = objTdll.FnXMLToDS(strPnlAmtXml, "")
@@ -319,7 +318,6 @@ Partial Public Class OM_CSHInstLdgr_can
     ''' </summary>
     Private Function Fn_DEP_sCalcPenalty_Fetch(ByVal StrUnqID As String, ByVal strPnlAmtXml As String, ByRef DsApprop As DataSet) As String
         Try
-            Dim DsApp As New DataSet
             Dim DsPnlAmt As New DataSet
             Dim i As Integer
             DsPnlAmt = objTdll.FnXMLToDS(strPnlAmtXml, "")
