@@ -304,7 +304,6 @@ Partial Public Class OM_CSHInstLdgr_can
             If strLclRetVal1(0) = "-1" Or (strLclRetVal1(0) <> "-1" And AllowOverride) Then
                 strLclRetVal2 = objDalTxn.Fn_CSH_sSelCshAcctID(strUniqueID, strOprBrID, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CshrID"), strMnuId, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("OprID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CyID"), strBusnDt)
                 If strLclRetVal2(0) = "-1" Then
-                    dsDum = New DataSet
                     dsDum = objTdll.FnXMLToDS(strLclRetVal2(1), "")
                     ' If the result has no tables, nothing is filled in and the result stays "-1".
                     If dsDum.Tables.Count <> 0 Then

@@ -53,7 +53,6 @@ Partial Public Class OM_CSHInstLdgr_can
                         With objApprval
                             StrRetval = .FnGETUnAuthTXN(strUniqueID, strPKID)
                         End With
-                        dsApproval = New DataSet
                         dsApproval = objTdll.FnXMLToDS(StrRetval(1), "")
                         With dsApproval
                             If .Tables(0).Rows.Count <> 0 Then

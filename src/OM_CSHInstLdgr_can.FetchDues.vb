@@ -194,7 +194,6 @@ Partial Public Class OM_CSHInstLdgr_can
 
             For inti = 0 To strOprtnXML.Length - 1
                 dsHdrDet = New DataSet
-                dsTempOprtn = New DataSet
                 ' Only the first row's OprID of each piece is used. Pieces that yield no
                 ' tables or rows are skipped.
                 dsTempOprtn = objTdll.FnXMLToDS(strOprtnXML(inti), "")

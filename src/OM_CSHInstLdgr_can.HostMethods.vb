@@ -450,12 +450,10 @@ Partial Public Class OM_CSHInstLdgr_can
             If dsCsh.Tables("TBLCONTROL").Rows(0)("OprTag") = "M" And strMnuId = "HM4" Then
 
                 Dim dsLcl, dsLclDet As New DataSet
-                dsLcl = New DataSet
                 dsLcl = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0)("BOXML"), "")
                 dsLcl.Tables(0).Rows(0)("AcctID") = strAcctID
                 dsCsh.Tables("TBLCONTROL").Rows(0)("BOXML") = objTdll.FnDSToXML(dsLcl)
 
-                dsLcl = New DataSet
                 dsLcl = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0)("OprtnDet_GrdXml"), "")
                 dsLcl.Tables("ITEMDET").Rows(0)("AcctID") = strAcctID
                 dsLclDet = objTdll.FnXMLToDS(dsLcl.Tables("ITEMDET").Rows(0)("XMLStr"), "")
@@ -463,7 +461,6 @@ Partial Public Class OM_CSHInstLdgr_can
                 dsLcl.Tables("ITEMDET").Rows(0)("XMLStr") = objTdll.FnDSToXML(dsLclDet)
                 dsCsh.Tables("TBLCONTROL").Rows(0)("OprtnDet_GrdXml") = objTdll.FnDSToXML(dsLcl)
 
-                dsLcl = New DataSet
                 dsLclDet = New DataSet
                 dsLcl = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0)("OprtnDetl"), "")
                 dsLcl.Tables(0).Rows(0)("AcctID") = strAcctID
@@ -472,7 +469,6 @@ Partial Public Class OM_CSHInstLdgr_can
                 dsLcl.Tables("ITEMDET").Rows(0)("XMLStr") = objTdll.FnDSToXML(dsLclDet)
                 dsCsh.Tables("TBLCONTROL").Rows(0)("OprtnDetl") = objTdll.FnDSToXML(dsLcl)
 
-                dsLcl = New DataSet
                 dsLclDet = New DataSet
                 dsLcl = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp"), "")
                 dsLcl.Tables(0).Rows(0)("AcctID") = strAcctID

@@ -135,7 +135,6 @@ Partial Public Class OM_CSHInstLdgr_can
                         '******************************************************************'''Validation parameter'''
 
                         dsHdrDet = New DataSet
-                        dsMulti = New DataSet
                         dsMulti = objTdll.FnXMLToDS(strOprtnXML(inti), "")
                         If dsMulti.Tables.Count > 0 Then
                             If dsMulti.Tables(0).Rows.Count > 0 Then
@@ -153,7 +152,6 @@ Partial Public Class OM_CSHInstLdgr_can
                         strOprtnXML(inti) = objTdll.FnXMLInAttrFrmt(dsMulti)
 
                         dsCsh.Tables("TBLCONTROL").Rows(0).Item("BOXML") = strOprtnXML(inti)
-                        ds = New DataSet
                         ds = objTdll.FnXMLToDS(strOprtnXML(inti), "")
                         If ds.Tables.Count <> 0 Then
                             If ds.Tables(0).Rows.Count <> 0 Then
@@ -167,7 +165,6 @@ Partial Public Class OM_CSHInstLdgr_can
                         ''*************************************CHEQUE DEPOSIT WITH PARTIAL ENTRIES'AFTER THE PASSING TRANSACTION	
                         If strMnuId = "HM7" Then
 
-                            dsb = New DataSet
                             ' For HM7, strDraft becomes "Y" when the TxnAmount in TotalXML
                             ' equals the amount returned by this check.
                             strResult = objDalTxn.Fn_CSH_sChkCshAcctAmt(strUniqueID, strBrID, strPrdID, strCshrID)
