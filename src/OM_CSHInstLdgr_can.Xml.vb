@@ -257,19 +257,19 @@ Partial Public Class OM_CSHInstLdgr_can
         xmlDoc.XmlResolver = Nothing
         xmlDoc.LoadXml(XMLStr)
         ' Only the first element with this name, at any depth, is changed.
-        Dim customerNode As System.Xml.XmlElement = xmlDoc.GetElementsByTagName(TagName).Item(0)
+        Dim tagNode As System.Xml.XmlElement = xmlDoc.GetElementsByTagName(TagName).Item(0)
         ' The value is parsed as markup, so text containing < or & must already be escaped, or
-        ' it throws or becomes child nodes. A missing tag leaves customerNode as Nothing and
+        ' it throws or becomes child nodes. A missing tag leaves tagNode as Nothing and
         ' this line throws.
-        customerNode.InnerXml = value
+        tagNode.InnerXml = value
         Return xmlDoc.InnerXml
     End Function
 
-    Private Function GetTagValue(Str As String, TagName As String) As String
+    Private Function GetTagValue(XMLStr As String, TagName As String) As String
         Dim xmlDoc = New XmlDocument()
         xmlDoc.XmlResolver = Nothing
         ' Malformed XML throws XmlException here.
-        xmlDoc.LoadXml(Str)
+        xmlDoc.LoadXml(XMLStr)
         Dim nodeList As XmlNodeList = xmlDoc.GetElementsByTagName(TagName)
         If nodeList.Count > 0 Then
             ' The first match is returned as markup, so entities stay escaped. "" means the
