@@ -366,10 +366,10 @@ Partial Public Class OM_CSHInstLdgr_can
 
     ''' <summary>
     ''' Builds the empty ITEMDET layout for back-office entries: fixed leading columns, one
-    ''' column per GL head of the operation, then fixed trailing columns. dsCharge is replaced,
+    ''' column per GL head of the operation, then fixed trailing columns. dsBO is replaced,
     ''' so the caller's earlier DataSet is dropped.
     ''' </summary>
-    Private Function FnInitBODS(ByRef dsCharge As DataSet)
+    Private Function FnInitBODS(ByRef dsBO As DataSet)
         Try
             Dim dC As DataColumnCollection
             Dim i As Integer
@@ -379,9 +379,9 @@ Partial Public Class OM_CSHInstLdgr_can
             ' Reset on every call, so DsOprDet holds only this operation's options, or stays
             ' empty when none are found.
             DsOprDet = New DataSet
-            dsCharge = New DataSet
-            dsCharge.Tables.Add("ITEMDET")
-            dC = dsCharge.Tables(0).Columns
+            dsBO = New DataSet
+            dsBO.Tables.Add("ITEMDET")
+            dC = dsBO.Tables(0).Columns
             ' This reads the fields strUniqueID and stroprID, not a parameter.
             strSetlmntVal = objDalTxn.Func_sSelOprsOptions(strUniqueID, stroprID)
             ' When the DAL returns "0", ITEMDET is left with no columns at all.
