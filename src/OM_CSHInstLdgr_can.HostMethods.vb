@@ -270,10 +270,10 @@ Partial Public Class OM_CSHInstLdgr_can
     Public Function FnRtnListItem(ByVal strPurpose As String, ByVal strXml As String) As String
         Try
             Dim aryValues As Collection
-            Dim aryOperators As Collection
+            Dim aryParams As Collection
             dsCsh = New DataSet
             aryValues = New Collection
-            aryOperators = New Collection
+            aryParams = New Collection
 
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, dsCsh, StrErrMsg, XMLSchema)
             strXml = objXMLMsg.FuncSetXMLString(ColnEntVar, dsCsh, StrErrMsg)
@@ -295,18 +295,18 @@ Partial Public Class OM_CSHInstLdgr_can
                     .Add(objBnkSysGen.FnRtnEntColValue(ColnEntVar, "EVMNUID"))
                     .Add(objBnkSysGen.FnRtnEntColValue(ColnEntVar, "EVBRID"))
                 End With
-                With aryOperators
+                With aryParams
                     .Add("@p_MnuID")
                     .Add("@p_BrID")
                 End With
 
             ElseIf strPurpose = "CSHID" Then
                 aryValues.Add(objBnkSysGen.FnRtnEntColValue(ColnEntVar, "EVBRID"))
-                aryOperators.Add("@p_OprBrID")
+                aryParams.Add("@p_OprBrID")
 
             End If
             objBnkSys.FuncInitComp()
-            dsCsh = objBnkSys.FnRtnListItem(strUniqueID, strPurpose, aryValues, aryOperators)
+            dsCsh = objBnkSys.FnRtnListItem(strUniqueID, strPurpose, aryValues, aryParams)
             Return objTdll.FnDSToXML(dsCsh)
         Catch
             Throw
