@@ -60,8 +60,8 @@ Partial Public Class OM_CSHInstLdgr_can
                 Else
                     FnTaskGroup(dsCsh, "TXTOprID", Nothing, Nothing, Nothing, Nothing, "Y"c, "TXTOprID", False)
                     StrLclRetVal(0) = "0"
-                    Dim StrErrMsgNo As String = objXMLMsg.FnGetMsg("V002", strLang, "OprID", "CSH_tInstLdgrHdr", ScrXmlCaption)
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", StrErrMsgNo, "")
+                    Dim strErrDesc As String = objXMLMsg.FnGetMsg("V002", strLang, "OprID", "CSH_tInstLdgrHdr", ScrXmlCaption)
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", strErrDesc, "")
                 End If
                 ' The cash exchange flag is set from the operation even when the operation lookup
                 ' above failed.
@@ -131,9 +131,9 @@ Partial Public Class OM_CSHInstLdgr_can
                         ' inti is a class-level field, so this loop shares its counter with the
                         ' rest of the instance.
                         For inti = 0 To dsActChk.Tables(0).Rows.Count - 1
-                            Dim StrErrMsgNo As String = objXMLMsg.FnGetMsg(dsActChk.Tables(0).Rows(inti).Item("ERRORNO"), strLang, dsActChk.Tables(0).Rows(inti).Item("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
-                            StrErrMsgNo = StrErrMsgNo + " " + dsActChk.Tables(0).Rows(inti).Item("VALUE")
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsActChk.Tables(0).Rows(inti).Item("ERRORNO"), "VALIDATION", StrErrMsgNo, "")
+                            Dim strErrDesc As String = objXMLMsg.FnGetMsg(dsActChk.Tables(0).Rows(inti).Item("ERRORNO"), strLang, dsActChk.Tables(0).Rows(inti).Item("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
+                            strErrDesc = strErrDesc + " " + dsActChk.Tables(0).Rows(inti).Item("VALUE")
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsActChk.Tables(0).Rows(inti).Item("ERRORNO"), "VALIDATION", strErrDesc, "")
                         Next
                     End If
                 End If
@@ -249,7 +249,7 @@ Partial Public Class OM_CSHInstLdgr_can
     Private Function FnOnCshOpngNew(Optional ByVal AllowOverride As Boolean = False)
         Try
             Dim strLclRetVal1(2), strLclRetVal2(2) As String
-            Dim strErrMsgNo, VldType As String
+            Dim strErrDesc, VldType As String
             strConn = objBConfg.GetCnStr
             objTxn.FuncCreateConnection(strUniqueID, strConn)
 
@@ -329,15 +329,15 @@ Partial Public Class OM_CSHInstLdgr_can
                                         strLclRetVal2(0) = "-1"
                                     Else
                                         strLclRetVal2(0) = "0"
-                                        strErrMsgNo = objXMLMsg.FnGetMsg("V002", strLang, "AcctID", "CSH_tInstLdgrHdr", ScrXmlCaption)
-                                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", strErrMsgNo, "")
+                                        strErrDesc = objXMLMsg.FnGetMsg("V002", strLang, "AcctID", "CSH_tInstLdgrHdr", ScrXmlCaption)
+                                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", strErrDesc, "")
 
                                     End If
                                 End If
                             End If
                         Else
-                            strErrMsgNo = objXMLMsg.FnGetMsg("V097", strLang, "", "", ScrXmlCaption)
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V097", "VALIDATION", strErrMsgNo, "")
+                            strErrDesc = objXMLMsg.FnGetMsg("V097", strLang, "", "", ScrXmlCaption)
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V097", "VALIDATION", strErrDesc, "")
                             strLclRetVal2(0) = "0"
                             Return strLclRetVal2(0)
                         End If
