@@ -290,7 +290,7 @@ Partial Public Class OM_CSHInstLdgr_can
             Dim dsSolColl As DataColumnCollection = dsSolColls.Tables(0).Columns
             dsSolColls.Tables(0).TableName = "ITEMDET"
 
-            Dim strCntRecdsv As Integer
+            Dim intGrdRow As Integer
 
             With dsSolColl
                 .Add("OprtnName", Type.GetType("System.String"))
@@ -346,9 +346,9 @@ Partial Public Class OM_CSHInstLdgr_can
 
                         drsol = dsSolColls.Tables(0).NewRow
                         dsSolColls.Tables(0).Rows.Add(drsol)
-                        ' strCntRecdsv counts the rows added across all chunks, so it is always
+                        ' intGrdRow counts the rows added across all chunks, so it is always
                         ' the index of the row just added.
-                        With dsSolColls.Tables(0).Rows(strCntRecdsv)
+                        With dsSolColls.Tables(0).Rows(intGrdRow)
                             .Item("OprtnName") = dsRecs.Tables(0).Rows(inti).Item("OprtnName")
                             .Item("BrID") = dsRecs.Tables(0).Rows(inti).Item("BrID")
                             .Item("AcctID") = dsRecs.Tables(0).Rows(inti).Item("AcctID")
@@ -361,7 +361,7 @@ Partial Public Class OM_CSHInstLdgr_can
                             .Item("InsGrpSlNo") = dsRecs.Tables(0).Rows(inti).Item("InsGrpSlNo")
                         End With
 
-                        strCntRecdsv += 1
+                        intGrdRow += 1
 
                         ' The transaction type starts from the first row of the current chunk. The
                         ' denomination loop below overwrites it with the option of each matched
@@ -378,7 +378,7 @@ Partial Public Class OM_CSHInstLdgr_can
             dsDenomCollection.Tables.Add("Table")
             Dim dsCollection As DataColumnCollection = dsDenomCollection.Tables(0).Columns
             dsDenomCollection.Tables(0).TableName = "ITEMDET"
-            strCntRecdsv = 0
+            intGrdRow = 0
             dsDenomCollection.DataSetName = "DenomDet"
             With dsCollection
                 .Add("CyID", Type.GetType("System.String"))
