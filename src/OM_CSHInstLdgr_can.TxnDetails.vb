@@ -10,10 +10,10 @@ Partial Public Class OM_CSHInstLdgr_can
         Dim TotAmt As Double
         Dim i As Integer
         Try
-            Dim strHdrID As Integer
+            Dim intHdrTbl As Integer
             Dim intTokenNo As Integer = 1
             Dim intHdrunqID As Integer = 1
-            Dim strHdrDetRowCount As Integer = 0
+            Dim intHdrDetRow As Integer = 0
             Dim strResult(2) As String
             dsDum = New DataSet
             dsHdrDet = New DataSet
@@ -131,9 +131,9 @@ Partial Public Class OM_CSHInstLdgr_can
                         dsHdrDet = objTdll.FnXMLToDS(strResult(1), "")
                         If dsHdrDet.Tables.Count <> 0 Then
                             If Not dsHdrDet.Tables(0).Columns.Contains("Msg") Then
-                                strHdrID = 0
+                                intHdrTbl = 0
                                 For i = 0 To dsHdrDet.Tables(1).Rows.Count - 1
-                                    Dim dv As New DataView(dsHdrDet.Tables(strHdrID))
+                                    Dim dv As New DataView(dsHdrDet.Tables(intHdrTbl))
                                     ' The filter is set on the table's DefaultView, and every read
                                     ' below goes through dv.Table.DefaultView. Row 0 of that view
                                     ' supplies the header fields, and all of its rows supply the
@@ -142,10 +142,10 @@ Partial Public Class OM_CSHInstLdgr_can
                                     dv.RowStateFilter = DataViewRowState.ModifiedCurrent
                                     Dim drRow As DataRow = dsResult.Tables(0).NewRow
                                     Me.dsResult.Tables(0).Rows.Add(drRow)
-                                    ' strHdrDetRowCount must always point at the row just added,
+                                    ' intHdrDetRow must always point at the row just added,
                                     ' so it has to move in step with Rows.Add and restart at 0 for
                                     ' each operation's fresh dsResult.
-                                    With dsResult.Tables(0).Rows(strHdrDetRowCount)
+                                    With dsResult.Tables(0).Rows(intHdrDetRow)
                                         .Item("HeadName") = dv.Table.DefaultView(0).Item("SetlmntName")
                                         .Item("OprID") = dv.Table.DefaultView(0).Item("OprID")
                                         dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("OprID") = dv.Table.DefaultView(0).Item("OprID")
@@ -199,7 +199,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                         .Item("AutoCr") = dv.Table.DefaultView(0).Item("AutoCr")
                                         ' Purpose is copied only when the query returns that
                                         ' column. Otherwise it stays DBNull.
-                                        If dsHdrDet.Tables(strHdrID).Columns.Contains("Purpose") Then
+                                        If dsHdrDet.Tables(intHdrTbl).Columns.Contains("Purpose") Then
                                             .Item("Purpose") = dv.Table.DefaultView(0).Item("Purpose")
                                         End If
 
@@ -210,19 +210,19 @@ Partial Public Class OM_CSHInstLdgr_can
                                         ' HdrUnqID, and a new TxnID takes the next number. For
                                         ' example, TxnIDs A, A, B give HdrUnqID 1, 1, 2. The first
                                         ' row of a grid takes the counter's current value.
-                                        If strHdrDetRowCount = 0 Then
+                                        If intHdrDetRow = 0 Then
                                             .Item("HdrUnqID") = intHdrunqID
                                         Else
-                                            If dv.Table.DefaultView(0).Item("TxnID") = dsResult.Tables(0).Rows(strHdrDetRowCount - 1).Item("TxnID") Then
-                                                .Item("HdrUnqID") = dsResult.Tables(0).Rows(strHdrDetRowCount - 1).Item("HdrUnqID")
+                                            If dv.Table.DefaultView(0).Item("TxnID") = dsResult.Tables(0).Rows(intHdrDetRow - 1).Item("TxnID") Then
+                                                .Item("HdrUnqID") = dsResult.Tables(0).Rows(intHdrDetRow - 1).Item("HdrUnqID")
                                             Else
                                                 intHdrunqID = intHdrunqID + 1
                                                 .Item("HdrUnqID") = intHdrunqID
                                             End If
                                             'to avoid same id for two different rows in Auto Direct Tran screen
                                             'eg. On clicking add for Non Auto row then for temporary transaction in Auto pay row
-                                            If dsResult.Tables(0).Rows(strHdrDetRowCount - 1).Item("Purpose").ToString = "Auto" And dv.Table.DefaultView(0).Item("TmpVch") = "Y" Then
-                                                .Item("HdrUnqID") = dsResult.Tables(0).Rows(strHdrDetRowCount - 1).Item("HdrUnqID")
+                                            If dsResult.Tables(0).Rows(intHdrDetRow - 1).Item("Purpose").ToString = "Auto" And dv.Table.DefaultView(0).Item("TmpVch") = "Y" Then
+                                                .Item("HdrUnqID") = dsResult.Tables(0).Rows(intHdrDetRow - 1).Item("HdrUnqID")
                                             End If
                                         End If
 
@@ -265,7 +265,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                         ' The total must restart for each grid row, or amounts
                                         ' would carry into the next InsGrpSlNo.
                                         TotAmt = 0
-                                        strHdrDetRowCount = strHdrDetRowCount + 1
+                                        intHdrDetRow = intHdrDetRow + 1
                                         FnFetchAppropDetEdit(dv)
                                     End With
                                 Next
@@ -273,7 +273,7 @@ Partial Public Class OM_CSHInstLdgr_can
                         End If
                         ' The row index restarts here because the next operation builds a new
                         ' dsResult.
-                        strHdrDetRowCount = 0
+                        intHdrDetRow = 0
                         ' BOXML keeps all operation grids in one string joined by "|".
                         ' strBsnsXMLAll keeps one entry per operation, in the same order as the
                         ' operation rows.
