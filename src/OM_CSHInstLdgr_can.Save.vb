@@ -63,8 +63,8 @@ Partial Public Class OM_CSHInstLdgr_can
 
             Dim strResult() As String
             Dim strApprov() As String
-            Dim strDraft As String
-            strDraft = "N"
+            Dim strChkComVaultAmt As String
+            strChkComVaultAmt = "N"
             ReDim strResult(2)
             ReDim strApprov(2)
             Dim _ds As New DataSet
@@ -90,7 +90,7 @@ Partial Public Class OM_CSHInstLdgr_can
                     strResult = objDenom.FnInsDenomDet(strUniqueID, dsCsh.Tables("TBLCONTROL").Rows(0).Item("CSHDenmDetl_DenomXml"), strInsGrp, "CSH", strUserID, strLogDt, strOprBrID, strBusnDt)
                     If strResult(0) = "-1" Then  '-- 5
                         objTxn.FuncCommitTransaction(strUniqueID)
-                        If strDraft = "N" Then
+                        If strChkComVaultAmt = "N" Then
                             strLang = "en-US"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTdll.FNReadResource("P020", strLang, "MSG"), "")
 
@@ -165,7 +165,7 @@ Partial Public Class OM_CSHInstLdgr_can
                         ''*************************************CHEQUE DEPOSIT WITH PARTIAL ENTRIES'AFTER THE PASSING TRANSACTION	
                         If strMnuId = "HM7" Then
 
-                            ' For HM7, strDraft becomes "Y" when the TxnAmount in TotalXML
+                            ' For HM7, strChkComVaultAmt becomes "Y" when the TxnAmount in TotalXML
                             ' equals the amount returned by this check.
                             strResult = objDalTxn.Fn_CSH_sChkCshAcctAmt(strUniqueID, strBrID, strPrdID, strCshrID)
                             If strResult(1) = "0" Then
@@ -178,7 +178,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                 strPrdID = dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID")
                                 strCshrID = dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CshrID")
                                 If CDbl(strTotAmt) = CDbl(strResult(1)) Then
-                                    strDraft = "Y"
+                                    strChkComVaultAmt = "Y"
                                 End If
                             End If
                         End If
@@ -232,10 +232,10 @@ Partial Public Class OM_CSHInstLdgr_can
                             If strResult(0) = "-1" Then
                                 InstLdgr.ScrXmlCaption = _ScrXmlCaption
                                 ' And binds tighter than Or, so this reads HM6 Or (HM7 And
-                                ' strDraft = "N"). HM6 always posts to the vault ledger, while
-                                ' HM7 posts only when the draft check above did not set
-                                ' strDraft to "Y".
-                                If strMnuId = "HM6" Or strMnuId = "HM7" And strDraft = "N" Then
+                                ' strChkComVaultAmt = "N"). HM6 always posts to the vault ledger, while
+                                ' HM7 posts only when the vault amount check above did not set
+                                ' strChkComVaultAmt to "Y".
+                                If strMnuId = "HM6" Or strMnuId = "HM7" And strChkComVaultAmt = "N" Then
                                     ' The last argument grows with the chunk index. With three
                                     ' chunks it is 3, 4 and 5.
                                     strInsGroup = InstLdgr.FnInsertInstLdgrEntry(strUniqueID, strXML, "VAULT", "", AllowOverride, strOprtnXML.Length + inti)
@@ -289,7 +289,7 @@ Partial Public Class OM_CSHInstLdgr_can
                         If strResult(0) <> "-1" Then Exit For
                     Next
                     'To check the Cheque deposit with and without partial entries'
-                    If strDraft = "Y" And strMnuId = "HM7" Then
+                    If strChkComVaultAmt = "Y" And strMnuId = "HM7" Then
                         strResult(0) = "-1"
                         strAppTag = "Y"
                     End If
@@ -305,7 +305,7 @@ Partial Public Class OM_CSHInstLdgr_can
                     '************************************************VAULT PROCESS*********************************************************************'
 
                     ' '************************VAULT PROCESS (authorisation independent Dr/Cr Process)*****************************
-                    If strAppTag = "Y" And strResult(0) = "-1" And strDraft = "N" Then
+                    If strAppTag = "Y" And strResult(0) = "-1" And strChkComVaultAmt = "N" Then
                         strResult(0) = "-1"
                         strResult = objDalTxn.Fn_CSH_sInstLdgr_His(strUniqueID, strOprBrID, strInsGrp, strBusnDt)
                         If strResult(0) = "0" Then
@@ -363,7 +363,7 @@ Partial Public Class OM_CSHInstLdgr_can
                 ' back all of them together.
                 If strResult(0) = "-1" Then
                     objTxn.FuncCommitTransaction(strUniqueID)
-                    If strDraft = "N" Then
+                    If strChkComVaultAmt = "N" Then
                         dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("InsGrpID") = strInsGrp
 
                         Dim strInsGrpMsg As String = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strInsGrp, objTdll.FNReadResource("P023", strLang, "MSG"))
@@ -375,8 +375,8 @@ Partial Public Class OM_CSHInstLdgr_can
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P042", "Process", strMsgs, "")
                         End If
                     Else
-                        ' For a draft, earlier messages are discarded and only strMsgID is
-                        ' shown.
+                        ' For a closing of an empty till, earlier messages are discarded and
+                        ' only strMsgID is shown.
                         StrErrMsg = "<ERRMSG></ERRMSG>"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgID, "Process", objTdll.FNReadResource(strMsgID, strLang, "MSG"), "")
                     End If
