@@ -67,7 +67,7 @@ Partial Public Class OM_CSHInstLdgr_can
             strChkComVaultAmt = "N"
             ReDim strResult(2)
             ReDim strApprov(2)
-            Dim _ds As New DataSet
+            Dim dsValidation As DataSet
             Dim dsTemp As New DataSet
             strInsGrp = ""
             Dim strInsGroup() As String
@@ -275,12 +275,12 @@ Partial Public Class OM_CSHInstLdgr_can
                         Else
                             ' A failed business validation returns rows with ERRORNO, CTRL and
                             ' VALUE. Each row becomes one VALIDATION message.
-                            _ds = objTdll.FnXMLToDS(strResult(1), "")
-                            Dim strErrctrl As String
-                            For intj = 0 To _ds.Tables(0).Rows.Count - 1
-                                strErrctrl = objXMLMsg.FnGetMsg(_ds.Tables(0).Rows(intj).Item("ERRORNO"), strLang, _ds.Tables(0).Rows(intj).Item("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
-                                strErrctrl = strErrctrl + " " + _ds.Tables(0).Rows(intj).Item("VALUE")
-                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, _ds.Tables(0).Rows(intj).Item("ERRORNO"), "VALIDATION", strErrctrl, "")
+                            dsValidation = objTdll.FnXMLToDS(strResult(1), "")
+                            Dim strErrDesc As String
+                            For intj = 0 To dsValidation.Tables(0).Rows.Count - 1
+                                strErrDesc = objXMLMsg.FnGetMsg(dsValidation.Tables(0).Rows(intj).Item("ERRORNO"), strLang, dsValidation.Tables(0).Rows(intj).Item("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
+                                strErrDesc = strErrDesc + " " + dsValidation.Tables(0).Rows(intj).Item("VALUE")
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsValidation.Tables(0).Rows(intj).Item("ERRORNO"), "VALIDATION", strErrDesc, "")
                             Next
                             strResult(0) = "0"
                             strResult(1) = StrErrMsg
