@@ -262,13 +262,13 @@ Partial Public Class OM_CSHInstLdgr_can
                 Else
                     Dim objOML As New WELNONO.SAM.OM.OM_Login
                     Dim strLoginRetVal(2) As String
-                    Dim dumLoginArr(2) As String
+                    Dim arrLogin(2) As String
                     ' Login must hold at least two values separated by ";". The first two go to
                     ' fnLoginUser and any extra parts are ignored. A value without a separator
                     ' gives V093.
-                    dumLoginArr = Split(dsCsh.Tables("TBLCONTROL").Rows(0).Item("Login"), ";")
-                    If dumLoginArr.Length > 1 Then
-                        strLoginRetVal = objOML.fnLoginUser(strUniqueID, dumLoginArr(0), dumLoginArr(1))
+                    arrLogin = Split(dsCsh.Tables("TBLCONTROL").Rows(0).Item("Login"), ";")
+                    If arrLogin.Length > 1 Then
+                        strLoginRetVal = objOML.fnLoginUser(strUniqueID, arrLogin(0), arrLogin(1))
                         strLclRetVal2(0) = strLoginRetVal(0)
                         If strLclRetVal2(0) = "0" Then
                             ' A failed login replaces everything collected in StrErrMsg with the
