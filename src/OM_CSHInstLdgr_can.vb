@@ -110,10 +110,10 @@ Partial Public Class OM_CSHInstLdgr_can
 
         Try
             Dim dsOverDue As New DataSet
-            Dim strActualApp1 As String
+            Dim strNewApp As String
             Dim dsOvDueHdr As New DataSet
             Dim DvFilter As DataView
-            Dim strVal As String
+            Dim strRevXML As String
             Dim strSetlmntVal() As String = New String(2) {}
 
             ' This is stored in the field, not a local. FnInitBODS reads strUniqueID and
@@ -153,14 +153,14 @@ Partial Public Class OM_CSHInstLdgr_can
                     If strActualApp = "" Then
                         strActualApp += objTdll.FnXMLInAttrFrmt(dsOverDue)
                     Else
-                        strActualApp1 = objTdll.FnXMLInAttrFrmt(dsOverDue).Replace("<Apprptn>", "")
+                        strNewApp = objTdll.FnXMLInAttrFrmt(dsOverDue).Replace("<Apprptn>", "")
                         ' The new records are spliced into the existing envelope. The opening
                         ' tag is stripped from the fetched XML, and its body, with its own
                         ' closing tag, replaces the existing closing tag. E.g.
                         ' "<Apprptn><A/></Apprptn>" plus "<Apprptn><B/></Apprptn>" gives
                         ' "<Apprptn><A/><B/></Apprptn>". This needs the fetched XML to use the
                         ' same root and "</Apprptn>" to appear once in the stored string.
-                        strActualApp = strActualApp.Replace("</Apprptn>", strActualApp1)
+                        strActualApp = strActualApp.Replace("</Apprptn>", strNewApp)
                         dsCsh.Tables("TBLCONTROL").Rows(0)("PendingApp") = strPendingApp
                         dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp") = strActualApp
                         'Charge frames if Charges are Modified at the time of PO
@@ -175,16 +175,16 @@ Partial Public Class OM_CSHInstLdgr_can
                             IntHdrCnt = dsCsh.Tables("TBLCONTROL").Rows(0)("HdrCnt")
                             ' strActualApp is passed ByRef and may be rewritten. An empty
                             ' result means no reversal entries, and BOXML is left as it was.
-                            strVal = FnBOforXsIntRev(strUniqueID, dsCsh, strActualApp)
-                            If strVal <> "" Then
+                            strRevXML = FnBOforXsIntRev(strUniqueID, dsCsh, strActualApp)
+                            If strRevXML <> "" Then
                                 If strBsnsXML <> "" Then
                                     strBsnsXML = clsXMLMessage.GetTagValue(strBsnsXML, "NewDataSet")
                                 End If
                                 ' Existing BOXML records and the new reversal records end up
                                 ' under one NewDataSet root. The wrapper is taken off
-                                ' strBsnsXML when it is non-empty and off strVal, then a
+                                ' strBsnsXML when it is non-empty and off strRevXML, then a
                                 ' single wrapper is put round both.
-                                strBsnsXML = "<NewDataSet>" & strBsnsXML & clsXMLMessage.GetTagValue(strVal, "NewDataSet") & "</NewDataSet>"
+                                strBsnsXML = "<NewDataSet>" & strBsnsXML & clsXMLMessage.GetTagValue(strRevXML, "NewDataSet") & "</NewDataSet>"
                                 dsCsh.Tables("TBLCONTROL").Rows(0)("BOXML") = strBsnsXML
                                 ' Once reversal entries are added, HdrCnt goes down by one and
                                 ' GetGridRowsCnt up by one. The decrement uses the value read
@@ -234,12 +234,12 @@ Partial Public Class OM_CSHInstLdgr_can
                             End If
                             If UCase(strOprtnType) = "CLOSURE" Then
                                 IntHdrCnt = dsCsh.Tables("TBLCONTROL").Rows(0)("HdrCnt")
-                                strVal = FnBOforXsIntRev(strUniqueID, dsCsh, strActualApp)
-                                If strVal <> "" Then
+                                strRevXML = FnBOforXsIntRev(strUniqueID, dsCsh, strActualApp)
+                                If strRevXML <> "" Then
                                     If strBsnsXML <> "" Then
                                         strBsnsXML = clsXMLMessage.GetTagValue(strBsnsXML, "NewDataSet")
                                     End If
-                                    strBsnsXML = "<NewDataSet>" & strBsnsXML & clsXMLMessage.GetTagValue(strVal, "NewDataSet") & "</NewDataSet>"
+                                    strBsnsXML = "<NewDataSet>" & strBsnsXML & clsXMLMessage.GetTagValue(strRevXML, "NewDataSet") & "</NewDataSet>"
                                     dsCsh.Tables("TBLCONTROL").Rows(0)("BOXML") = strBsnsXML
                                     dsCsh.Tables("TBLCONTROL").Rows(0)("HdrCnt") = IntHdrCnt - 1
                                     dsCsh.Tables("TBLCONTROL").Rows(0)("GetGridRowsCnt") += 1
