@@ -15,7 +15,7 @@ Partial Public Class OM_CSHInstLdgr_can
         Try
             Dim intGl As Integer
             Dim intRow As Integer
-            Dim newRwAppRec As System.Data.DataRow
+            Dim newRwXsInt As System.Data.DataRow
             Dim DsXMLStrt As New System.Data.DataSet
             Dim intIPID As Integer
             Dim arr(2) As String
@@ -37,11 +37,11 @@ Partial Public Class OM_CSHInstLdgr_can
                             ' Any nonzero value sends later qualifying rows to the ElseIf
                             ' branch, which adds to the same voucher row.
                             intChargeExist = 2
-                            newRwAppRec = DsXsInt.Tables(0).NewRow()
+                            newRwXsInt = DsXsInt.Tables(0).NewRow()
                             ' The row is added before it is filled, so the With block and the
                             ' ElseIf branch reach it as the last row. Nothing else may add
                             ' rows to this table between them.
-                            DsXsInt.Tables(0).Rows().Add(newRwAppRec)
+                            DsXsInt.Tables(0).Rows().Add(newRwXsInt)
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
                                 ' Every GL head column listed in DsOprDet starts at 0.0
                                 ' instead of DBNull. Each GLHeadName must be a column of
