@@ -161,13 +161,13 @@ Partial Public Class OM_CSHInstLdgr_can
                     For inti = 0 To strOprtnXML.Length() - 1
                         dsHdrDet = New DataSet
                         dsCsh.Tables("TBLCONTROL").Rows(0)("BOXML") = strOprtnXML(inti)
-                        Dim dsCashier As New DataSet
-                        dsCashier = objTdll.FnXMLToDS(strOprtnXML(inti))
-                        If Not dsCashier.Tables.Count = 0 AndAlso Not dsCashier.Tables(0).Rows.Count = 0 Then
-                            dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("OprID") = dsCashier.Tables(0).Rows(0)("OprID")
+                        Dim dsCshXml As DataSet
+                        dsCshXml = objTdll.FnXMLToDS(strOprtnXML(inti))
+                        If Not dsCshXml.Tables.Count = 0 AndAlso Not dsCshXml.Tables(0).Rows.Count = 0 Then
+                            dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0)("OprID") = dsCshXml.Tables(0).Rows(0)("OprID")
                             ' OprID follows the current item, so the unauthorised entry deleted
                             ' below is the one for the last item.
-                            OprID = CStr(dsCashier.Tables(0).Rows(0)("OprID"))
+                            OprID = CStr(dsCshXml.Tables(0).Rows(0)("OprID"))
                         End If
                         strXML = objXMLMsg.FuncSetXMLString(ColnEntVar, dsCsh, StrErrMsg)
                         ' Create and Setup the Component
