@@ -6,7 +6,7 @@ Partial Public Class OM_CSHInstLdgr_can
     ''' <summary>
     ''' Adds at most one voucher row to DsXsInt.Tables(0) per call. It reverses the negative
     ''' overdue amounts of the ApprRec rows for the account in DsOM's CSH_tInstLdgrHdr, skipping
-    ''' rows whose OptnTypeID is 1. DsOprDet, dsCsh and strIDHFetch must already be loaded.
+    ''' rows whose OptnTypeID is 1. DsOprDet, dsCsh and strIsIDH must already be loaded.
     ''' </summary>
     Private Function FnFrameBO(ByVal StrUnqID As String,
                                ByRef DsXsInt As System.Data.DataSet,
@@ -93,7 +93,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                     .Item("TxnDraweeBrn") = " "
                                     .Item("TxnInFavour") = " "
                                     .Item("PKID") = " "
-                                    .Item("IsIDH") = strIDHFetch
+                                    .Item("IsIDH") = strIsIDH
                                     .Item("GrdRecStatus") = "NI" 'Change Temp
                                     .Item("TokenNo") = 0 'Change Temp
                                     .Item("TmpVch") = " " 'Change Temp

@@ -222,10 +222,9 @@ Partial Public Class OM_CSHInstLdgr_can
             strPrdID = dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID")
             strAcctID = dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("AcctID")
             strBrID = dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("BrID")
-            strIDHFetch = DS.Tables("TBLCONTROL").Rows(0).Item("CHKForIDH")
             strIsHis = FnIsHisReq(Coln)
             'recheck on IDH fetch for maker modification- In this case purposefully operator is setting as N
-            If strIDHFetch = "Y" And strOperation = "M" Then
+            If strIsIDH = "Y" And strOperation = "M" Then
                 strOperation = "N"
             End If
         Catch ex As Exception

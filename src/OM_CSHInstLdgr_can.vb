@@ -100,7 +100,6 @@ Partial Public Class OM_CSHInstLdgr_can
     Private strDateTime As String
     Private IntHdrCnt As Integer
 
-    Private strIDHFetch As String
     Private strIsDenmReq As String
 
 #End Region
