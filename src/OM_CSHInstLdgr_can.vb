@@ -341,7 +341,7 @@ Partial Public Class OM_CSHInstLdgr_can
     ''' </summary>
     Private Function FnBOforXsIntRev(ByVal strUnqID As String, ByVal DsOM As DataSet, ByRef AppropXml As String) As String
         Try
-            Dim StrBoMsg As String = ""
+            Dim strBOXML As String = ""
             Dim dsResult As New DataSet
             Dim dsInput As New DataSet
 
@@ -355,9 +355,9 @@ Partial Public Class OM_CSHInstLdgr_can
             End If
 
             If dsResult.Tables.Count <> 0 AndAlso dsResult.Tables(0).Rows.Count <> 0 Then
-                StrBoMsg = objTdll.FnXMLInAttrFrmt(dsResult)
+                strBOXML = objTdll.FnXMLInAttrFrmt(dsResult)
             End If
-            Return StrBoMsg
+            Return strBOXML
         Catch
             Throw
         End Try
@@ -373,7 +373,7 @@ Partial Public Class OM_CSHInstLdgr_can
             Dim dC As DataColumnCollection
             Dim i As Integer
 
-            Dim strSetlmntVal() As String = New String(2) {}
+            Dim strOprsOptions() As String
 
             ' Reset on every call, so DsOprDet holds only this operation's options, or stays
             ' empty when none are found.
@@ -382,12 +382,12 @@ Partial Public Class OM_CSHInstLdgr_can
             dsBO.Tables.Add("ITEMDET")
             dC = dsBO.Tables(0).Columns
             ' This reads the fields strUniqueID and stroprID, not a parameter.
-            strSetlmntVal = objDalTxn.Func_sSelOprsOptions(strUniqueID, stroprID)
+            strOprsOptions = objDalTxn.Func_sSelOprsOptions(strUniqueID, stroprID)
             ' When the DAL returns "0", ITEMDET is left with no columns at all.
-            If (strSetlmntVal(0) <> "0") Then
+            If (strOprsOptions(0) <> "0") Then
 
 
-                DsOprDet = objTdll.FnXMLToDS(strSetlmntVal(1), "")
+                DsOprDet = objTdll.FnXMLToDS(strOprsOptions(1), "")
                 With dC
                     .Add("HeadName", Type.GetType("System.String"))
                     .Add("BrID", Type.GetType("System.String"))
