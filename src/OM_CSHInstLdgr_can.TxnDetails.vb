@@ -11,7 +11,6 @@ Partial Public Class OM_CSHInstLdgr_can
         Dim i As Integer
         Try
             Dim intHdrTbl As Integer
-            Dim intTokenNo As Integer = 1
             Dim intHdrunqID As Integer = 1
             Dim intHdrDetRow As Integer = 0
             Dim strResult(2) As String
