@@ -21,8 +21,8 @@ Partial Public Class OM_CSHInstLdgr_can
             Dim arr(2) As String
             Dim dvChkAmt As System.Data.DataView
             Dim intChkAmt As Integer
-            Dim intChargeExist As Integer
-            intChargeExist = 0
+            Dim intVchRowMade As Integer
+            intVchRowMade = 0
             'Frame Tbl_XsInt from TblIPApp using TblAppCdn for Cash Trsns only
             dvChkAmt = New System.Data.DataView(DsApp.Tables("ApprRec"))
             ' The filter goes on the ApprRec table's DefaultView, not on dvChkAmt itself. The
@@ -31,12 +31,12 @@ Partial Public Class OM_CSHInstLdgr_can
             For intChkAmt = 0 To dvChkAmt.Table.DefaultView.Count - 1
                 For intIPID = 0 To DsApp.Tables("ApprRec").Rows.Count - 1
                     If (DsApp.Tables("ApprRec").Rows(intIPID)("BrID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("BrID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("PrdID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("PrdID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("AcctID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("AcctID")) And (DsApp.Tables("ApprRec").Rows(intIPID) Is dvChkAmt.Table.DefaultView(intChkAmt).Row) Then
-                        ' intChargeExist = 0 means no voucher row has been made yet in this
+                        ' intVchRowMade = 0 means no voucher row has been made yet in this
                         ' call. Only negative overdue amounts qualify.
-                        If intChargeExist = 0 And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
+                        If intVchRowMade = 0 And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
                             ' Any nonzero value sends later qualifying rows to the ElseIf
                             ' branch, which adds to the same voucher row.
-                            intChargeExist = 2
+                            intVchRowMade = 2
                             newRwXsInt = DsXsInt.Tables(0).NewRow()
                             ' The row is added before it is filled, so the With block and the
                             ' ElseIf branch reach it as the last row. Nothing else may add
@@ -118,7 +118,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                     DsApp.Tables("ApprRec").Rows(intIPID)("PrevPendingAmt") = 0
                                 End If
                             End With
-                        ElseIf Not (intChargeExist = 0) And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
+                        ElseIf Not (intVchRowMade = 0) And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
                                 .Item("TxnAmount") = .Item("TxnAmount") + System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2) * -1
                                 .Item(DsApp.Tables("ApprRec").Rows(intIPID)("GLHeadName")) = System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2) * -1
@@ -127,7 +127,7 @@ Partial Public Class OM_CSHInstLdgr_can
                     End If
                 Next intIPID
             Next intChkAmt
-            intChargeExist = 0
+            intVchRowMade = 0
         Catch
             Throw
         End Try
