@@ -100,7 +100,6 @@ Partial Public Class OM_CSHInstLdgr_can
     Private strDateTime As String
     Private IntHdrCnt As Integer
 
-    Private strIDHFetch As String
     Private strIsDenmReq As String
 
 #End Region
@@ -110,10 +109,10 @@ Partial Public Class OM_CSHInstLdgr_can
 
         Try
             Dim dsOverDue As New DataSet
-            Dim strActualApp1 As String
+            Dim strNewApp As String
             Dim dsOvDueHdr As New DataSet
             Dim DvFilter As DataView
-            Dim strVal As String
+            Dim strRevXML As String
             Dim strSetlmntVal() As String = New String(2) {}
 
             ' This is stored in the field, not a local. FnInitBODS reads strUniqueID and
@@ -153,14 +152,14 @@ Partial Public Class OM_CSHInstLdgr_can
                     If strActualApp = "" Then
                         strActualApp += objTdll.FnXMLInAttrFrmt(dsOverDue)
                     Else
-                        strActualApp1 = objTdll.FnXMLInAttrFrmt(dsOverDue).Replace("<Apprptn>", "")
+                        strNewApp = objTdll.FnXMLInAttrFrmt(dsOverDue).Replace("<Apprptn>", "")
                         ' The new records are spliced into the existing envelope. The opening
                         ' tag is stripped from the fetched XML, and its body, with its own
                         ' closing tag, replaces the existing closing tag. E.g.
                         ' "<Apprptn><A/></Apprptn>" plus "<Apprptn><B/></Apprptn>" gives
                         ' "<Apprptn><A/><B/></Apprptn>". This needs the fetched XML to use the
                         ' same root and "</Apprptn>" to appear once in the stored string.
-                        strActualApp = strActualApp.Replace("</Apprptn>", strActualApp1)
+                        strActualApp = strActualApp.Replace("</Apprptn>", strNewApp)
                         dsCsh.Tables("TBLCONTROL").Rows(0)("PendingApp") = strPendingApp
                         dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp") = strActualApp
                         'Charge frames if Charges are Modified at the time of PO
@@ -175,16 +174,16 @@ Partial Public Class OM_CSHInstLdgr_can
                             IntHdrCnt = dsCsh.Tables("TBLCONTROL").Rows(0)("HdrCnt")
                             ' strActualApp is passed ByRef and may be rewritten. An empty
                             ' result means no reversal entries, and BOXML is left as it was.
-                            strVal = FnBOforXsIntRev(strUniqueID, dsCsh, strActualApp)
-                            If strVal <> "" Then
+                            strRevXML = FnBOforXsIntRev(strUniqueID, dsCsh, strActualApp)
+                            If strRevXML <> "" Then
                                 If strBsnsXML <> "" Then
                                     strBsnsXML = clsXMLMessage.GetTagValue(strBsnsXML, "NewDataSet")
                                 End If
                                 ' Existing BOXML records and the new reversal records end up
                                 ' under one NewDataSet root. The wrapper is taken off
-                                ' strBsnsXML when it is non-empty and off strVal, then a
+                                ' strBsnsXML when it is non-empty and off strRevXML, then a
                                 ' single wrapper is put round both.
-                                strBsnsXML = "<NewDataSet>" & strBsnsXML & clsXMLMessage.GetTagValue(strVal, "NewDataSet") & "</NewDataSet>"
+                                strBsnsXML = "<NewDataSet>" & strBsnsXML & clsXMLMessage.GetTagValue(strRevXML, "NewDataSet") & "</NewDataSet>"
                                 dsCsh.Tables("TBLCONTROL").Rows(0)("BOXML") = strBsnsXML
                                 ' Once reversal entries are added, HdrCnt goes down by one and
                                 ' GetGridRowsCnt up by one. The decrement uses the value read
@@ -234,12 +233,12 @@ Partial Public Class OM_CSHInstLdgr_can
                             End If
                             If UCase(strOprtnType) = "CLOSURE" Then
                                 IntHdrCnt = dsCsh.Tables("TBLCONTROL").Rows(0)("HdrCnt")
-                                strVal = FnBOforXsIntRev(strUniqueID, dsCsh, strActualApp)
-                                If strVal <> "" Then
+                                strRevXML = FnBOforXsIntRev(strUniqueID, dsCsh, strActualApp)
+                                If strRevXML <> "" Then
                                     If strBsnsXML <> "" Then
                                         strBsnsXML = clsXMLMessage.GetTagValue(strBsnsXML, "NewDataSet")
                                     End If
-                                    strBsnsXML = "<NewDataSet>" & strBsnsXML & clsXMLMessage.GetTagValue(strVal, "NewDataSet") & "</NewDataSet>"
+                                    strBsnsXML = "<NewDataSet>" & strBsnsXML & clsXMLMessage.GetTagValue(strRevXML, "NewDataSet") & "</NewDataSet>"
                                     dsCsh.Tables("TBLCONTROL").Rows(0)("BOXML") = strBsnsXML
                                     dsCsh.Tables("TBLCONTROL").Rows(0)("HdrCnt") = IntHdrCnt - 1
                                     dsCsh.Tables("TBLCONTROL").Rows(0)("GetGridRowsCnt") += 1
@@ -288,7 +287,6 @@ Partial Public Class OM_CSHInstLdgr_can
     ''' </summary>
     Private Function Fn_DEP_sCalcPenalty(ByVal StrUnqID As String, ByRef DsCsh As DataSet, ByVal strPnlAmtXml As String, ByRef DsApprop As DataSet) As String
         Try
-            Dim DsApp As New DataSet
             Dim DsPnlAmt As New DataSet
             Dim i As Integer
             DsPnlAmt = objTdll.FnXMLToDS(strPnlAmtXml, "")
@@ -319,7 +317,6 @@ Partial Public Class OM_CSHInstLdgr_can
     ''' </summary>
     Private Function Fn_DEP_sCalcPenalty_Fetch(ByVal StrUnqID As String, ByVal strPnlAmtXml As String, ByRef DsApprop As DataSet) As String
         Try
-            Dim DsApp As New DataSet
             Dim DsPnlAmt As New DataSet
             Dim i As Integer
             DsPnlAmt = objTdll.FnXMLToDS(strPnlAmtXml, "")
@@ -344,7 +341,7 @@ Partial Public Class OM_CSHInstLdgr_can
     ''' </summary>
     Private Function FnBOforXsIntRev(ByVal strUnqID As String, ByVal DsOM As DataSet, ByRef AppropXml As String) As String
         Try
-            Dim StrBoMsg As String = ""
+            Dim strBOXML As String = ""
             Dim dsResult As New DataSet
             Dim dsInput As New DataSet
 
@@ -358,9 +355,9 @@ Partial Public Class OM_CSHInstLdgr_can
             End If
 
             If dsResult.Tables.Count <> 0 AndAlso dsResult.Tables(0).Rows.Count <> 0 Then
-                StrBoMsg = objTdll.FnXMLInAttrFrmt(dsResult)
+                strBOXML = objTdll.FnXMLInAttrFrmt(dsResult)
             End If
-            Return StrBoMsg
+            Return strBOXML
         Catch
             Throw
         End Try
@@ -368,29 +365,29 @@ Partial Public Class OM_CSHInstLdgr_can
 
     ''' <summary>
     ''' Builds the empty ITEMDET layout for back-office entries: fixed leading columns, one
-    ''' column per GL head of the operation, then fixed trailing columns. dsCharge is replaced,
+    ''' column per GL head of the operation, then fixed trailing columns. dsBO is replaced,
     ''' so the caller's earlier DataSet is dropped.
     ''' </summary>
-    Private Function FnInitBODS(ByRef dsCharge As DataSet)
+    Private Function FnInitBODS(ByRef dsBO As DataSet)
         Try
             Dim dC As DataColumnCollection
             Dim i As Integer
 
-            Dim strSetlmntVal() As String = New String(2) {}
+            Dim strOprsOptions() As String
 
             ' Reset on every call, so DsOprDet holds only this operation's options, or stays
             ' empty when none are found.
             DsOprDet = New DataSet
-            dsCharge = New DataSet
-            dsCharge.Tables.Add("ITEMDET")
-            dC = dsCharge.Tables(0).Columns
+            dsBO = New DataSet
+            dsBO.Tables.Add("ITEMDET")
+            dC = dsBO.Tables(0).Columns
             ' This reads the fields strUniqueID and stroprID, not a parameter.
-            strSetlmntVal = objDalTxn.Func_sSelOprsOptions(strUniqueID, stroprID)
+            strOprsOptions = objDalTxn.Func_sSelOprsOptions(strUniqueID, stroprID)
             ' When the DAL returns "0", ITEMDET is left with no columns at all.
-            If (strSetlmntVal(0) <> "0") Then
+            If (strOprsOptions(0) <> "0") Then
 
 
-                DsOprDet = objTdll.FnXMLToDS(strSetlmntVal(1), "")
+                DsOprDet = objTdll.FnXMLToDS(strOprsOptions(1), "")
                 With dC
                     .Add("HeadName", Type.GetType("System.String"))
                     .Add("BrID", Type.GetType("System.String"))

@@ -6,7 +6,7 @@ Partial Public Class OM_CSHInstLdgr_can
     ''' <summary>
     ''' Adds at most one voucher row to DsXsInt.Tables(0) per call. It reverses the negative
     ''' overdue amounts of the ApprRec rows for the account in DsOM's CSH_tInstLdgrHdr, skipping
-    ''' rows whose OptnTypeID is 1. DsOprDet, dsCsh and strIDHFetch must already be loaded.
+    ''' rows whose OptnTypeID is 1. DsOprDet, dsCsh and strIsIDH must already be loaded.
     ''' </summary>
     Private Function FnFrameBO(ByVal StrUnqID As String,
                                ByRef DsXsInt As System.Data.DataSet,
@@ -15,17 +15,14 @@ Partial Public Class OM_CSHInstLdgr_can
         Try
             Dim intGl As Integer
             Dim intRow As Integer
-            Dim newRwAppRec As System.Data.DataRow
-            Dim StrXMLStrt As String
+            Dim newRwXsInt As System.Data.DataRow
             Dim DsXMLStrt As New System.Data.DataSet
             Dim intIPID As Integer
             Dim arr(2) As String
-            Dim strDRVchType As String
-            Dim iAmt As Decimal
             Dim dvChkAmt As System.Data.DataView
             Dim intChkAmt As Integer
-            Dim intChargeExist As Integer
-            intChargeExist = 0
+            Dim intVchRowMade As Integer
+            intVchRowMade = 0
             'Frame Tbl_XsInt from TblIPApp using TblAppCdn for Cash Trsns only
             dvChkAmt = New System.Data.DataView(DsApp.Tables("ApprRec"))
             ' The filter goes on the ApprRec table's DefaultView, not on dvChkAmt itself. The
@@ -34,17 +31,17 @@ Partial Public Class OM_CSHInstLdgr_can
             For intChkAmt = 0 To dvChkAmt.Table.DefaultView.Count - 1
                 For intIPID = 0 To DsApp.Tables("ApprRec").Rows.Count - 1
                     If (DsApp.Tables("ApprRec").Rows(intIPID)("BrID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("BrID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("PrdID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("PrdID")) And (DsApp.Tables("ApprRec").Rows(intIPID)("AcctID") = DsOM.Tables("CSH_tInstLdgrHdr").Rows(0)("AcctID")) And (DsApp.Tables("ApprRec").Rows(intIPID) Is dvChkAmt.Table.DefaultView(intChkAmt).Row) Then
-                        ' intChargeExist = 0 means no voucher row has been made yet in this
+                        ' intVchRowMade = 0 means no voucher row has been made yet in this
                         ' call. Only negative overdue amounts qualify.
-                        If intChargeExist = 0 And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
+                        If intVchRowMade = 0 And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
                             ' Any nonzero value sends later qualifying rows to the ElseIf
                             ' branch, which adds to the same voucher row.
-                            intChargeExist = 2
-                            newRwAppRec = DsXsInt.Tables(0).NewRow()
+                            intVchRowMade = 2
+                            newRwXsInt = DsXsInt.Tables(0).NewRow()
                             ' The row is added before it is filled, so the With block and the
                             ' ElseIf branch reach it as the last row. Nothing else may add
                             ' rows to this table between them.
-                            DsXsInt.Tables(0).Rows().Add(newRwAppRec)
+                            DsXsInt.Tables(0).Rows().Add(newRwXsInt)
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
                                 ' Every GL head column listed in DsOprDet starts at 0.0
                                 ' instead of DBNull. Each GLHeadName must be a column of
@@ -96,7 +93,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                     .Item("TxnDraweeBrn") = " "
                                     .Item("TxnInFavour") = " "
                                     .Item("PKID") = " "
-                                    .Item("IsIDH") = strIDHFetch
+                                    .Item("IsIDH") = strIsIDH
                                     .Item("GrdRecStatus") = "NI" 'Change Temp
                                     .Item("TokenNo") = 0 'Change Temp
                                     .Item("TmpVch") = " " 'Change Temp
@@ -121,7 +118,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                     DsApp.Tables("ApprRec").Rows(intIPID)("PrevPendingAmt") = 0
                                 End If
                             End With
-                        ElseIf Not (intChargeExist = 0) And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
+                        ElseIf Not (intVchRowMade = 0) And dvChkAmt.Table.DefaultView(intChkAmt)("OptnTypeID") <> 1 And dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt") < 0 Then
                             With DsXsInt.Tables(0).Rows(DsXsInt.Tables(0).Rows.Count - 1)
                                 .Item("TxnAmount") = .Item("TxnAmount") + System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2) * -1
                                 .Item(DsApp.Tables("ApprRec").Rows(intIPID)("GLHeadName")) = System.Math.Round(CDbl(dvChkAmt.Table.DefaultView(intChkAmt)("OverDueAmt")), 2) * -1
@@ -130,7 +127,7 @@ Partial Public Class OM_CSHInstLdgr_can
                     End If
                 Next intIPID
             Next intChkAmt
-            intChargeExist = 0
+            intVchRowMade = 0
         Catch
             Throw
         End Try
@@ -170,7 +167,6 @@ Partial Public Class OM_CSHInstLdgr_can
     Private Function FnAppendAdjChrgs(ByVal StrUnqID As String, ByVal DsChrg As System.Data.DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String) As System.Data.DataSet
         Try
             Dim DsChrgCalc As New System.Data.DataSet
-            Dim DsApp As New System.Data.DataSet
             Dim KeyView As System.Data.DataView
             Dim DsRtnApp As New System.Data.DataSet
             Dim intRow As Integer
@@ -235,11 +231,9 @@ Partial Public Class OM_CSHInstLdgr_can
     Private Function FnAppendAdjChrgs_Fetch(ByVal StrUnqID As String, ByVal DsChrg As System.Data.DataSet, ByVal intChrg As Integer, ByVal StrPrdID As String, ByRef DsAppr As System.Data.DataSet) As System.Data.DataSet
         Try
             Dim DsChrgCalc As New System.Data.DataSet
-            Dim DsApp As New System.Data.DataSet
             Dim KeyView As System.Data.DataView
             Dim DsRtnApp As New System.Data.DataSet
             Dim intRow As Integer
-            Dim strApp As String
             Dim StrFilterApp As String
             DsChrgCalc = ObjChrgCal.FnChrgRoutine(StrUnqID, StrPrdID, DsChrg.Tables(0).Rows(intChrg)("PrdChrgID"), DsChrg.Tables(0).Rows(intChrg)("Amt"), DsChrg.Tables(0).Rows(intChrg)("Yrs"), DsChrg.Tables(0).Rows(intChrg)("Mnths"), DsChrg.Tables(0).Rows(intChrg)("Days"), DsChrg.Tables(0).Rows(intChrg)("CalcDays"))
             DsRtnApp = DsAppr

@@ -53,18 +53,14 @@ Partial Public Class OM_CSHInstLdgr_can
                         With objApprval
                             StrRetval = .FnGETUnAuthTXN(strUniqueID, strPKID)
                         End With
-                        dsApproval = New DataSet
                         dsApproval = objTdll.FnXMLToDS(StrRetval(1), "")
                         With dsApproval
                             If .Tables(0).Rows.Count <> 0 Then
-                                strOprBrID = strOprBrID
                                 stroprID = .Tables(0).Rows(0).Item("OprtnID")
                                 strInsGrp = .Tables(0).Rows(0).Item("InsGrpID")
                                 ' The business date is reformatted before the header-count and
                                 ' key-field queries. CDate parses it with the current culture.
                                 strBusnDt = Format(CDate(strBusnDt), "dd-MM-yyyy")
-
-                                strMnuId = strMnuId
 
                                 StrRetval = objDalTxn.Fn_CSH_sSelHdrCntForInsGrpID(strUniqueID, strInsGrp, strOprBrID, strBusnDt, strIsIDH)
                                 If StrRetval(1) <> "" Then
@@ -294,7 +290,7 @@ Partial Public Class OM_CSHInstLdgr_can
             Dim dsSolColl As DataColumnCollection = dsSolColls.Tables(0).Columns
             dsSolColls.Tables(0).TableName = "ITEMDET"
 
-            Dim strCntRecdsv As Integer
+            Dim intGrdRow As Integer
 
             With dsSolColl
                 .Add("OprtnName", Type.GetType("System.String"))
@@ -350,9 +346,9 @@ Partial Public Class OM_CSHInstLdgr_can
 
                         drsol = dsSolColls.Tables(0).NewRow
                         dsSolColls.Tables(0).Rows.Add(drsol)
-                        ' strCntRecdsv counts the rows added across all chunks, so it is always
+                        ' intGrdRow counts the rows added across all chunks, so it is always
                         ' the index of the row just added.
-                        With dsSolColls.Tables(0).Rows(strCntRecdsv)
+                        With dsSolColls.Tables(0).Rows(intGrdRow)
                             .Item("OprtnName") = dsRecs.Tables(0).Rows(inti).Item("OprtnName")
                             .Item("BrID") = dsRecs.Tables(0).Rows(inti).Item("BrID")
                             .Item("AcctID") = dsRecs.Tables(0).Rows(inti).Item("AcctID")
@@ -365,7 +361,7 @@ Partial Public Class OM_CSHInstLdgr_can
                             .Item("InsGrpSlNo") = dsRecs.Tables(0).Rows(inti).Item("InsGrpSlNo")
                         End With
 
-                        strCntRecdsv += 1
+                        intGrdRow += 1
 
                         ' The transaction type starts from the first row of the current chunk. The
                         ' denomination loop below overwrites it with the option of each matched
@@ -382,7 +378,7 @@ Partial Public Class OM_CSHInstLdgr_can
             dsDenomCollection.Tables.Add("Table")
             Dim dsCollection As DataColumnCollection = dsDenomCollection.Tables(0).Columns
             dsDenomCollection.Tables(0).TableName = "ITEMDET"
-            strCntRecdsv = 0
+            intGrdRow = 0
             dsDenomCollection.DataSetName = "DenomDet"
             With dsCollection
                 .Add("CyID", Type.GetType("System.String"))

@@ -63,14 +63,11 @@ Partial Public Class OM_CSHInstLdgr_can
 
             Dim strResult() As String
             Dim strApprov() As String
-            Dim dsApprov As DataSet
-            Dim strDraft As String
-            strDraft = "N"
+            Dim strChkComVaultAmt As String
+            strChkComVaultAmt = "N"
             ReDim strResult(2)
             ReDim strApprov(2)
-            Dim _ds As New DataSet
-            Dim strPartPay As String
-            strPartPay = "N"
+            Dim dsValidation As DataSet
             Dim dsTemp As New DataSet
             strInsGrp = ""
             Dim strInsGroup() As String
@@ -86,7 +83,6 @@ Partial Public Class OM_CSHInstLdgr_can
 
                 'For inserting the denomination details'
 
-                Dim dsTemp1 As New DataSet
                 ' This path runs without operation XML and only records denominations. It
                 ' commits and returns only when that insert returns "-1". Otherwise control
                 ' reaches the final Return with the unchanged result.
@@ -94,7 +90,7 @@ Partial Public Class OM_CSHInstLdgr_can
                     strResult = objDenom.FnInsDenomDet(strUniqueID, dsCsh.Tables("TBLCONTROL").Rows(0).Item("CSHDenmDetl_DenomXml"), strInsGrp, "CSH", strUserID, strLogDt, strOprBrID, strBusnDt)
                     If strResult(0) = "-1" Then  '-- 5
                         objTxn.FuncCommitTransaction(strUniqueID)
-                        If strDraft = "N" Then
+                        If strChkComVaultAmt = "N" Then
                             strLang = "en-US"
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P020", "Process", objTdll.FNReadResource("P020", strLang, "MSG"), "")
 
@@ -122,7 +118,6 @@ Partial Public Class OM_CSHInstLdgr_can
                     objTxn.FuncBeginTransaction(strUniqueID, DAComCon.UdtTransactionLevel.ReadUnCommitted)
                     strTxnFlg = "Y"
 
-                    Dim dsTemp1 As New DataSet
 
                     ' '**************************************************************LOOP CONTROL*****************************************************
                     strBsnsXML = Replace(strBsnsXML, vbLf, "")
@@ -134,13 +129,12 @@ Partial Public Class OM_CSHInstLdgr_can
                     ' breaks it apart.
                     strBsnsXML = Replace(strBsnsXML, "/>" & vbTab & "<ITEMDET", "/></NewDataSet>" & "|" & "<NewDataSet>" & vbTab & "<ITEMDET")
                     strOprtnXML = strBsnsXML.Split("|")
-                    Dim ds, dsMulti, dsb, dsApprDet As DataSet
+                    Dim ds, dsMulti, dsb As DataSet
                     Dim strOperationID As String
                     For inti = 0 To strOprtnXML.Length - 1
                         '******************************************************************'''Validation parameter'''
 
                         dsHdrDet = New DataSet
-                        dsMulti = New DataSet
                         dsMulti = objTdll.FnXMLToDS(strOprtnXML(inti), "")
                         If dsMulti.Tables.Count > 0 Then
                             If dsMulti.Tables(0).Rows.Count > 0 Then
@@ -158,7 +152,6 @@ Partial Public Class OM_CSHInstLdgr_can
                         strOprtnXML(inti) = objTdll.FnXMLInAttrFrmt(dsMulti)
 
                         dsCsh.Tables("TBLCONTROL").Rows(0).Item("BOXML") = strOprtnXML(inti)
-                        ds = New DataSet
                         ds = objTdll.FnXMLToDS(strOprtnXML(inti), "")
                         If ds.Tables.Count <> 0 Then
                             If ds.Tables(0).Rows.Count <> 0 Then
@@ -172,8 +165,7 @@ Partial Public Class OM_CSHInstLdgr_can
                         ''*************************************CHEQUE DEPOSIT WITH PARTIAL ENTRIES'AFTER THE PASSING TRANSACTION	
                         If strMnuId = "HM7" Then
 
-                            dsb = New DataSet
-                            ' For HM7, strDraft becomes "Y" when the TxnAmount in TotalXML
+                            ' For HM7, strChkComVaultAmt becomes "Y" when the TxnAmount in TotalXML
                             ' equals the amount returned by this check.
                             strResult = objDalTxn.Fn_CSH_sChkCshAcctAmt(strUniqueID, strBrID, strPrdID, strCshrID)
                             If strResult(1) = "0" Then
@@ -186,7 +178,7 @@ Partial Public Class OM_CSHInstLdgr_can
                                 strPrdID = dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID")
                                 strCshrID = dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CshrID")
                                 If CDbl(strTotAmt) = CDbl(strResult(1)) Then
-                                    strDraft = "Y"
+                                    strChkComVaultAmt = "Y"
                                 End If
                             End If
                         End If
@@ -240,10 +232,10 @@ Partial Public Class OM_CSHInstLdgr_can
                             If strResult(0) = "-1" Then
                                 InstLdgr.ScrXmlCaption = _ScrXmlCaption
                                 ' And binds tighter than Or, so this reads HM6 Or (HM7 And
-                                ' strDraft = "N"). HM6 always posts to the vault ledger, while
-                                ' HM7 posts only when the draft check above did not set
-                                ' strDraft to "Y".
-                                If strMnuId = "HM6" Or strMnuId = "HM7" And strDraft = "N" Then
+                                ' strChkComVaultAmt = "N"). HM6 always posts to the vault ledger, while
+                                ' HM7 posts only when the vault amount check above did not set
+                                ' strChkComVaultAmt to "Y".
+                                If strMnuId = "HM6" Or strMnuId = "HM7" And strChkComVaultAmt = "N" Then
                                     ' The last argument grows with the chunk index. With three
                                     ' chunks it is 3, 4 and 5.
                                     strInsGroup = InstLdgr.FnInsertInstLdgrEntry(strUniqueID, strXML, "VAULT", "", AllowOverride, strOprtnXML.Length + inti)
@@ -283,22 +275,21 @@ Partial Public Class OM_CSHInstLdgr_can
                         Else
                             ' A failed business validation returns rows with ERRORNO, CTRL and
                             ' VALUE. Each row becomes one VALIDATION message.
-                            _ds = objTdll.FnXMLToDS(strResult(1), "")
-                            Dim strErrctrl As String
-                            For intj = 0 To _ds.Tables(0).Rows.Count - 1
-                                strErrctrl = objXMLMsg.FnGetMsg(_ds.Tables(0).Rows(intj).Item("ERRORNO"), strLang, _ds.Tables(0).Rows(intj).Item("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
-                                strErrctrl = strErrctrl + " " + _ds.Tables(0).Rows(intj).Item("VALUE")
-                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, _ds.Tables(0).Rows(intj).Item("ERRORNO"), "VALIDATION", strErrctrl, "")
+                            dsValidation = objTdll.FnXMLToDS(strResult(1), "")
+                            Dim strErrDesc As String
+                            For intj = 0 To dsValidation.Tables(0).Rows.Count - 1
+                                strErrDesc = objXMLMsg.FnGetMsg(dsValidation.Tables(0).Rows(intj).Item("ERRORNO"), strLang, dsValidation.Tables(0).Rows(intj).Item("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
+                                strErrDesc = strErrDesc + " " + dsValidation.Tables(0).Rows(intj).Item("VALUE")
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsValidation.Tables(0).Rows(intj).Item("ERRORNO"), "VALIDATION", strErrDesc, "")
                             Next
                             strResult(0) = "0"
                             strResult(1) = StrErrMsg
-                            strPartPay = "Y"
                         End If
                         ' The first chunk that fails stops the loop, so its failure is kept.
                         If strResult(0) <> "-1" Then Exit For
                     Next
                     'To check the Cheque deposit with and without partial entries'
-                    If strDraft = "Y" And strMnuId = "HM7" Then
+                    If strChkComVaultAmt = "Y" And strMnuId = "HM7" Then
                         strResult(0) = "-1"
                         strAppTag = "Y"
                     End If
@@ -314,7 +305,7 @@ Partial Public Class OM_CSHInstLdgr_can
                     '************************************************VAULT PROCESS*********************************************************************'
 
                     ' '************************VAULT PROCESS (authorisation independent Dr/Cr Process)*****************************
-                    If strAppTag = "Y" And strResult(0) = "-1" And strDraft = "N" Then
+                    If strAppTag = "Y" And strResult(0) = "-1" And strChkComVaultAmt = "N" Then
                         strResult(0) = "-1"
                         strResult = objDalTxn.Fn_CSH_sInstLdgr_His(strUniqueID, strOprBrID, strInsGrp, strBusnDt)
                         If strResult(0) = "0" Then
@@ -372,7 +363,7 @@ Partial Public Class OM_CSHInstLdgr_can
                 ' back all of them together.
                 If strResult(0) = "-1" Then
                     objTxn.FuncCommitTransaction(strUniqueID)
-                    If strDraft = "N" Then
+                    If strChkComVaultAmt = "N" Then
                         dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("InsGrpID") = strInsGrp
 
                         Dim strInsGrpMsg As String = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strInsGrp, objTdll.FNReadResource("P023", strLang, "MSG"))
@@ -384,8 +375,8 @@ Partial Public Class OM_CSHInstLdgr_can
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P042", "Process", strMsgs, "")
                         End If
                     Else
-                        ' For a draft, earlier messages are discarded and only strMsgID is
-                        ' shown.
+                        ' For a closing of an empty till, earlier messages are discarded and
+                        ' only strMsgID is shown.
                         StrErrMsg = "<ERRMSG></ERRMSG>"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgID, "Process", objTdll.FNReadResource(strMsgID, strLang, "MSG"), "")
                     End If

@@ -28,7 +28,6 @@ Partial Public Class OM_CSHInstLdgr_can
             'Variable Declaration
             Dim dsDenom As New DataSet
             Dim DSTxDenDet As New DataSet
-            Dim dt As DataTable
             Dim dc As DataColumnCollection
             DSTxDenDet.Tables.Add("Table")
             dc = DSTxDenDet.Tables(0).Columns
@@ -121,8 +120,6 @@ Partial Public Class OM_CSHInstLdgr_can
             Dim dtHeader As DataTable
             Dim dcHeader As DataColumnCollection
             Dim drHeader As DataRow
-            Dim strKey() As String
-            ReDim strKey(2)
             With dsApproval
                 .DataSetName = "DETAIL"
                 .Tables.Add("Table")
@@ -175,8 +172,6 @@ Partial Public Class OM_CSHInstLdgr_can
     ''' </summary>
     Private Function FnAsgnXMLToStrVar(ByRef strXML As String, ByRef Coln() As Collection, ByRef DS As DataSet)
         Try
-            'Variable Declaration
-            Dim arrstrData() As String
             DS = New DataSet
             'Converting into XML
             objXMLMsg.FuncGetXMLString(strXML, Coln, DS, StrErrMsg, XMLSchema)
@@ -227,10 +222,9 @@ Partial Public Class OM_CSHInstLdgr_can
             strPrdID = dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("PrdID")
             strAcctID = dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("AcctID")
             strBrID = dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("BrID")
-            strIDHFetch = DS.Tables("TBLCONTROL").Rows(0).Item("CHKForIDH")
             strIsHis = FnIsHisReq(Coln)
             'recheck on IDH fetch for maker modification- In this case purposefully operator is setting as N
-            If strIDHFetch = "Y" And strOperation = "M" Then
+            If strIsIDH = "Y" And strOperation = "M" Then
                 strOperation = "N"
             End If
         Catch ex As Exception
@@ -240,7 +234,6 @@ Partial Public Class OM_CSHInstLdgr_can
 
     Private Function FnIsHisReq(ByVal Coln() As Collection) As String
         Try
-            Dim strHIS As String
             Dim strAccessRights As String
             Dim arrstrData() As String
             strAccessRights = objBnkSysGen.FnRtnEntColValue(Coln, "EVACCESSRIGHTS")
@@ -263,19 +256,19 @@ Partial Public Class OM_CSHInstLdgr_can
         xmlDoc.XmlResolver = Nothing
         xmlDoc.LoadXml(XMLStr)
         ' Only the first element with this name, at any depth, is changed.
-        Dim customerNode As System.Xml.XmlElement = xmlDoc.GetElementsByTagName(TagName).Item(0)
+        Dim tagNode As System.Xml.XmlElement = xmlDoc.GetElementsByTagName(TagName).Item(0)
         ' The value is parsed as markup, so text containing < or & must already be escaped, or
-        ' it throws or becomes child nodes. A missing tag leaves customerNode as Nothing and
+        ' it throws or becomes child nodes. A missing tag leaves tagNode as Nothing and
         ' this line throws.
-        customerNode.InnerXml = value
+        tagNode.InnerXml = value
         Return xmlDoc.InnerXml
     End Function
 
-    Private Function GetTagValue(Str As String, TagName As String) As String
+    Private Function GetTagValue(XMLStr As String, TagName As String) As String
         Dim xmlDoc = New XmlDocument()
         xmlDoc.XmlResolver = Nothing
         ' Malformed XML throws XmlException here.
-        xmlDoc.LoadXml(Str)
+        xmlDoc.LoadXml(XMLStr)
         Dim nodeList As XmlNodeList = xmlDoc.GetElementsByTagName(TagName)
         If nodeList.Count > 0 Then
             ' The first match is returned as markup, so entities stay escaped. "" means the

@@ -19,7 +19,7 @@ Partial Public Class OM_CSHInstLdgr_can
 #End Region
     Private Function FnOnEvntRaise(ByVal CtlID As String, ByVal EventName As String) As String()
         Try
-            Dim StrLclRetVal(2), StrOthBnkRet(2) As String
+            Dim StrLclRetVal(2) As String
             Dim dsLcl As New DataSet
             ' Results use "-1" for success; "0" or a message code means a validation failure, and
             ' the message text is appended to StrErrMsg rather than thrown.
@@ -60,8 +60,8 @@ Partial Public Class OM_CSHInstLdgr_can
                 Else
                     FnTaskGroup(dsCsh, "TXTOprID", Nothing, Nothing, Nothing, Nothing, "Y"c, "TXTOprID", False)
                     StrLclRetVal(0) = "0"
-                    Dim StrErrMsgNo As String = objXMLMsg.FnGetMsg("V002", strLang, "OprID", "CSH_tInstLdgrHdr", ScrXmlCaption)
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", StrErrMsgNo, "")
+                    Dim strErrDesc As String = objXMLMsg.FnGetMsg("V002", strLang, "OprID", "CSH_tInstLdgrHdr", ScrXmlCaption)
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", strErrDesc, "")
                 End If
                 ' The cash exchange flag is set from the operation even when the operation lookup
                 ' above failed.
@@ -131,9 +131,9 @@ Partial Public Class OM_CSHInstLdgr_can
                         ' inti is a class-level field, so this loop shares its counter with the
                         ' rest of the instance.
                         For inti = 0 To dsActChk.Tables(0).Rows.Count - 1
-                            Dim StrErrMsgNo As String = objXMLMsg.FnGetMsg(dsActChk.Tables(0).Rows(inti).Item("ERRORNO"), strLang, dsActChk.Tables(0).Rows(inti).Item("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
-                            StrErrMsgNo = StrErrMsgNo + " " + dsActChk.Tables(0).Rows(inti).Item("VALUE")
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsActChk.Tables(0).Rows(inti).Item("ERRORNO"), "VALIDATION", StrErrMsgNo, "")
+                            Dim strErrDesc As String = objXMLMsg.FnGetMsg(dsActChk.Tables(0).Rows(inti).Item("ERRORNO"), strLang, dsActChk.Tables(0).Rows(inti).Item("CTRL"), "CSH_tInstLdgrHdr", ScrXmlCaption)
+                            strErrDesc = strErrDesc + " " + dsActChk.Tables(0).Rows(inti).Item("VALUE")
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsActChk.Tables(0).Rows(inti).Item("ERRORNO"), "VALIDATION", strErrDesc, "")
                         Next
                     End If
                 End If
@@ -248,8 +248,8 @@ Partial Public Class OM_CSHInstLdgr_can
     End Function
     Private Function FnOnCshOpngNew(Optional ByVal AllowOverride As Boolean = False)
         Try
-            Dim StrLclRetVal, strLclRetVal1(2), strLclRetVal2(2) As String
-            Dim strErrMsgNo, VldType As String
+            Dim strLclRetVal1(2), strLclRetVal2(2) As String
+            Dim strErrDesc, VldType As String
             strConn = objBConfg.GetCnStr
             objTxn.FuncCreateConnection(strUniqueID, strConn)
 
@@ -262,13 +262,13 @@ Partial Public Class OM_CSHInstLdgr_can
                 Else
                     Dim objOML As New WELNONO.SAM.OM.OM_Login
                     Dim strLoginRetVal(2) As String
-                    Dim dumLoginArr(2) As String
+                    Dim arrLogin(2) As String
                     ' Login must hold at least two values separated by ";". The first two go to
                     ' fnLoginUser and any extra parts are ignored. A value without a separator
                     ' gives V093.
-                    dumLoginArr = Split(dsCsh.Tables("TBLCONTROL").Rows(0).Item("Login"), ";")
-                    If dumLoginArr.Length > 1 Then
-                        strLoginRetVal = objOML.fnLoginUser(strUniqueID, dumLoginArr(0), dumLoginArr(1))
+                    arrLogin = Split(dsCsh.Tables("TBLCONTROL").Rows(0).Item("Login"), ";")
+                    If arrLogin.Length > 1 Then
+                        strLoginRetVal = objOML.fnLoginUser(strUniqueID, arrLogin(0), arrLogin(1))
                         strLclRetVal2(0) = strLoginRetVal(0)
                         If strLclRetVal2(0) = "0" Then
                             ' A failed login replaces everything collected in StrErrMsg with the
@@ -304,7 +304,6 @@ Partial Public Class OM_CSHInstLdgr_can
             If strLclRetVal1(0) = "-1" Or (strLclRetVal1(0) <> "-1" And AllowOverride) Then
                 strLclRetVal2 = objDalTxn.Fn_CSH_sSelCshAcctID(strUniqueID, strOprBrID, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CshrID"), strMnuId, dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("OprID"), dsCsh.Tables("CSH_tInstLdgrHdr").Rows(0).Item("CyID"), strBusnDt)
                 If strLclRetVal2(0) = "-1" Then
-                    dsDum = New DataSet
                     dsDum = objTdll.FnXMLToDS(strLclRetVal2(1), "")
                     ' If the result has no tables, nothing is filled in and the result stays "-1".
                     If dsDum.Tables.Count <> 0 Then
@@ -330,15 +329,15 @@ Partial Public Class OM_CSHInstLdgr_can
                                         strLclRetVal2(0) = "-1"
                                     Else
                                         strLclRetVal2(0) = "0"
-                                        strErrMsgNo = objXMLMsg.FnGetMsg("V002", strLang, "AcctID", "CSH_tInstLdgrHdr", ScrXmlCaption)
-                                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", strErrMsgNo, "")
+                                        strErrDesc = objXMLMsg.FnGetMsg("V002", strLang, "AcctID", "CSH_tInstLdgrHdr", ScrXmlCaption)
+                                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", strErrDesc, "")
 
                                     End If
                                 End If
                             End If
                         Else
-                            strErrMsgNo = objXMLMsg.FnGetMsg("V097", strLang, "", "", ScrXmlCaption)
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V097", "VALIDATION", strErrMsgNo, "")
+                            strErrDesc = objXMLMsg.FnGetMsg("V097", strLang, "", "", ScrXmlCaption)
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V097", "VALIDATION", strErrDesc, "")
                             strLclRetVal2(0) = "0"
                             Return strLclRetVal2(0)
                         End If

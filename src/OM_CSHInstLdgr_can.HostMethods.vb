@@ -270,10 +270,10 @@ Partial Public Class OM_CSHInstLdgr_can
     Public Function FnRtnListItem(ByVal strPurpose As String, ByVal strXml As String) As String
         Try
             Dim aryValues As Collection
-            Dim aryOperators As Collection
+            Dim aryParams As Collection
             dsCsh = New DataSet
             aryValues = New Collection
-            aryOperators = New Collection
+            aryParams = New Collection
 
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, dsCsh, StrErrMsg, XMLSchema)
             strXml = objXMLMsg.FuncSetXMLString(ColnEntVar, dsCsh, StrErrMsg)
@@ -295,18 +295,18 @@ Partial Public Class OM_CSHInstLdgr_can
                     .Add(objBnkSysGen.FnRtnEntColValue(ColnEntVar, "EVMNUID"))
                     .Add(objBnkSysGen.FnRtnEntColValue(ColnEntVar, "EVBRID"))
                 End With
-                With aryOperators
+                With aryParams
                     .Add("@p_MnuID")
                     .Add("@p_BrID")
                 End With
 
             ElseIf strPurpose = "CSHID" Then
                 aryValues.Add(objBnkSysGen.FnRtnEntColValue(ColnEntVar, "EVBRID"))
-                aryOperators.Add("@p_OprBrID")
+                aryParams.Add("@p_OprBrID")
 
             End If
             objBnkSys.FuncInitComp()
-            dsCsh = objBnkSys.FnRtnListItem(strUniqueID, strPurpose, aryValues, aryOperators)
+            dsCsh = objBnkSys.FnRtnListItem(strUniqueID, strPurpose, aryValues, aryParams)
             Return objTdll.FnDSToXML(dsCsh)
         Catch
             Throw
@@ -392,9 +392,7 @@ Partial Public Class OM_CSHInstLdgr_can
         Try
             Dim StrResult(2) As String
             dsDum = New DataSet
-            Dim dsMixLimit As DataSet
             dsCsh = New DataSet
-            dsMixLimit = New DataSet
 
             objXMLMsg.FuncGetXMLString(strXmlMsg, ColnEntVar, dsCsh, StrErrMsg, XMLSchema)
             FnAsgnXMLToStrVar(strXmlMsg, ColnEntVar, dsCsh)
@@ -452,12 +450,10 @@ Partial Public Class OM_CSHInstLdgr_can
             If dsCsh.Tables("TBLCONTROL").Rows(0)("OprTag") = "M" And strMnuId = "HM4" Then
 
                 Dim dsLcl, dsLclDet As New DataSet
-                dsLcl = New DataSet
                 dsLcl = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0)("BOXML"), "")
                 dsLcl.Tables(0).Rows(0)("AcctID") = strAcctID
                 dsCsh.Tables("TBLCONTROL").Rows(0)("BOXML") = objTdll.FnDSToXML(dsLcl)
 
-                dsLcl = New DataSet
                 dsLcl = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0)("OprtnDet_GrdXml"), "")
                 dsLcl.Tables("ITEMDET").Rows(0)("AcctID") = strAcctID
                 dsLclDet = objTdll.FnXMLToDS(dsLcl.Tables("ITEMDET").Rows(0)("XMLStr"), "")
@@ -465,7 +461,6 @@ Partial Public Class OM_CSHInstLdgr_can
                 dsLcl.Tables("ITEMDET").Rows(0)("XMLStr") = objTdll.FnDSToXML(dsLclDet)
                 dsCsh.Tables("TBLCONTROL").Rows(0)("OprtnDet_GrdXml") = objTdll.FnDSToXML(dsLcl)
 
-                dsLcl = New DataSet
                 dsLclDet = New DataSet
                 dsLcl = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0)("OprtnDetl"), "")
                 dsLcl.Tables(0).Rows(0)("AcctID") = strAcctID
@@ -474,7 +469,6 @@ Partial Public Class OM_CSHInstLdgr_can
                 dsLcl.Tables("ITEMDET").Rows(0)("XMLStr") = objTdll.FnDSToXML(dsLclDet)
                 dsCsh.Tables("TBLCONTROL").Rows(0)("OprtnDetl") = objTdll.FnDSToXML(dsLcl)
 
-                dsLcl = New DataSet
                 dsLclDet = New DataSet
                 dsLcl = objTdll.FnXMLToDS(dsCsh.Tables("TBLCONTROL").Rows(0)("ActualApp"), "")
                 dsLcl.Tables(0).Rows(0)("AcctID") = strAcctID
